@@ -170,8 +170,8 @@ Partial Public Class DataAccessClass
             paramSqlPolicyVC(0) = New OracleParameter(":sqlCondition", OracleType.VarChar)
             paramSqlPolicyVC(1) = New OracleParameter(":productIndex", OracleType.VarChar)
             With paramSqlPolicyVC
-                .Item(0).Value = sqlCondition
-                .Item(1).Value = UCase(productIndex)
+                paramSqlPolicyVC(0).Value = sqlCondition
+                paramSqlPolicyVC(1).Value = UCase(productIndex)
             End With
 
             Dim dt As DataTable = objDataObject.getSQLDataTable(sqlQuery, paramSqlPolicyVC)
@@ -426,10 +426,10 @@ Partial Public Class DataAccessClass
             LvURLOUT(2) = New OracleParameter("WORKFLOW_GUID", OracleType.VarChar)
             LvURLOUT(3) = New OracleParameter("STATE_URL", OracleType.VarChar, 2000)
             With LvURLOUT
-                .Item(0).Value = strLVWORKFLOWName
-                .Item(1).Value = strLVStateAction
-                .Item(2).Value = strLVGUID_WORKFLOW
-                .Item(3).Direction = ParameterDirection.Output
+                LvURLOUT(0).Value = strLVWORKFLOWName
+                LvURLOUT(1).Value = strLVStateAction
+                LvURLOUT(2).Value = strLVGUID_WORKFLOW
+                LvURLOUT(3).Direction = ParameterDirection.Output
             End With
 
 
