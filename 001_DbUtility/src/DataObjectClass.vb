@@ -1225,6 +1225,8 @@ Public Class DataObjectClass
         Catch ex As Exception
             GetLogging("RollBackTransaction", "ERROR", False, ex, Nothing, "An error occured in RollBackTransaction (DataObjectClass.vb in DBUtility)")
         Finally
+            blnIsTransactionRequired = False
+            blnIsTransactionAlreadyOn = False
             If Not (IsNothing(objTrans)) Then
                 objTrans.Rollback()
                 objTrans = Nothing
