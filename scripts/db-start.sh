@@ -15,7 +15,9 @@ BIN=/usr/lib/postgresql/15/bin
 # As root the cluster belongs to postgres; otherwise to whoever runs this.
 AS=()
 if [ "$(id -u)" = 0 ]; then AS=(runuser -u postgres --); fi
-mkdir -p "$DATA"
+mkdir -p "$DATA" "$ROOT/.run"
+# One start at a time (test projects run in parallel).
+exec 9>"$ROOT/.run/db-start.lock"; flock 9
 if [ "$(id -u)" = 0 ]; then
   chown postgres:postgres "$DATA"; chmod 700 "$DATA"
   # postgres may not reach a folder under a private home: then it keeps the cluster itself.
@@ -33,7 +35,7 @@ fi
 
 if ! "${AS[@]}" "$BIN/pg_ctl" -D "$DATA" status >/dev/null 2>&1; then
   "${AS[@]}" "$BIN/pg_ctl" -D "$DATA" -l "$DATA/server.log" -w \
-    -o "-c listen_addresses=127.0.0.1 -p $PORT -c unix_socket_directories='$DATA'" start >/dev/null
+    -o "-c listen_addresses=127.0.0.1 -p $PORT -c unix_socket_directories='$DATA'" start >/dev/null 9>&-
 fi
 
 psql() { PGOPTIONS="-c client_min_messages=warning" "${AS[@]}" "$BIN/psql" -h "$DATA" -p "$PORT" -U postgres -v ON_ERROR_STOP=1 -q "$@"; }

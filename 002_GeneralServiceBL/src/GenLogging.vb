@@ -92,7 +92,7 @@ Friend Class GenLogging
                     MsgId = MsgId & " - "
                 End If
                 ExcepMsg = objConfEx.cfGetAlertMessage("", ex.Message, "", MsgId)
-                objConfEx.csSetParamValuesForMessage(ExcepMsg)
+                objConfEx.csSetParamValuesForMessage(ExcepMsg, "")
                 strMessage = "EXCP : " & objConfEx.UnFormattedErrorMessage
             End If
         Catch
@@ -118,7 +118,7 @@ Friend Class GenLogging
                 ErrMsgId = ErrMsgId & " - "
             End If
             errMsg = objConfEx.cfGetAlertMessage("", errMsg, "", ErrMsgId)
-            objConfEx.csSetParamValuesForMessage(errMsg)
+            objConfEx.csSetParamValuesForMessage(errMsg, "")
             strMessage = "ERR  : " & objConfEx.UnFormattedErrorMessage
         Catch
             errMsg = errMsg

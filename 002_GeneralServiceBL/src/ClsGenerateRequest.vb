@@ -1,0 +1,3 @@
+''' <summary>Held by MessageUtility (objCVClsgenerateRequest); it carries no state or behaviour there.</summary>
+Friend Class ClsGenerateRequest
+End Class
