@@ -68,13 +68,16 @@ namespace System.Data.OracleClient
         // The bind name without Oracle's ':' (some callers write it into the name).
         internal string BindName => name.TrimStart(':', '@');
 
+        // Oracle reads the empty string as NULL.
+        private static bool IsOracleNull(object v) => v == null || v is DBNull || (v is string s && s.Length == 0);
+
         // The value as Npgsql is to send it. Oracle reads the empty string as NULL and converts
         // text to the declared type, so this does too; text goes as 'unknown' so that PostgreSQL
         // types it from its place in the statement, as Oracle would convert it.
         internal void ToNpgsql(Npgsql.NpgsqlParameter p)
         {
             object v = value;
-            if (v == null || v is DBNull || (v is string s && s.Length == 0)) v = DBNull.Value;
+            if (IsOracleNull(v)) v = DBNull.Value;
             switch (type)
             {
                 case OracleType.Number:
@@ -96,7 +99,7 @@ namespace System.Data.OracleClient
         // Takes a result value as Oracle would hand it back for the declared type.
         internal void FromResult(object v)
         {
-            if (v == null || v is DBNull || (v is string s && s.Length == 0)) { value = DBNull.Value; return; }
+            if (IsOracleNull(v)) { value = DBNull.Value; return; }
             switch (type)
             {
                 case OracleType.Number: value = Convert.ToDecimal(v, CultureInfo.InvariantCulture); break;
