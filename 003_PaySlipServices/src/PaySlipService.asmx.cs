@@ -36,6 +36,8 @@ namespace PaySlipServices
                 OracleConnection conn_glb_pd_tn_ready = new OracleConnection(constr);
                 OracleConnection conn_mktg_tn_ready = new OracleConnection(constr);
                 conn_glb_pd_tn_ready.Open();
+                try
+                {
                 conn_mktg_tn_ready.Open();
 
                 // The stored password is passed through cnfgtr_decoder before it is compared with
@@ -130,6 +132,8 @@ namespace PaySlipServices
                     dterr.Rows.Add(dr);
                     return dterr;
                 }
+                }
+                finally { conn_glb_pd_tn_ready.Close(); conn_mktg_tn_ready.Close(); }
             }
             else
             {

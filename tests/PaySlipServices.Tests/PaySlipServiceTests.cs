@@ -48,6 +48,17 @@ namespace PaySlipServices.Tests
             Assert.Equal("990001", t.Rows[1]["MAIN_RECEIPT_NUMBER"].ToString());
         }
 
+        [Fact]
+        public void RefusalsBeyondThePoolSizeLeaveTheServiceAnswering()
+        {
+            // getconstring's pool holds 30 connections; each refusal below returns before the receipts query.
+            for (int i = 0; i < 33; i++)
+                Assert.Equal("ErrorDetails", (i % 3 == 0 ? Receipts("PSTEST", "wrong", "PSTEST-REF", "", "")
+                    : i % 3 == 1 ? Receipts("PSTEST", "ps-secret", "", "", "") : Receipts("PSTEST", "ps-secret", "PSTEST-REF", "2024-03-01", "")).TableName);
+
+            Assert.Equal(3, Receipts("PSTEST", "ps-secret", "PSTEST-REF", "", "").Rows.Count);
+        }
+
         [Theory]
         [InlineData("", "ps-secret", "PSTEST-REF", "", "", "Error", "Please enter Valid User ID or Password")]
         [InlineData("PSTEST", "wrong", "PSTEST-REF", "", "", "Error", "Invalid User ID or Password")]
