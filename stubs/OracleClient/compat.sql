@@ -22,3 +22,18 @@ CREATE OR REPLACE FUNCTION public.decode(numeric, integer, text, integer, text, 
 RETURNS text LANGUAGE sql IMMUTABLE AS $$
     SELECT CASE WHEN $1 IS NOT DISTINCT FROM $2 THEN $3 WHEN $1 IS NOT DISTINCT FROM $4 THEN $5
                 WHEN $1 IS NOT DISTINCT FROM $6 THEN $7 END $$;
+
+-- TO_CHAR of a character value gives the value itself in Oracle, e.g. GetWorkFlowPolicyLOV's
+-- "C.TXT_LINK_ID = to_char(A.NUM_REFERENCE_NUMBER)" over a varchar reference number.
+CREATE OR REPLACE FUNCTION public.to_char(varchar)
+RETURNS text LANGUAGE sql IMMUTABLE AS $$ SELECT $1::text $$;
+-- Oracle matches a DATE with LIKE through its text, e.g. GetWorkFlowPolicyLOV's
+-- "A.DAT_REFERENCE_DATE LIKE '...%'".
+CREATE OR REPLACE FUNCTION public.ora_timestamp_like(timestamp, text)
+RETURNS boolean LANGUAGE sql IMMUTABLE AS $$ SELECT oracle.to_char($1) LIKE $2 $$;
+DO $$
+BEGIN
+  IF NOT EXISTS (SELECT FROM pg_operator WHERE oprname = '~~' AND oprleft = 'timestamp'::regtype AND oprright = 'text'::regtype) THEN
+    CREATE OPERATOR public.~~ (LEFTARG = timestamp, RIGHTARG = text, FUNCTION = public.ora_timestamp_like);
+  END IF;
+END $$;

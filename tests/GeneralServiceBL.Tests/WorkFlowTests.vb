@@ -1,0 +1,97 @@
+Imports Xunit
+
+' G10: the workflow jobs of GeneralService on the WF_DEMO definition
+' (examples/GeneralServiceBL/workflow-definition.sql, loaded by testdb.sql).
+Public Class WorkFlowTests
+    Implements IClassFixture(Of TestDatabase)
+
+    Friend Shared Function Initiate() As String
+        Return New GeneralService().InitiateWorkFlow(New Dictionary(Of String, String) From {
+            {"WORKFLOW_NAME", "WF_DEMO"}, {"AppUserID", "WF_USER"}, {"LOB", "MOTOR"}, {"PROCESS_NAME", "NEWPOLICY"}})
+    End Function
+
+    Friend Shared Function Move(ByVal strGUID As String, ByVal strLinkID As String, ByVal strState As String, Optional ByVal strAction As String = "NEXT", Optional ByVal strMsg As String = Nothing) As GeneralServiceResult
+        Dim dicParams As New Dictionary(Of String, String) From {
+            {"WORKFLOW_NAME", "WF_DEMO"}, {"GUID_WORKFLOW", strGUID}, {"LOB", "MOTOR"}, {"PROCESS_NAME", "NEWPOLICY"},
+            {"UserRole", "WF_GROUP"}, {"AppUserID", "WF_USER"}, {"AppSessionID", "S1"}, {"SystemMailSender", "wf@127.0.0.1"},
+            {"SessionIsNothing", "False"}, {"CURRENT_STATE", strState}, {"PAGE_ACTION", strAction}}
+        If strMsg IsNot Nothing Then dicParams("WORKFLOW_MSG") = strMsg
+        Return New GeneralService().SetWorkFlowStates(strLinkID, dicParams)
+    End Function
+
+    Private Shared Function MoveWith(ByVal strGUID As String, ByVal strKey As String, ByVal strValue As String) As GeneralServiceResult
+        Dim dicParams As New Dictionary(Of String, String) From {
+            {"WORKFLOW_NAME", "WF_DEMO"}, {"GUID_WORKFLOW", strGUID}, {"LOB", "MOTOR"}, {"PROCESS_NAME", "NEWPOLICY"},
+            {"UserRole", "WF_GROUP"}, {"AppUserID", "WF_USER"}, {"AppSessionID", "S1"}, {"SystemMailSender", "wf@127.0.0.1"},
+            {"SessionIsNothing", "False"}, {"CURRENT_STATE", "WFD_PROPOSAL"}, {"PAGE_ACTION", "NEXT"}, {strKey, strValue}}
+        Return New GeneralService().SetWorkFlowStates("P" & strGUID, dicParams)
+    End Function
+
+    <Fact>
+    Public Sub WorkflowBeginsAndMovesOnStateByState()
+        Dim objService As New GeneralService()
+        Dim arrStart() As String = Initiate().Split(New String() {"**"}, StringSplitOptions.None)
+        Dim strGUID As String = arrStart(0)
+        Assert.Matches("^W\d+$", strGUID)
+        Assert.Equal("Proposal.aspx?MODE=NEW", arrStart(1))
+
+        Dim objResult As GeneralServiceResult = Move(strGUID, "P" & strGUID, "WFD_PROPOSAL", "NEXT", "<table><tr><td>Proposal</td><td>P" & strGUID & "</td></tr></table>")
+        Assert.Equal("", objResult.ErrorText)
+        ' WFD_POLICY is enabled too, but its rule (WFD_APPROVAL complete) is not met yet.
+        Assert.Equal("Approval.aspx?PROPOSAL=P" & strGUID, objResult.ConfWFHelper.WFStateAction)
+        Assert.Equal(strGUID, objResult.ConfWFHelper.WFSystemID)
+        Assert.Equal("Proposal No", objResult.ConfWFHelper.GetLinkIDData(0).LinkIDName)
+        Assert.Equal("P" & strGUID, objResult.ConfWFHelper.GetLinkIDData(0).LinkID)
+        Assert.Equal("P" & strGUID, objResult.ConfWFHelper.WFMessageList(0).ItemValue)
+
+        Dim objState As WorkFlowStateInfo = objService.GetWorkFlowState(strGUID).WorkFlowStateInfo
+        Assert.Equal("WFD_PROPOSAL", objState.GetCompltedSates)
+        Assert.Equal("WFD_PROPOSAL,WFD_APPROVAL", objState.GetVisitedStates)
+        Assert.Equal("WFD_APPROVAL", objState.GetLastVisitedState)
+        Assert.Equal("WFD_APPROVAL:WFD_POLICY", objService.GetWorkFlowPossibleStates("WF_DEMO", strGUID, "WFD_PROPOSAL:WFD_APPROVAL:WFD_POLICY"))
+        Assert.Equal("<table><tr><td>Proposal</td><td>P" & strGUID & "</td></tr></table>", objService.GetWorkFlowMessageHtml(strGUID))
+        Assert.Equal("Proposal", objService.GetWorkFlowMessageList(strGUID).ConfWFHelper.WFMessageList(0).ItemLabel)
+
+        Assert.Equal("Policy.aspx?PROPOSAL=P" & strGUID, Move(strGUID, "A" & strGUID, "WFD_APPROVAL").ConfWFHelper.WFStateAction)
+        Assert.Equal("WFD_POLICY", objService.GetWorkFlowState(strGUID).WorkFlowStateInfo.GetLastVisitedState)
+    End Sub
+    <Fact>
+    Public Sub UnknownTransactionIsRefused()
+        Assert.Equal("Invalid workflow transaction W0", Move("W0", "P0", "WFD_PROPOSAL").ErrorText)
+    End Sub
+
+    <Fact>
+    Public Sub FailingStepIsRolledBackAndLogged()
+        Dim strGUID As String = Initiate().Split("*"c)(0)
+        ' A link id longer than its column makes the link mapping step fail.
+        Dim objResult As GeneralServiceResult = Move(strGUID, New String("X"c, 60), "WFD_PROPOSAL")
+        Assert.Contains("value too long", objResult.ErrorText)
+        Assert.True(objResult.ConfWFHelper.WFTransRolledback)
+        Assert.False(objResult.ConfWFHelper.BaseTransRBFailed)
+        Dim objState As WorkFlowStateInfo = New GeneralService().GetWorkFlowState(strGUID).WorkFlowStateInfo
+        Assert.Equal("", objState.GetCompltedSates)
+        Assert.Equal("WFD_PROPOSAL", objState.GetLastVisitedState)
+        ' The next request that asks for the error log gets the logged error back.
+        Assert.Equal(objResult.ErrorText, MoveWith(strGUID, "ErrorLogCheck", "1").ErrorText)
+    End Sub
+
+    <Fact>
+    Public Sub PendingApprovalHoldsTheStateAndGivesItsMessage()
+        Dim strGUID As String = Initiate().Split("*"c)(0)
+        Dim objDO As New DbUtility.DataObjectClass()
+        objDO.ExecuteSQL("INSERT INTO cnfgtr_request (requestid, trans_no, grpid, forwardedgprid, request_status, remarks, txt_workflow_appr_guid) VALUES (:id, :trans, 'WF_GROUP', 'UW_HEAD', 'I', 'Premium above limit', :guid)",
+            New IDataParameter() {New System.Data.OracleClient.OracleParameter("id", CInt(strGUID.Substring(1))), New System.Data.OracleClient.OracleParameter("trans", "P" & strGUID), New System.Data.OracleClient.OracleParameter("guid", strGUID)})
+        Assert.Equal("", objDO.ErrorMessage)
+        Dim objResult As GeneralServiceResult = Move(strGUID, "P" & strGUID, "WFD_PROPOSAL")
+        Assert.Equal("", objResult.ConfWFHelper.WFStateAction)
+        Assert.Equal("Premium above limit", objResult.ConfWFHelper.GetApprovalMsg(0).Remarks)
+        Assert.Equal("UW_HEAD", objResult.ConfWFHelper.GetApprovalMsg(0).Group)
+        Assert.Equal("", New GeneralService().GetWorkFlowState(strGUID).WorkFlowStateInfo.GetCompltedSates)
+    End Sub
+
+    <Fact>
+    Public Sub ModeOfOperationListsTheGroupsModesForTheProduct()
+        Assert.Equal(",NEW,ENDT", New GeneralService().GetWorkFlowModeOfOperation("WF_GROUP", "WFP01"))
+        Assert.Equal("", New GeneralService().GetWorkFlowModeOfOperation("WF_GROUP", "WFP99"))
+    End Sub
+End Class
