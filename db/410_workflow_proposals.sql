@@ -21,3 +21,12 @@ SET ROLE confsys;
 CREATE TABLE IF NOT EXISTS confsys.cnfgtr_propstat_mstr (propstat_code varchar(20), propstat_desc varchar(200));
 CREATE TABLE IF NOT EXISTS confsys.cnfgtr_priv_grp_prod_mop (grpid varchar(50), prodindx varchar(20), mopid varchar(20));
 RESET ROLE;
+
+-- The transaction-status history (a modified proposal's earlier transaction) and the LOB
+-- directory captions that the notification inbox shows.
+SET ROLE ins;
+CREATE TABLE IF NOT EXISTS ins.cnfgtr_tran_stat_hist (transaction_id varchar(50), transaction_id_old varchar(50));
+RESET ROLE;
+SET ROLE confsys;
+CREATE TABLE IF NOT EXISTS confsys.cnfgtr_dir_mstr (dirindx varchar(50), dircaption varchar(200));
+RESET ROLE;

@@ -37,3 +37,7 @@ BEGIN
     CREATE OPERATOR public.~~ (LEFTARG = timestamp, RIGHTARG = text, FUNCTION = public.ora_timestamp_like);
   END IF;
 END $$;
+-- TO_DATE of a DATE reads it back through its text in Oracle, e.g. the notification inbox's
+-- "TO_DATE(DT_NOTIFICATION_DATE,'DD/MM/YYYY')": the date cut to what the mask holds.
+CREATE OR REPLACE FUNCTION public.to_date(timestamp, text)
+RETURNS timestamp LANGUAGE sql IMMUTABLE AS $$ SELECT oracle.to_date(pg_catalog.to_char($1, $2), $2) $$;
