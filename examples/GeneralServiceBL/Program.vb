@@ -10,5 +10,23 @@ Module Program
         Dim strTime As String = Now.ToString("dd/MM/yyyy HH:mm:ss")
         Dim strId As String = objService.GetTransactionID(strTime, "USER1", "PROPOSAL", strErr)
         Console.WriteLine("GetTransactionID(" & strTime & ", USER1, PROPOSAL) = " & strId & If(strErr <> "", " error: " & strErr, ""))
+
+        ' G10 workflow: the host's connection, the WF_DEMO definition loaded as data, then a
+        ' transaction begun and moved one state on.
+        DbUtility.DataObjectClass.ConnectionString = System.Configuration.ConfigurationManager.AppSettings("con")
+        Dim objDO As New DbUtility.DataObjectClass()
+        For Each strLine As String In IO.File.ReadAllLines(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "workflow-definition.sql"))
+            If strLine.Trim() <> "" AndAlso Not strLine.StartsWith("--") Then objDO.ExecuteSQL(strLine.TrimEnd(";"c))
+            If objDO.ErrorMessage <> "" Then Console.WriteLine("workflow-definition.sql: " & objDO.ErrorMessage)
+        Next
+        Dim strStart As String = objService.InitiateWorkFlow(New Dictionary(Of String, String) From {
+            {"WORKFLOW_NAME", "WF_DEMO"}, {"AppUserID", "WF_USER"}, {"LOB", "MOTOR"}, {"PROCESS_NAME", "NEWPOLICY"}})
+        Console.WriteLine("InitiateWorkFlow(WF_DEMO) = " & strStart)
+        Dim strGUID As String = strStart.Split("*"c)(0)
+        Dim objWF As GeneralServiceResult = objService.SetWorkFlowStates("P-" & strGUID, New Dictionary(Of String, String) From {
+            {"WORKFLOW_NAME", "WF_DEMO"}, {"GUID_WORKFLOW", strGUID}, {"LOB", "MOTOR"}, {"PROCESS_NAME", "NEWPOLICY"},
+            {"UserRole", "WF_GROUP"}, {"AppUserID", "WF_USER"}, {"AppSessionID", "1"}, {"SystemMailSender", "configurator@localhost"},
+            {"SessionIsNothing", "False"}, {"CURRENT_STATE", "WFD_PROPOSAL"}, {"PAGE_ACTION", "NEXT"}})
+        Console.WriteLine("SetWorkFlowStates(P-" & strGUID & ", WFD_PROPOSAL, NEXT) = " & If(objWF.ConfWFHelper Is Nothing, "", objWF.ConfWFHelper.WFStateAction) & If(objWF.ErrorText <> "", " error: " & objWF.ErrorText, ""))
     End Sub
 End Module

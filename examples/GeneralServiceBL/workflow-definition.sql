@@ -1,7 +1,8 @@
 -- A small workflow definition, as data: workflow WF_DEMO (process NEWPOLICY) with three states.
 -- WFD_PROPOSAL opens WFD_APPROVAL and WFD_POLICY; WFD_APPROVAL opens WFD_POLICY; WFD_POLICY opens
--- only once WFD_APPROVAL is complete. Each state has one page. Loaded by the GeneralServiceBL
--- tests (through testdb.sql) and by the example; safe to load again. One statement per line.
+-- only once WFD_APPROVAL is complete. Each state has one page. WF_USER works in group WF_GROUP.
+-- Loaded by the tests (through testdb.sql) and by the example; safe to load again. One statement
+-- per line.
 DELETE FROM confsys.workflow_master WHERE txt_workflow_id = '9001';
 INSERT INTO confsys.workflow_master (txt_workflow_id, txt_workflow_name, txt_workflow_caption) VALUES ('9001', 'WF_DEMO', 'Demo workflow');
 DELETE FROM confsys.workflow_process_master WHERE txt_process_id = '9001';
@@ -18,3 +19,5 @@ DELETE FROM confsys.workflow_page_param_map WHERE txt_page_param_id IN ('9001', 
 INSERT INTO confsys.workflow_page_param_map (txt_page_param_id, txt_page_name, txt_param_name, txt_param_value, txt_dynamic_param_val) VALUES ('9001', 'Proposal.aspx', 'MODE', 'NEW', NULL), ('9002', 'Approval.aspx', 'PROPOSAL', NULL, 'Proposal No'), ('9003', 'Policy.aspx', 'PROPOSAL', NULL, 'Proposal No');
 DELETE FROM confsys.workflow_state_page_map WHERE txt_state_id IN (9001, 9002, 9003);
 INSERT INTO confsys.workflow_state_page_map (txt_state_id, txt_page_param_id) VALUES (9001, '9001'), (9002, '9002'), (9003, '9003');
+DELETE FROM cnfgtr_grp_user WHERE userid = 'WF_USER';
+INSERT INTO cnfgtr_grp_user (grpid, userid) VALUES ('WF_GROUP', 'WF_USER');

@@ -7,10 +7,8 @@ INSERT INTO cnfgtr_grp_user VALUES ('UW_APPROVER', 'GSBL_TEST');
 DELETE FROM ins.cnfgtr_udtype_mstr WHERE txt_udtype_code = 'F00006';
 INSERT INTO ins.cnfgtr_udtype_mstr VALUES ('F00006', 2, DATE '2000-01-01', NULL);
 
--- The workflow tests: the small workflow definition (WF_DEMO) and a user of group WF_GROUP.
+-- The workflow tests: the small workflow definition (WF_DEMO, with its user WF_USER).
 \ir workflow-definition.sql
-DELETE FROM cnfgtr_grp_user WHERE userid = 'WF_USER';
-INSERT INTO cnfgtr_grp_user VALUES ('WF_GROUP', 'WF_USER');
 DELETE FROM confsys.cnfgtr_priv_grp_prod_mop WHERE grpid = 'WF_GROUP';
 INSERT INTO confsys.cnfgtr_priv_grp_prod_mop VALUES ('WF_GROUP', 'WFP01', 'NEW'), ('WF_GROUP', 'WFP01', 'ENDT');
 -- G12: proposal WFPROP1, and 31 issued proposals WFL01..WFL31 of product WFP02 whose workflow
