@@ -59,6 +59,7 @@ Namespace Global.ConfiguratorWorkFlowBL
                 End If
 
                 Dim strLVGUIDWF As String = objLVParams.GUIDWorkFlow
+                If Not lstLVStates.Contains(strLVState) Then Throw New Exception("State " & strLVState & " is not a state of workflow " & objLVParams.WorkFlowName)
                 objLVDAL.csUpdateNotificationStatus(strLVGUIDWF, objLVParams.AppUserID, 0)
                 If Not String.IsNullOrEmpty(strLVLinkID) Then
                     Dim strLVUpdate As String = objLVParams.ParamItem("UPDATE_LINK_ID")
@@ -72,7 +73,6 @@ Namespace Global.ConfiguratorWorkFlowBL
 
                 Dim strLVNext As String = strLVState
                 If strLVAction = "REPEAT" Then
-                    objLVDAL.csUpdateVisitedState(strLVGUIDWF, strLVState, "1", 0, strLVDate)
                     objLVDAL.cfInserCompletedState(strLVGUIDWF, strLVState, "Repeat", 0, strLVDate, objLVParams.OtherStateInfo)
                     objLVDAL.cfUpdateRepeatState(strLVGUIDWF, strLVState, "REPEAT", 0, strLVDate)
                     Check(objLVDAL)

@@ -94,4 +94,12 @@ Public Class WorkFlowTests
         Assert.Equal(",NEW,ENDT", New GeneralService().GetWorkFlowModeOfOperation("WF_GROUP", "WFP01"))
         Assert.Equal("", New GeneralService().GetWorkFlowModeOfOperation("WF_GROUP", "WFP99"))
     End Sub
+    <Fact>
+    Public Sub AssemblyVersionCheckReportsAMismatch()
+        Dim strGUID As String = Initiate().Split("*"c)(0)
+        Assert.Equal("", MoveWith(strGUID, "AssemblyVersionCheck", "1").ErrorText)
+        Dim objDO As New DbUtility.DataObjectClass()
+        objDO.ExecuteSQL("UPDATE workflow_transaction SET txt_assembly_version = '0.0.0.1' WHERE txt_wf_trans_id = :id", New IDataParameter() {New System.Data.OracleClient.OracleParameter("id", strGUID)})
+        Assert.Equal("Assembly Version Mismatch", MoveWith(strGUID, "AssemblyVersionCheck", "1").ErrorText)
+    End Sub
 End Class
