@@ -17,7 +17,11 @@ LANGUAGE plpgsql AS $$ BEGIN OPEN o_cur FOR SELECT id, name FROM ins.t_dbu_item 
 
 -- DataAccessClass's workflow runtime: the WF_DEMO definition, and WF_DBU over two of its states,
 -- where completing WFD_PROPOSAL also completes WFD_APPROVAL and WFD_APPROVAL notifies DBU_UW.
+-- One loader at a time (the test projects run in parallel), in one transaction.
+BEGIN;
+SELECT pg_advisory_xact_lock(9001) AS wf_definition_lock \gset
 \ir workflow-definition.sql
+COMMIT;
 DELETE FROM confsys.workflow_master WHERE txt_workflow_id = '9002';
 INSERT INTO confsys.workflow_master (txt_workflow_id, txt_workflow_name) VALUES ('9002', 'WF_DBU');
 DELETE FROM confsys.workflow_state_disp_seq WHERE txt_workflow_id = '9002';

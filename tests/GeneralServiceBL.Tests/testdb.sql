@@ -8,7 +8,11 @@ DELETE FROM ins.cnfgtr_udtype_mstr WHERE txt_udtype_code = 'F00006';
 INSERT INTO ins.cnfgtr_udtype_mstr VALUES ('F00006', 2, DATE '2000-01-01', NULL);
 
 -- The workflow tests: the small workflow definition (WF_DEMO, with its user WF_USER).
+-- One loader at a time (the test projects run in parallel), in one transaction.
+BEGIN;
+SELECT pg_advisory_xact_lock(9001) AS wf_definition_lock \gset
 \ir workflow-definition.sql
+COMMIT;
 DELETE FROM confsys.cnfgtr_priv_grp_prod_mop WHERE grpid = 'WF_GROUP';
 INSERT INTO confsys.cnfgtr_priv_grp_prod_mop VALUES ('WF_GROUP', 'WFP01', 'NEW'), ('WF_GROUP', 'WFP01', 'ENDT');
 -- G12: proposal WFPROP1, and 31 issued proposals WFL01..WFL31 of product WFP02 whose workflow
