@@ -20,6 +20,7 @@ Namespace Global.ConfiguratorWorkFlowBL
             Dim strLVLinkID As String = objLVParams.ParamItem("LINK_ID")
             Dim strLVState As String = objLVParams.CurrentState
             Dim strLVURL As String
+            Dim strLVNext As String
 
             If Not String.IsNullOrEmpty(objLVParams.GUIDWorkFlow) AndAlso Not objLVDAL.cfIsValidSystemID(objLVParams.GUIDWorkFlow, objLVParams.UserRole, objLVParams.WorkFlowProcessName, objLVParams.LOBName) Then
                 objLVParams.ErrorMessage = "Invalid workflow transaction " & objLVParams.GUIDWorkFlow
@@ -71,7 +72,7 @@ Namespace Global.ConfiguratorWorkFlowBL
                     Check(objLVDAL)
                 End If
 
-                Dim strLVNext As String = strLVState
+                strLVNext = strLVState
                 If strLVAction = "REPEAT" Then
                     objLVDAL.cfInserCompletedState(strLVGUIDWF, strLVState, "Repeat", 0, strLVDate, objLVParams.OtherStateInfo)
                     objLVDAL.cfUpdateRepeatState(strLVGUIDWF, strLVState, "REPEAT", 0, strLVDate)
@@ -112,8 +113,6 @@ Namespace Global.ConfiguratorWorkFlowBL
                     strLVURL = AddItem(strLVURL, "ERROR_MESSAGE=" & If(IsNothing(dtLVLog) OrElse dtLVLog.Rows.Count = 0, "", dtLVLog.Rows(0)(2).ToString))
                 End If
                 objLVDAL.CommitTransaction()
-                If strLVNext <> strLVState Then Notify(objLVParams, strLVNext)
-                Return strLVURL
             Catch objLVEx As Exception
                 objLVDAL.RollbackTransaction()
                 objLVParams.ErrorMessage = objLVEx.Message
@@ -131,6 +130,8 @@ Namespace Global.ConfiguratorWorkFlowBL
                 End If
                 Return "?Error=" & objLVEx.Message
             End Try
+            If strLVNext <> strLVState Then Notify(objLVParams, strLVNext)
+            Return strLVURL
         End Function
 
         ' The workflow's states by name, in its display order.

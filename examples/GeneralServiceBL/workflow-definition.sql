@@ -1,6 +1,7 @@
 -- A small workflow definition, as data: workflow WF_DEMO (process NEWPOLICY) with three states.
 -- WFD_PROPOSAL opens WFD_APPROVAL and WFD_POLICY; WFD_APPROVAL opens WFD_POLICY; WFD_POLICY opens
--- only once WFD_APPROVAL is complete. Each state has one page. WF_USER works in group WF_GROUP.
+-- only once WFD_APPROVAL is complete. Each state has one page. WF_USER works in group WF_GROUP;
+-- group WF_APPROVERS is notified when a transaction reaches WFD_APPROVAL.
 -- Loaded by the tests (through testdb.sql) and by the example; safe to load again. One statement
 -- per line.
 DELETE FROM confsys.workflow_master WHERE txt_workflow_id = '9001';
@@ -21,3 +22,7 @@ DELETE FROM confsys.workflow_state_page_map WHERE txt_state_id IN (9001, 9002, 9
 INSERT INTO confsys.workflow_state_page_map (txt_state_id, txt_page_param_id) VALUES (9001, '9001'), (9002, '9002'), (9003, '9003');
 DELETE FROM cnfgtr_grp_user WHERE userid = 'WF_USER';
 INSERT INTO cnfgtr_grp_user (grpid, userid) VALUES ('WF_GROUP', 'WF_USER');
+DELETE FROM confsys.workflow_notification_config WHERE txt_workflow_id = '9001';
+INSERT INTO confsys.workflow_notification_config (txt_notifi_grp_id, txt_state_id, txt_workflow_id, txt_notifi_msg, txt_back_notif_reqd, txt_state_owner) VALUES ('WF_APPROVERS', 9002, '9001', 'Please approve', '0', 1);
+DELETE FROM confsys.cnfgtr_grp_mstr WHERE grpid = 'WF_APPROVERS';
+INSERT INTO confsys.cnfgtr_grp_mstr (grpid, grpname) VALUES ('WF_APPROVERS', 'WF_APPROVERS');
