@@ -4,8 +4,9 @@ Imports System.Text
 
 Namespace Global.passwordUtility
     ''' <summary>
-    ''' The product's crypto helper: DES with the first key (8 characters) as key and the second
-    ''' (8 characters) as initialisation vector, cipher text in Base64; MD5 hashes in hex.
+    ''' The product's crypto helper: DES with the first key as key and the second as initialisation
+    ''' vector, each taken as its first 8 characters (a shorter one padded with zeros), cipher text
+    ''' in Base64; MD5 hashes in hex.
     ''' </summary>
     Public Class Class1
         Public Function GenerateMD5Hash(ByVal Text As String) As String
@@ -16,7 +17,7 @@ Namespace Global.passwordUtility
         Public Function EncryptText(ByVal Key1 As String, ByVal Key2 As String, ByVal Text As String) As String
             Dim plain() As Byte = Encoding.UTF8.GetBytes(Text)
             Using des As New DESCryptoServiceProvider()
-                Using enc As ICryptoTransform = des.CreateEncryptor(Encoding.ASCII.GetBytes(Key1), Encoding.ASCII.GetBytes(Key2))
+                Using enc As ICryptoTransform = des.CreateEncryptor(KeyBytes(Key1), KeyBytes(Key2))
                     Return Convert.ToBase64String(enc.TransformFinalBlock(plain, 0, plain.Length))
                 End Using
             End Using
@@ -25,10 +26,17 @@ Namespace Global.passwordUtility
         Public Function DecryptText(ByVal Key1 As String, ByVal Key2 As String, ByVal Text As String) As String
             Dim cipher() As Byte = Convert.FromBase64String(Text)
             Using des As New DESCryptoServiceProvider()
-                Using dec As ICryptoTransform = des.CreateDecryptor(Encoding.ASCII.GetBytes(Key1), Encoding.ASCII.GetBytes(Key2))
+                Using dec As ICryptoTransform = des.CreateDecryptor(KeyBytes(Key1), KeyBytes(Key2))
                     Return Encoding.UTF8.GetString(dec.TransformFinalBlock(cipher, 0, cipher.Length))
                 End Using
             End Using
+        End Function
+
+        Private Shared Function KeyBytes(ByVal Key As String) As Byte()
+            Dim bytes(7) As Byte
+            Dim given() As Byte = Encoding.ASCII.GetBytes(Key)
+            Array.Copy(given, bytes, Math.Min(8, given.Length))
+            Return bytes
         End Function
 
         ''' <summary>Reads the encrypted password kept in FilePath and decrypts it with the two keys.</summary>

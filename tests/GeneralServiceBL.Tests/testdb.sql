@@ -20,3 +20,7 @@ INSERT INTO confsys.cnfgtr_forex_rate_mstr VALUES ('INR', 'USD', 0.012, 83.4567)
 DELETE FROM confsys.cnfgtr_forex_rate_mstr_log WHERE txt_curr_base_sym = 'INR';
 INSERT INTO confsys.cnfgtr_forex_rate_mstr_log VALUES ('INR', 'USD', 0.0125, 80, TIMESTAMP '2026-01-01 09:00:00'),
     ('INR', 'USD', 0.0118, 84.75, TIMESTAMP '2026-06-01 09:00:00');
+
+-- G17 product message
+DELETE FROM gen_message_structure WHERE num_message_id = 9170;
+INSERT INTO gen_message_structure VALUES ('Limit', 'Amount [@%] over [@%]', 'ALERT', 'HIGH', 9170, 11, NULL, NULL, NULL);
