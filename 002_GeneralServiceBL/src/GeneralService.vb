@@ -1211,7 +1211,7 @@ Public Class GeneralService
     ''' <returns></returns>
     ''' <remarks>OOB service function</remarks>
     Public Function GetCovernoteDetails(ByVal strLVProposalNO As String) As GeneralServiceResult
-        Dim objLVResult As GeneralServiceResult
+        Dim objLVResult As GeneralServiceResult = New ClsCoverntQuataReport().GetCovernoteDetailBL(strLVProposalNO)
         Return objLVResult
     End Function
 
@@ -1222,7 +1222,7 @@ Public Class GeneralService
     ''' <returns></returns>
     ''' <remarks>OOB service function</remarks>
     Public Function GetQuatationDetails(ByVal strLVProposalNO As String) As GeneralServiceResult
-        Dim objLVResult As GeneralServiceResult
+        Dim objLVResult As GeneralServiceResult = New ClsCoverntQuataReport().GetQuatationDetailsBL(strLVProposalNO)
         Return objLVResult
     End Function
 

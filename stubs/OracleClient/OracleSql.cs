@@ -15,6 +15,8 @@
 //   a subquery in FROM without an alias   -> given one (PostgreSQL 15 requires it)
 //   WHERE/AND ROWNUM <= n, < n, = 1       -> LIMIT at the end of that query level
 //   :name binds                           -> @name (Npgsql's named parameters)
+//   TRIM(x)                               -> ora_trim(x) (compat.sql; also takes a number, as the
+//                                            quotation sums of ClsCoverntQuataReport need)
 // String literals, quoted names and comments are set aside first, so nothing in them is touched.
 using System.Collections.Generic;
 using System.Linq;
@@ -36,6 +38,7 @@ namespace System.Data.OracleClient
         private static readonly Regex FromSubquery = new Regex(@"\b(?:FROM|JOIN)\s*\(\s*(?:SELECT|WITH)\b", I);
         private static readonly Regex NeedsAlias = new Regex(@"^\s*(\)|,|$|(WHERE|GROUP|ORDER|CONNECT|START|UNION|HAVING|INTERSECT|EXCEPT|MINUS|LEFT|RIGHT|INNER|FULL|CROSS|JOIN)\b)", I);
         private static readonly Regex Rownum = new Regex(@"\bWHERE\s+ROWNUM\s*(?<op><=|<|=)\s*(?<n>\d+)(?<and>\s+AND\b)?|\bAND\s+ROWNUM\s*(?<op><=|<|=)\s*(?<n>\d+)", I);
+        private static readonly Regex Trim = new Regex(@"(?<![\w$.])TRIM(?=\s*\()", I);
         private static readonly Regex Bind = new Regex(@"(?<![:\w\x01]):([A-Za-z_]\w*)");
 
         public static string Rewrite(string sql)
@@ -66,6 +69,7 @@ namespace System.Data.OracleClient
                 s = s.Remove(m.Index, m.Length).Insert(m.Index, m.Groups["and"].Success ? "WHERE" : "");
                 s = s.Insert(EndOfLevel(s, m.Index), " LIMIT " + (op == "<" ? n - 1 : op == "=" ? (n == 1 ? 1 : 0) : n));
             }
+            s = Trim.Replace(s, "ora_trim");
             s = Bind.Replace(s, "@$1");
             return Regex.Replace(s, @"\x01(\d+)\x01", m => hidden[int.Parse(m.Groups[1].Value)]);
         }

@@ -22,3 +22,9 @@ CREATE OR REPLACE FUNCTION public.decode(numeric, integer, text, integer, text, 
 RETURNS text LANGUAGE sql IMMUTABLE AS $$
     SELECT CASE WHEN $1 IS NOT DISTINCT FROM $2 THEN $3 WHEN $1 IS NOT DISTINCT FROM $4 THEN $5
                 WHEN $1 IS NOT DISTINCT FROM $6 THEN $7 END $$;
+
+-- Oracle's TRIM also takes a number (its text, which arithmetic reads back as a number), e.g. the
+-- sums "TRIM (DECODE (e.basevalue, NULL, 0, e.basevalue)) + TRIM (...)" of ClsCoverntQuataReport;
+-- PostgreSQL's TRIM takes text alone. The stub's rewriter sends TRIM( here.
+CREATE OR REPLACE FUNCTION public.ora_trim(text) RETURNS text LANGUAGE sql IMMUTABLE AS $$ SELECT btrim($1) $$;
+CREATE OR REPLACE FUNCTION public.ora_trim(numeric) RETURNS numeric LANGUAGE sql IMMUTABLE AS $$ SELECT $1 $$;

@@ -24,3 +24,51 @@ INSERT INTO confsys.cnfgtr_forex_rate_mstr_log VALUES ('INR', 'USD', 0.0125, 80,
 -- G17 product message
 DELETE FROM gen_message_structure WHERE num_message_id = 9170;
 INSERT INTO gen_message_structure VALUES ('Limit', 'Amount [@%] over [@%]', 'ALERT', 'HIGH', 9170, 11, NULL, NULL, NULL);
+
+-- G18 a motor proposal with its vehicle, cover note, office and premium parts
+DELETE FROM confsys.cnfgtr_node_mstr WHERE nodeindx = 'N000706';
+INSERT INTO confsys.cnfgtr_node_mstr VALUES ('N000706', 'PrivateCar', 'Private Car Package');
+DELETE FROM ins.gen_prop_information_tab WHERE num_reference_number = 918001;
+INSERT INTO ins.gen_prop_information_tab (num_reference_number, dat_reference_date, num_product_code, txt_product_index,
+    num_polciy_no, txt_customer_id, txt_customer_name, txt_location_description, txt_covernote_gen_type,
+    dat_policy_eff_fromdate, txt_policy_eff_fromhour, dat_policy_eff_todate, txt_branch_office_code, txt_quotation_number, num_net_premium)
+VALUES (918001, DATE '2026-03-01', 706, 'N000706', 5501, 'C918', 'A. Kumar', '12 Park Road', 'AUTO',
+    DATE '2026-03-02', '10:00', DATE '2027-03-01', '41', 'Q-918001', 2900);
+DELETE FROM ins.customer_details WHERE customer_id = 'C918';
+INSERT INTO ins.customer_details VALUES ('C918');
+DELETE FROM ins.n000706_risk_header WHERE reference_num = 918001;
+INSERT INTO ins.n000706_risk_header VALUES (918001, DATE '2026-03-01', 'A', 'Zone A', 'MH01AB1234', '1234', 'Mumbai',
+    'Maruti', 'Swift', '2024', '5', '1200', 'ENG918', 'CHS918');
+DELETE FROM ins.risk_headers WHERE reference_num = 918001;
+INSERT INTO ins.risk_headers VALUES (918001, DATE '2026-03-01', '1197');
+DELETE FROM ins.n000706_lov_view WHERE proposal_no = 918001;
+INSERT INTO ins.n000706_lov_view VALUES (918001, DATE '2026-03-01', 'CN-918', NULL);
+DELETE FROM ins.gen_covernote_leaf_details WHERE txt_covernote_no = 'CN-918';
+INSERT INTO ins.gen_covernote_leaf_details VALUES ('CN-918');
+DELETE FROM ins.genmst_tab_office WHERE num_office_cd = 41;
+INSERT INTO ins.genmst_tab_office VALUES (41, 'Mumbai Fort');
+DELETE FROM ins.n000706_si_breakup WHERE reference_num = 918001;
+INSERT INTO ins.n000706_si_breakup VALUES (918001, DATE '2026-03-01', 300000, 10000, NULL, NULL, NULL, NULL);
+DELETE FROM ins.n000706_premium_breakup WHERE reference_num = 918001;
+INSERT INTO ins.n000706_premium_breakup VALUES (918001, DATE '2026-03-01', 2000, 1000, 150000, 100);
+DELETE FROM ins.premium_calculation_cess WHERE reference_number = 918001;
+INSERT INTO ins.premium_calculation_cess VALUES (918001, DATE '2026-03-01', 300, 6, 3);
+
+-- G14 product T140000: Vehicle > Make (a list of values fed by Vehicle > VehicleType) and VehicleType
+DELETE FROM confsys.cnfgtr_node_mstr WHERE nodeindx LIKE 'T14%';
+INSERT INTO confsys.cnfgtr_node_mstr VALUES ('T140000', 'MotorT14', 'Motor T14'), ('T140001', 'Vehicle', 'Vehicle'),
+    ('T140002', 'Make', 'Make'), ('T140003', 'VehicleType', 'Vehicle type');
+DELETE FROM confsys.cnfgtr_node_map WHERE nodeindx LIKE 'T14%';
+INSERT INTO confsys.cnfgtr_node_map VALUES ('T140000', NULL), ('T140001', 'T140000'), ('T140002', 'T140001'), ('T140003', 'T140001');
+DELETE FROM confsys.cnfgtr_node_dtls WHERE nodeindx LIKE 'T14%';
+INSERT INTO confsys.cnfgtr_node_dtls (nodeindx, propindx, nullallowed) VALUES ('T140002', 'T140002P01', 0), ('T140003', 'T140003P01', 1);
+DELETE FROM confsys.cnfgtr_map_lov WHERE ctrlindx LIKE 'T14%';
+INSERT INTO confsys.cnfgtr_map_lov VALUES ('T140002P01', 'L14MAKE');
+DELETE FROM confsys.cnfgtr_lov_dtls WHERE lovindx = 'L14MAKE';
+INSERT INTO confsys.cnfgtr_lov_dtls VALUES ('L14MAKE', 'S14MAKE');
+DELETE FROM confsys.cnfgtr_sql_params WHERE sqlindx = 'S14MAKE';
+INSERT INTO confsys.cnfgtr_sql_params VALUES ('S14MAKE', 1, 'pType'), ('S14MAKE', 2, 'pSearch');
+DELETE FROM confsys.cnfgtr_sqlparams_prop_map WHERE sqlindx = 'S14MAKE';
+INSERT INTO confsys.cnfgtr_sqlparams_prop_map VALUES ('S14MAKE', 1, 'T140003P01', 'T140002CTRLS');
+DELETE FROM confsys.cnfgtr_lov_ret_ctrl_map WHERE lovindx = 'L14MAKE';
+INSERT INTO confsys.cnfgtr_lov_ret_ctrl_map VALUES ('L14MAKE', 1, 'Make', 'T140002P01'), ('L14MAKE', 2, 'Code', 'T149999P01');
