@@ -28,5 +28,12 @@ Module Program
             {"UserRole", "WF_GROUP"}, {"AppUserID", "WF_USER"}, {"AppSessionID", "1"}, {"SystemMailSender", "configurator@localhost"},
             {"SessionIsNothing", "False"}, {"CURRENT_STATE", "WFD_PROPOSAL"}, {"PAGE_ACTION", "NEXT"}})
         Console.WriteLine("SetWorkFlowStates(P-" & strGUID & ", WFD_PROPOSAL, NEXT) = " & If(objWF.ConfWFHelper Is Nothing, "", objWF.ConfWFHelper.WFStateAction) & If(objWF.ErrorText <> "", " error: " & objWF.ErrorText, ""))
+
+        ' Currency and LOV lookups on the rows of example-data.sql.
+        Dim objRate As GeneralServiceResult = objService.ConvertCurrency(New Currency With {.CurrencySymbol = "INR"}, New Currency With {.CurrencySymbol = "USD"}, 1000, False)
+        Console.WriteLine("ConvertCurrency(1000 INR -> USD) = " & objRate.CurrencyAmountConverted & " " & objRate.Currency.CurrencyName & If(objRate.ErrorText <> "", " error: " & objRate.ErrorText, ""))
+        For Each objLOV As LOVDetails In If(objService.GetLOVDetailsForProduct("E140000"), New LOVDetails() {})
+            Console.WriteLine("GetLOVDetailsForProduct(E140000): " & objLOV.LOVIndex & " fills " & objLOV.ServicePropertyName & " through " & objLOV.ServiceMethodName & ", search by " & String.Join(",", objLOV.SearchParameterNames))
+        Next
     End Sub
 End Module

@@ -41,3 +41,24 @@ END $$;
 -- "TO_DATE(DT_NOTIFICATION_DATE,'DD/MM/YYYY')": the date cut to what the mask holds.
 CREATE OR REPLACE FUNCTION public.to_date(timestamp, text)
 RETURNS timestamp LANGUAGE sql IMMUTABLE AS $$ SELECT oracle.to_date(pg_catalog.to_char($1, $2), $2) $$;
+-- Oracle's TRIM also takes a number (its text, which arithmetic reads back as a number), e.g. the
+-- sums "TRIM (DECODE (e.basevalue, NULL, 0, e.basevalue)) + TRIM (...)" of ClsCoverntQuataReport;
+-- PostgreSQL's TRIM takes text alone. The stub's rewriter sends TRIM( here.
+CREATE OR REPLACE FUNCTION public.ora_trim(text) RETURNS text LANGUAGE sql IMMUTABLE AS $$ SELECT btrim($1) $$;
+CREATE OR REPLACE FUNCTION public.ora_trim(numeric) RETURNS numeric LANGUAGE sql IMMUTABLE AS $$ SELECT $1 $$;
+-- Oracle compares a NUMBER with a character column as numbers and matches a NUMBER with LIKE
+-- through its text, e.g. GetWorkFlowPolicyLOV's "A.NUM_REFERENCE_NUMBER = B.TRANS_ID" and
+-- "A.NUM_REFERENCE_NUMBER LIKE '...%'".
+CREATE OR REPLACE FUNCTION public.ora_num_eq_text(numeric, varchar)
+RETURNS boolean LANGUAGE sql IMMUTABLE AS $$ SELECT $1 = CAST($2 AS numeric) $$;
+CREATE OR REPLACE FUNCTION public.ora_num_like(numeric, text)
+RETURNS boolean LANGUAGE sql IMMUTABLE AS $$ SELECT CAST($1 AS text) LIKE $2 $$;
+DO $$
+BEGIN
+  IF NOT EXISTS (SELECT FROM pg_operator WHERE oprname = '=' AND oprleft = 'numeric'::regtype AND oprright = 'varchar'::regtype) THEN
+    CREATE OPERATOR public.= (LEFTARG = numeric, RIGHTARG = varchar, FUNCTION = public.ora_num_eq_text);
+  END IF;
+  IF NOT EXISTS (SELECT FROM pg_operator WHERE oprname = '~~' AND oprleft = 'numeric'::regtype AND oprright = 'text'::regtype) THEN
+    CREATE OPERATOR public.~~ (LEFTARG = numeric, RIGHTARG = text, FUNCTION = public.ora_num_like);
+  END IF;
+END $$;

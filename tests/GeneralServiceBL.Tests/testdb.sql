@@ -15,19 +15,85 @@ SELECT pg_advisory_xact_lock(9001) AS wf_definition_lock \gset
 COMMIT;
 DELETE FROM confsys.cnfgtr_priv_grp_prod_mop WHERE grpid = 'WF_GROUP';
 INSERT INTO confsys.cnfgtr_priv_grp_prod_mop VALUES ('WF_GROUP', 'WFP01', 'NEW'), ('WF_GROUP', 'WFP01', 'ENDT');
--- G12: proposal WFPROP1, and 31 issued proposals WFL01..WFL31 of product WFP02 whose workflow
+-- G12: proposal 917001, and 31 issued proposals 9172001..9172031 of product WFP02 whose workflow
 -- transaction WFLOV is complete.
-DELETE FROM gen_prop_information_tab WHERE num_reference_number = 'WFPROP1' OR num_reference_number LIKE 'WFL__';
+DELETE FROM gen_prop_information_tab WHERE num_reference_number = 917001 OR num_reference_number BETWEEN 9172001 AND 9172031;
 INSERT INTO gen_prop_information_tab (num_reference_number, dat_reference_date, txt_product_index, txt_customer_name, num_polciy_no, txt_policy_no_char, txt_active_flag, num_total_si, num_net_premium, num_service_tax, num_total_premium)
-    VALUES ('WFPROP1', DATE '2026-01-02', 'WFP01', 'A Customer', 0, 'POL/1', 'YES', 500000, 1000, 180, 1180);
+    VALUES (917001, DATE '2026-01-02', 'WFP01', 'A Customer', 0, 'POL/1', 'YES', 500000, 1000, 180, 1180);
 INSERT INTO gen_prop_information_tab (num_reference_number, dat_reference_date, txt_product_index, txt_customer_name, num_polciy_no, txt_policy_no_char, txt_active_flag)
-    SELECT 'WFL' || lpad(n::text, 2, '0'), DATE '2026-02-01', 'WFP02', 'Customer ' || n, n, 'POL/L' || n, 'YES' FROM generate_series(1, 31) n;
-DELETE FROM cnfgtr_d_all_transactions WHERE trans_id = 'WFPROP1' OR trans_id LIKE 'WFL__';
-INSERT INTO cnfgtr_d_all_transactions VALUES ('WFPROP1', 'UWA', 'A');
-INSERT INTO cnfgtr_d_all_transactions SELECT 'WFL' || lpad(n::text, 2, '0'), 'ISSUED', 'A' FROM generate_series(1, 31) n;
+    SELECT 9172000 + n, DATE '2026-02-01', 'WFP02', 'Customer ' || n, n, 'POL/L' || n, 'YES' FROM generate_series(1, 31) n;
+DELETE FROM cnfgtr_d_all_transactions WHERE trans_id = '917001' OR trans_id LIKE '9172___';
+INSERT INTO cnfgtr_d_all_transactions VALUES ('917001', 'UWA', 'A');
+INSERT INTO cnfgtr_d_all_transactions SELECT (9172000 + n)::text, 'ISSUED', 'A' FROM generate_series(1, 31) n;
 DELETE FROM confsys.cnfgtr_propstat_mstr WHERE propstat_code = 'UWA';
 INSERT INTO confsys.cnfgtr_propstat_mstr VALUES ('UWA', 'Underwriter approved');
 DELETE FROM workflow_transaction WHERE txt_wf_trans_id = 'WFLOV';
 INSERT INTO workflow_transaction (txt_workflow_id, txt_wf_trans_id, txt_workflow_complete) VALUES ('9001', 'WFLOV', 1);
 DELETE FROM workflow_linkid_mapping WHERE txt_workflow_guid = 'WFLOV';
-INSERT INTO workflow_linkid_mapping (txt_workflow_guid, txt_link_id, txt_link_id_state) SELECT 'WFLOV', 'WFL' || lpad(n::text, 2, '0'), 9001 FROM generate_series(1, 31) n;
+INSERT INTO workflow_linkid_mapping (txt_workflow_guid, txt_link_id, txt_link_id_state) SELECT 'WFLOV', (9172000 + n)::text, 9001 FROM generate_series(1, 31) n;
+
+-- G19 fixed-page buttons
+DELETE FROM confsys.cnfgtr_fixed_page_btn_disable WHERE product_code = 'T19';
+INSERT INTO confsys.cnfgtr_fixed_page_btn_disable VALUES ('T19', 'SAVE', 'NEW', 'NONE', NULL, 'PROPOSAL'),
+    ('T19', 'SAVE', 'ENDT', 'EXT', 'E01', 'PROPOSAL');
+
+-- G13 currencies (INR the base one) and rates
+DELETE FROM confsys.cnfgtr_forex_currency_mstr WHERE txt_curr_sym IN ('INR', 'USD') OR num_curr_index = 0;
+INSERT INTO confsys.cnfgtr_forex_currency_mstr VALUES (0, 'INR', 'Rs.', 'Indian Rupee'), (1, 'USD', '$', 'US Dollar');
+DELETE FROM confsys.cnfgtr_forex_rate_mstr WHERE txt_curr_base_sym = 'INR';
+INSERT INTO confsys.cnfgtr_forex_rate_mstr VALUES ('INR', 'USD', 0.012, 83.4567);
+DELETE FROM confsys.cnfgtr_forex_rate_mstr_log WHERE txt_curr_base_sym = 'INR';
+INSERT INTO confsys.cnfgtr_forex_rate_mstr_log VALUES ('INR', 'USD', 0.0125, 80, TIMESTAMP '2026-01-01 09:00:00'),
+    ('INR', 'USD', 0.0118, 84.75, TIMESTAMP '2026-06-01 09:00:00');
+
+-- G17 product message
+DELETE FROM gen_message_structure WHERE num_message_id = 9170;
+INSERT INTO gen_message_structure VALUES ('Limit', 'Amount [@%] over [@%]', 'ALERT', 'HIGH', 9170, 11, NULL, NULL, NULL);
+
+-- G18 a motor proposal with its vehicle, cover note, office and premium parts
+DELETE FROM confsys.cnfgtr_node_mstr WHERE nodeindx = 'N000706';
+INSERT INTO confsys.cnfgtr_node_mstr VALUES ('N000706', 'PrivateCar', 'Private Car Package');
+DELETE FROM ins.gen_prop_information_tab WHERE num_reference_number = 918001;
+INSERT INTO ins.gen_prop_information_tab (num_reference_number, dat_reference_date, num_product_code, txt_product_index,
+    num_polciy_no, txt_customer_id, txt_customer_name, txt_location_description, txt_covernote_gen_type,
+    dat_policy_eff_fromdate, txt_policy_eff_fromhour, dat_policy_eff_todate, txt_branch_office_code, txt_quotation_number, num_net_premium)
+VALUES (918001, DATE '2026-03-01', 706, 'N000706', 5501, 'C918', 'A. Kumar', '12 Park Road', 'AUTO',
+    DATE '2026-03-02', '10:00', DATE '2027-03-01', '41', 'Q-918001', 2900);
+DELETE FROM ins.customer_details WHERE customer_id = 'C918';
+INSERT INTO ins.customer_details VALUES ('C918');
+DELETE FROM ins.n000706_risk_header WHERE reference_num = 918001;
+INSERT INTO ins.n000706_risk_header VALUES (918001, DATE '2026-03-01', 'A', 'Zone A', 'MH01AB1234', '1234', 'Mumbai',
+    'Maruti', 'Swift', '2024', '5', '1200', 'ENG918', 'CHS918');
+DELETE FROM ins.risk_headers WHERE reference_num = 918001;
+INSERT INTO ins.risk_headers VALUES (918001, DATE '2026-03-01', '1197');
+DELETE FROM ins.n000706_lov_view WHERE proposal_no = 918001;
+INSERT INTO ins.n000706_lov_view VALUES (918001, DATE '2026-03-01', 'CN-918', NULL);
+DELETE FROM ins.gen_covernote_leaf_details WHERE txt_covernote_no = 'CN-918';
+INSERT INTO ins.gen_covernote_leaf_details VALUES ('CN-918');
+DELETE FROM ins.genmst_tab_office WHERE num_office_cd = 41;
+INSERT INTO ins.genmst_tab_office VALUES (41, 'Mumbai Fort');
+DELETE FROM ins.n000706_si_breakup WHERE reference_num = 918001;
+INSERT INTO ins.n000706_si_breakup VALUES (918001, DATE '2026-03-01', 300000, 10000, NULL, NULL, NULL, NULL);
+DELETE FROM ins.n000706_premium_breakup WHERE reference_num = 918001;
+INSERT INTO ins.n000706_premium_breakup VALUES (918001, DATE '2026-03-01', 2000, 1000, 150000, 100);
+DELETE FROM ins.premium_calculation_cess WHERE reference_number = 918001;
+INSERT INTO ins.premium_calculation_cess VALUES (918001, DATE '2026-03-01', 300, 6, 3);
+
+-- G14 product T140000: Vehicle > Make (a list of values fed by Vehicle > VehicleType) and VehicleType
+DELETE FROM confsys.cnfgtr_node_mstr WHERE nodeindx LIKE 'T14%';
+INSERT INTO confsys.cnfgtr_node_mstr VALUES ('T140000', 'MotorT14', 'Motor T14'), ('T140001', 'Vehicle', 'Vehicle'),
+    ('T140002', 'Make', 'Make'), ('T140003', 'VehicleType', 'Vehicle type');
+DELETE FROM confsys.cnfgtr_node_map WHERE nodeindx LIKE 'T14%';
+INSERT INTO confsys.cnfgtr_node_map VALUES ('T140000', NULL), ('T140001', 'T140000'), ('T140002', 'T140001'), ('T140003', 'T140001');
+DELETE FROM confsys.cnfgtr_node_dtls WHERE nodeindx LIKE 'T14%';
+INSERT INTO confsys.cnfgtr_node_dtls (nodeindx, propindx, nullallowed) VALUES ('T140002', 'T140002P01', 0), ('T140003', 'T140003P01', 1);
+DELETE FROM confsys.cnfgtr_map_lov WHERE ctrlindx LIKE 'T14%';
+INSERT INTO confsys.cnfgtr_map_lov VALUES ('T140002P01', 'L14MAKE');
+DELETE FROM confsys.cnfgtr_lov_dtls WHERE lovindx = 'L14MAKE';
+INSERT INTO confsys.cnfgtr_lov_dtls VALUES ('L14MAKE', 'S14MAKE');
+DELETE FROM confsys.cnfgtr_sql_params WHERE sqlindx = 'S14MAKE';
+INSERT INTO confsys.cnfgtr_sql_params VALUES ('S14MAKE', 1, 'pType'), ('S14MAKE', 2, 'pSearch');
+DELETE FROM confsys.cnfgtr_sqlparams_prop_map WHERE sqlindx = 'S14MAKE';
+INSERT INTO confsys.cnfgtr_sqlparams_prop_map VALUES ('S14MAKE', 1, 'T140003P01', 'T140002CTRLS');
+DELETE FROM confsys.cnfgtr_lov_ret_ctrl_map WHERE lovindx = 'L14MAKE';
+INSERT INTO confsys.cnfgtr_lov_ret_ctrl_map VALUES ('L14MAKE', 1, 'Make', 'T140002P01'), ('L14MAKE', 2, 'Code', 'T149999P01');
