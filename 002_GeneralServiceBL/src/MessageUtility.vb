@@ -125,20 +125,20 @@ Friend Class MessageUtility
                         SmtpMail.Send(mymail)
                         strLVStatus = "Mail sent successfully."
                         objCVDataAccessClass.cfInsertMailSMSStatus("M", strLVstrCustomerMailAdd.Trim().ToString(), fromuser, subject, strLVattachfiles, "", mailbody, "", "S", System.DateTime.Now, "", strLVStatus)
-                        If attachfiles <> "" Then
-                            Dim dir As New DirectoryInfo(GenServiceParam("attach"))
-                            For Each file As FileInfo In dir.GetFiles()
-                                If file.Name = strLVguid & ".htm" Then
-                                    file.Delete()
-                                End If
-                            Next
-                        End If
                     Catch ex As Exception
                         strLVStatus = "ERROR:" & ex.Message
                         objCVDataAccessClass.cfInsertMailSMSStatus("M", strLVstrCustomerMailAdd.Trim().ToString(), fromuser, subject, strLVattachfiles, "", mailbody, "", "F", System.DateTime.Now, "", strLVStatus)
                     End Try
                 End If
             Next
+            If attachfiles <> "" Then
+                Dim dir As New DirectoryInfo(GenServiceParam("attach"))
+                For Each file As FileInfo In dir.GetFiles()
+                    If file.Name = strLVguid & ".htm" Then
+                        file.Delete()
+                    End If
+                Next
+            End If
         Catch ex As Exception
             strLVStatus = "ERROR:" & ex.Message
             objCVDataAccessClass.cfInsertMailSMSStatus("M", strLVmailto.Trim().ToString(), fromuser, subject, strLVattachfiles, "", mailbody, "", "F", System.DateTime.Now, "", strLVStatus)

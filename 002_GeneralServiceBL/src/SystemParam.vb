@@ -40,7 +40,7 @@ End Class
 Public Class GeneralServiceParam
     Public Sub New()
         Dim strLVCodeBaseFileName As String = System.Reflection.Assembly.GetExecutingAssembly().CodeBase
-        strLVCodeBaseFileName = strLVCodeBaseFileName.Replace("file:///", "").Replace("/", "\")
+        strLVCodeBaseFileName = New Uri(strLVCodeBaseFileName).LocalPath.Replace("/", "\")
         ' This drops the file name, and the next line drops the containing folder. Each step
         ' needs a backslash to remain; otherwise LastIndexOf returns -1 and Substring throws.
         strLVCodeBaseFileName = strLVCodeBaseFileName.Substring(0, strLVCodeBaseFileName.LastIndexOf("\"))
