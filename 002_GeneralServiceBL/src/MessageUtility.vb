@@ -714,7 +714,7 @@ Friend Class MessageUtility
                                                 If Not IsDBNull(drLVMessageDetails("DAT_MESSAGE_LAST_SENT_TIME")) Then
                                                     If Not IsNothing(drLVMessageDetails("DAT_MESSAGE_LAST_SENT_TIME")) Then
                                                         strLVmaillastsenttime = drLVMessageDetails("DAT_MESSAGE_LAST_SENT_TIME").ToString()
-                                                        strLVservicerundate = Format(System.DateTime.Now, "MM/dd/yyyy")
+                                                        strLVservicerundate = Format(System.DateTime.Now, "dd/MM/yyyy")
                                                         If DateDiff(DateInterval.Day, CDate(strLVmaillastsenttime), CDate(strLVservicerundate)).ToString() >= 30 Then
                                                             If Not IsDBNull(drLVMessageDetails("TXT_MESSAGE_BODY")) Then
                                                                 If Not IsNothing(drLVMessageDetails("TXT_MESSAGE_BODY")) AndAlso drLVMessageDetails("TXT_MESSAGE_BODY") <> "" Then
@@ -746,7 +746,7 @@ Friend Class MessageUtility
                                                 If Not IsDBNull(drLVMessageDetails("DAT_MESSAGE_LAST_SENT_TIME")) Then
                                                     If Not IsNothing(drLVMessageDetails("DAT_MESSAGE_LAST_SENT_TIME")) Then
                                                         strLVmaillastsenttime = drLVMessageDetails("DAT_MESSAGE_LAST_SENT_TIME").ToString()
-                                                        strLVservicerundate = Format(System.DateTime.Now, "MM/dd/yyyy")
+                                                        strLVservicerundate = Format(System.DateTime.Now, "dd/MM/yyyy")
                                                         If DateDiff(DateInterval.Day, CDate(strLVmaillastsenttime), CDate(strLVservicerundate)).ToString() >= 365 Then
                                                             If Not IsDBNull(drLVMessageDetails("TXT_MESSAGE_BODY")) Then
                                                                 If Not IsNothing(drLVMessageDetails("TXT_MESSAGE_BODY")) AndAlso drLVMessageDetails("TXT_MESSAGE_BODY") <> "" Then
@@ -781,7 +781,7 @@ Friend Class MessageUtility
                             End If
                         End If
                     End If
-                    objCVDataAccessClass.cfUpdateCustomMessage(CDate(strLVservicerundate), strLVsubject, strLVmailbody, strLVdeliverymode, "")
+                    objCVDataAccessClass.cfUpdateCustomMessage(strLVmaillastsenttime, strLVsubject, strLVmailbody, strLVdeliverymode, "")
                 Next
             End If
         Catch ex As Exception
@@ -823,7 +823,7 @@ Friend Class MessageUtility
                                                 If Not IsDBNull(drLVMessageDetails("DAT_MESSAGE_LAST_SENT_TIME")) Then
                                                     If Not IsNothing(drLVMessageDetails("DAT_MESSAGE_LAST_SENT_TIME")) Then
                                                         strLVmaillastsenttime = drLVMessageDetails("DAT_MESSAGE_LAST_SENT_TIME").ToString()
-                                                        strLVservicerundate = Format(System.DateTime.Now, "MM/dd/yyyy")
+                                                        strLVservicerundate = Format(System.DateTime.Now, "dd/MM/yyyy")
                                                         If DateDiff(DateInterval.Day, CDate(strLVmaillastsenttime), CDate(strLVservicerundate)).ToString() >= 1 Then
                                                             If Not IsDBNull(drLVMessageDetails("TXT_MESSAGE_BODY")) Then
                                                                 If Not IsNothing(drLVMessageDetails("TXT_MESSAGE_BODY")) AndAlso drLVMessageDetails("TXT_MESSAGE_BODY") <> "" Then
@@ -851,7 +851,7 @@ Friend Class MessageUtility
                                                 If Not IsDBNull(drLVMessageDetails("DAT_MESSAGE_LAST_SENT_TIME")) Then
                                                     If Not IsNothing(drLVMessageDetails("DAT_MESSAGE_LAST_SENT_TIME")) Then
                                                         strLVmaillastsenttime = drLVMessageDetails("DAT_MESSAGE_LAST_SENT_TIME").ToString()
-                                                        strLVservicerundate = Format(System.DateTime.Now, "MM/dd/yyyy")
+                                                        strLVservicerundate = Format(System.DateTime.Now, "dd/MM/yyyy")
                                                         If DateDiff(DateInterval.Day, CDate(strLVmaillastsenttime), CDate(strLVservicerundate)).ToString() >= 30 Then
                                                             If Not IsDBNull(drLVMessageDetails("TXT_MESSAGE_BODY")) Then
                                                                 If Not IsNothing(drLVMessageDetails("TXT_MESSAGE_BODY")) AndAlso drLVMessageDetails("TXT_MESSAGE_BODY") <> "" Then
@@ -879,7 +879,7 @@ Friend Class MessageUtility
                                                 If Not IsDBNull(drLVMessageDetails("DAT_MESSAGE_LAST_SENT_TIME")) Then
                                                     If Not IsNothing(drLVMessageDetails("DAT_MESSAGE_LAST_SENT_TIME")) Then
                                                         strLVmaillastsenttime = drLVMessageDetails("DAT_MESSAGE_LAST_SENT_TIME").ToString()
-                                                        strLVservicerundate = Format(System.DateTime.Now, "MM/dd/yyyy")
+                                                        strLVservicerundate = Format(System.DateTime.Now, "dd/MM/yyyy")
                                                         If DateDiff(DateInterval.Day, CDate(strLVmaillastsenttime), CDate(strLVservicerundate)).ToString() >= 365 Then
                                                             If Not IsDBNull(drLVMessageDetails("TXT_MESSAGE_BODY")) Then
                                                                 If Not IsNothing(drLVMessageDetails("TXT_MESSAGE_BODY")) AndAlso drLVMessageDetails("TXT_MESSAGE_BODY") <> "" Then
@@ -911,7 +911,7 @@ Friend Class MessageUtility
                             End If
                         End If
                     End If
-                    objCVDataAccessClass.cfUpdateCustomMessage(CDate(strLVservicerundate), strLVsmssubject, strLVsmsbody, strLVdeliverymode, "")
+                    objCVDataAccessClass.cfUpdateCustomMessage(strLVmaillastsenttime, strLVsmssubject, strLVsmsbody, strLVdeliverymode, "")
                 Next
             End If
         Catch ex As Exception

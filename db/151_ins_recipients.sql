@@ -1,0 +1,51 @@
+-- Who mail and SMS go to (DataAccessClass, 001): users' mail addresses and names
+-- (confsys.CNFGTR_USER_DTLS, by group through CNFGTR_GRP_USER: cfGetNotificationMailAddress,
+-- cfGetUserMailID), the mobile numbers of the employees and intermediaries behind the users
+-- (CODE; cfGetNotificationMobileNumber), the customer and the intermediary of a proposal's deal
+-- (cfGetCustomerEmail, cfGetDealEmail), and the workflow notifications sent per state
+-- (cfInsertMailSend, cfInsertSMSSend, cfGetEmailNotification, cfGetSMSNotification: one row per
+-- group of CONFSYS.CNFGTR_GRP_MSTR; a flag not yet set reads 0).
+-- Codes and reference numbers are text: the code compares them with text (CODE, binds).
+SET ROLE confsys;
+CREATE TABLE IF NOT EXISTS confsys.cnfgtr_user_dtls (
+    userid    varchar(50),
+    username  varchar(200),
+    txt_email varchar(200),
+    code      varchar(20)
+);
+CREATE TABLE IF NOT EXISTS confsys.cnfgtr_grp_mstr (grpname varchar(50));
+RESET ROLE;
+
+SET ROLE ins;
+CREATE TABLE IF NOT EXISTS ins.genmst_employee (num_employee_cd varchar(20), txt_mobile varchar(20));
+
+CREATE TABLE IF NOT EXISTS ins.genmst_intermediary (
+    txt_intermediary_cd varchar(20),
+    txt_mobile          varchar(20),
+    txt_email           varchar(200)
+);
+
+CREATE TABLE IF NOT EXISTS ins.gen_prop_information_tab (
+    num_reference_number varchar(30),
+    txt_customer_id      varchar(20),
+    txt_deal_id          varchar(30)
+);
+
+CREATE TABLE IF NOT EXISTS ins.gen_deal_details (txt_deal_id varchar(30), txt_intermediary_cd varchar(20));
+
+CREATE TABLE IF NOT EXISTS ins.workflow_notification_trans (
+    txt_workflow_guid    varchar(50),
+    txt_state_id         varchar(50),
+    txt_notif_from_grp   varchar(50),
+    txt_notif_to_grp     varchar(50),
+    txtlob_id            varchar(50),
+    txt_process_id       varchar(50),
+    txt_notifi_status    varchar(50),
+    num_email_send       numeric DEFAULT 0,
+    num_sms_send         numeric DEFAULT 0,
+    txt_workflow_caption varchar(500),
+    dt_notification_date timestamp(0),
+    dat_insert_date      timestamp(0),
+    dat_modify_date      timestamp(0)
+);
+RESET ROLE;
