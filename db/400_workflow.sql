@@ -81,7 +81,8 @@ CREATE TABLE IF NOT EXISTS ins.workflow_trans_log (txt_wf_trans_id varchar(50), 
     dat_modify_date timestamp);
 CREATE TABLE IF NOT EXISTS ins.workflow_notification_trans (txt_workflow_guid varchar(50), txt_state_id numeric,
     txt_notif_from_grp varchar(50), txt_notif_to_grp varchar(50), txtlob_id varchar(50), txt_process_id varchar(50),
-    txt_notifi_status varchar(20), txt_notifi_comment varchar(2000), txt_workflow_caption varchar(200), num_sms_send numeric,
+    txt_notifi_status varchar(20), txt_notifi_comment varchar(2000), txt_workflow_caption varchar(200),
+    num_email_send numeric DEFAULT 0, num_sms_send numeric DEFAULT 0,
     dt_notification_date timestamp, num_office_cd numeric, txt_office varchar(200), num_insert_trans_id numeric,
     dat_insert_date timestamp, num_modify_trans_id numeric, dat_modify_date timestamp);
 

@@ -35,5 +35,11 @@ Module Program
         For Each objLOV As LOVDetails In If(objService.GetLOVDetailsForProduct("E140000"), New LOVDetails() {})
             Console.WriteLine("GetLOVDetailsForProduct(E140000): " & objLOV.LOVIndex & " fills " & objLOV.ServicePropertyName & " through " & objLOV.ServiceMethodName & ", search by " & String.Join(",", objLOV.SearchParameterNames))
         Next
+
+        ' Mail and SMS go to the stand-ins of scripts/mail-sms-start.sh; the status rows go to the
+        ' database stand-in (scripts/db-start.sh) as user ins.
+        Console.WriteLine("SendMailFunc(customer@localhost) = " & objService.SendMailFunc("customer@localhost", "configurator@localhost", "Your quotation", "Your quotation is ready.", ""))
+        Dim objSms As GeneralServiceResult = objService.SendSMS("9800000000", "Your quotation is ready.")
+        Console.WriteLine("SendSMS(9800000000) = " & objSms.Result & objSms.ErrorText)
     End Sub
 End Module
