@@ -1,7 +1,8 @@
 -- The transaction audit log that DataObjectClass.MaintainTransactionLog (001_DbUtility) writes
 -- ("INSERT INTO CNFGTR_TRANS_AUDIT_LOG (NUM_SESSION_ID, NUM_TRANSACTION_ID, DAT_TRANS_DATE,
 -- TXT_TRANS_TYPE, TXT_USER_ID, NUM_TRANS_TYPE) ...") and TransAuditLog (002) counts by
--- transaction id.
+-- transaction id. GenLogging.TransAuditLogMain (002) writes the rest of a row through the log4net
+-- appender "AdoNetTransAuditLogMainAppender" (ins.proc_trans_audit_log_main, db/100).
 SET ROLE ins;
 
 CREATE TABLE IF NOT EXISTS ins.cnfgtr_trans_audit_log (
@@ -10,7 +11,15 @@ CREATE TABLE IF NOT EXISTS ins.cnfgtr_trans_audit_log (
     dat_trans_date     timestamp,
     txt_trans_type     varchar(500),   -- "MODULE--PRODUCT--MODE"
     txt_user_id        varchar(50),
-    num_trans_type     numeric
+    num_trans_type     numeric,
+    status             numeric,        -- TransAuditLogStatus: 0 Initiated, 1 Success, -1 Failed
+    txt_workflow_guid  varchar(100),
+    txt_reference_no   varchar(100),
+    num_module         numeric,        -- TransAuditLogModule
+    txt_node_indx      varchar(100),
+    txt_trans_name     varchar(200),
+    txt_context_source varchar(100),
+    txt_user_role      varchar(100)
 );
 
 RESET ROLE;

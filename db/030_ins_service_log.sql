@@ -11,7 +11,16 @@ CREATE TABLE IF NOT EXISTS ins.service_transaction_log (
     servicemethod  varchar(200),
     serviceuserid  varchar(100),
     servicetokenid varchar(100),
-    servicelogdtls varchar(4000)
+    servicelogdtls varchar(4000),
+    -- what GenLogging's "AdoNetAppender" (log4net configuration) writes besides
+    servicetranlogid      numeric,
+    num_session_id        numeric,
+    auditlogtransactionid varchar(100),
+    custommessage         varchar(4000),
+    messageid             varchar(100),
+    logtype               varchar(10),
+    hashlog               varchar(4000),
+    dat_log_date          timestamp DEFAULT clock_timestamp()
 );
 
 RESET ROLE;

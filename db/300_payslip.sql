@@ -4,7 +4,10 @@
 -- cnfgtr_decoder. Idempotent. No rows: the tests insert their own.
 CREATE TABLE IF NOT EXISTS confsys.cnfgtr_user_mstr (
     userid    varchar(50) PRIMARY KEY,
-    upassword varchar(200)
+    upassword varchar(200),
+    startdate timestamp,    -- a batch user (AuthenticationBL.BatchUserIsValid) is valid from
+    enddate   timestamp,    -- startdate to enddate with status ACTIVE
+    status    varchar(20)
 );
 CREATE OR REPLACE VIEW public.cnfgtr_user_mstr AS SELECT * FROM confsys.cnfgtr_user_mstr;
 GRANT ALL ON public.cnfgtr_user_mstr TO ins, reins, confsys;

@@ -39,8 +39,8 @@ Friend Class GenLogging
 
 
     ''' <summary>
-    ''' Nothing in this class assigns strTransactionID, so this returns the empty string it
-    ''' starts with.
+    ''' The service transaction log id (INS.SERVICE_TRANLOG_SEQ) of the last row written
+    ''' through "AdoNetAppender", or "" before the first.
     ''' </summary>
     Public ReadOnly Property TransactionID() As String
         Get
@@ -167,6 +167,8 @@ Friend Class GenLogging
                 Case Else
                     strLogType = "Error"
             End Select
+            Dim drLog As DataRow = objDataObjectClass.getSQLDataRow("SELECT INS.SERVICE_TRANLOG_SEQ.nextval from dual")
+            strTransactionID = If(IsNothing(drLog) OrElse IsDBNull(drLog(0)), "", drLog(0).ToString)
             Dim de As IDictionaryEnumerator
             Dim obj As Object
             If objHash IsNot Nothing Then
@@ -193,7 +195,7 @@ Friend Class GenLogging
                 ' The text "NULL" marks "no details" and is stored as a database null. Any
                 ' other value, including "", is stored as given.
                 log4net.GlobalContext.Properties("ServiceLogDtls") = IIf(strLVTrackLog <> "NULL", strLVTrackLog, DBNull.Value)
-                log4net.GlobalContext.Properties("ServiceTranLogId") = ""
+                log4net.GlobalContext.Properties("ServiceTranLogId") = strTransactionID
                 log4net.GlobalContext.Properties("AuditLogTransactionID") = strAuditLogTransactionID
                 log4net.GlobalContext.Properties("CustomMessage") = ErrorMessage
                 log4net.GlobalContext.Properties("MessageId") = MsgId
@@ -375,6 +377,7 @@ Friend Class GenLogging
                 If (Not IsNothing(drLog) AndAlso Not IsDBNull(drLog(0)) AndAlso Not IsNothing(drLog(0))) Then
                     strTranLogId = drLog(0).ToString
                 End If
+                strTransactionID = strTranLogId
                 AuthenticationError = Split(AuthenticationError, "<#>")(0) & ".  Transaction Log ID - " & strTranLogId & ".<#>"
 
                 sqlString = ""

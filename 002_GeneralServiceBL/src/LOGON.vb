@@ -6,7 +6,7 @@ Namespace Global.LOGON
     ''' The product's login check against its user tables: the password must match the user's
     ''' stored one in cnfgtr_user_mstr as cnfgtr_decoder gives it back (the check PaySlipService
     ''' makes), and the user's role is his group in cnfgtr_grp_user. ErrorText holds the database
-    ''' error of the last call, or "".
+    ''' error of the last call, or why DoLogin refused the user, or "".
     ''' </summary>
     Public Class ClsLogin
         Private strCVConnString As String
@@ -22,7 +22,9 @@ Namespace Global.LOGON
             Dim dtUser As DataTable = oDB.getSQLDataTable("SELECT COUNT(*) FROM cnfgtr_user_mstr WHERE userid=:pUserId AND cnfgtr_decoder(upassword)=:pPassword",
                 New IDataParameter() {New OracleParameter("pUserId", UserID), New OracleParameter("pPassword", Password)})
             ErrorText = oDB.ErrorMessage
-            Return Not IsNothing(dtUser) AndAlso CInt(dtUser.Rows(0)(0)) = 1
+            Dim blnValid As Boolean = Not IsNothing(dtUser) AndAlso CInt(dtUser.Rows(0)(0)) = 1
+            If Not blnValid AndAlso ErrorText = "" Then ErrorText = "Invalid User ID or Password"
+            Return blnValid
         End Function
 
         Public Function GetUserRole(ByVal UserID As String) As String

@@ -3,6 +3,7 @@
 // use and orafce lacks are turned into PostgreSQL:
 //   bare SYSDATE                          -> the statement time to the second, as oracle.date
 //   seq.NEXTVAL / seq.CURRVAL             -> nextval('seq') / currval('seq')
+//   SCHEMA.FUNC_name without arguments    -> SCHEMA.FUNC_name() (Oracle calls it without parentheses)
 //   DELETE tbl WHERE ...                  -> DELETE FROM tbl WHERE ...
 //   UPDATE tbl t1 SET t1.col = ...        -> UPDATE tbl t1 SET col = ...
 //   the empty literal ''                  -> NULL (Oracle's reading), except beside ||
@@ -28,6 +29,7 @@ namespace System.Data.OracleClient
         private const RegexOptions I = RegexOptions.IgnoreCase | RegexOptions.CultureInvariant;
         private static readonly Regex Sysdate = new Regex(@"(?<![\w$.])SYSDATE(?![\w$]|\s*\()", I);
         private static readonly Regex Sequence = new Regex(@"(?<![\w$.])((?:[A-Za-z_][\w$]*\.)?[A-Za-z_][\w$]*)\.(NEXTVAL|CURRVAL)\b", I);
+        private static readonly Regex BareFunction = new Regex(@"(?<![\w$.])((?:INS|REINS|CONFSYS)\.FUNC_[\w$]+)(?![\w$]|\s*\()", I);
         private static readonly Regex DeleteNoFrom = new Regex(@"^(\s*DELETE)\s+(?!FROM\b)", I);
         private static readonly Regex UpdateAlias = new Regex(@"^\s*UPDATE\s+[\w$.]+\s+(?!SET\b)([A-Za-z_]\w*)\s+SET\b", I);
         private static readonly Regex Plus = new Regex(@"\s*\(\s*\+\s*\)");
@@ -44,6 +46,7 @@ namespace System.Data.OracleClient
             string s = Hide(sql, hidden);
             s = Sysdate.Replace(s, "CAST(date_trunc('second', CAST(statement_timestamp() AS timestamp)) AS oracle.date)");
             s = Sequence.Replace(s, m => m.Groups[2].Value.ToLowerInvariant() + "('" + m.Groups[1].Value + "')");
+            s = BareFunction.Replace(s, "$1()");
             s = DeleteNoFrom.Replace(s, "$1 FROM ");
             var update = UpdateAlias.Match(s);
             if (update.Success)

@@ -22,3 +22,8 @@ CREATE OR REPLACE FUNCTION public.decode(numeric, integer, text, integer, text, 
 RETURNS text LANGUAGE sql IMMUTABLE AS $$
     SELECT CASE WHEN $1 IS NOT DISTINCT FROM $2 THEN $3 WHEN $1 IS NOT DISTINCT FROM $4 THEN $5
                 WHEN $1 IS NOT DISTINCT FROM $6 THEN $7 END $$;
+
+-- TO_CHAR of a text is that text (AuthenticationBL's "to_char((select to_char(sysdate,...) from
+-- dual))"); PostgreSQL has no one-argument to_char for text.
+CREATE OR REPLACE FUNCTION public.to_char(text)
+RETURNS text LANGUAGE sql IMMUTABLE AS $$ SELECT $1 $$;

@@ -7,14 +7,23 @@ namespace PaySlipServices.Tests
 {
     // Starts the web host with scripts/web-start.sh (database, password stand-in, nginx +
     // fastcgi-mono-server4), loads payslip-testdata.sql, and at the end stops the host (not the
-    // database, which other test projects running alongside may still use).
+    // database, which other test projects running alongside may still use). It holds the lock
+    // .run/web-host.lock meanwhile, as tests/GeneralServiceBL.Tests does: one project at a time.
     public sealed class WebHost : IDisposable
     {
         public const string BaseUrl = "http://127.0.0.1:58080/";
         public static readonly string Root = FindRoot();
+        readonly FileStream hostLock;
 
         public WebHost()
         {
+            Directory.CreateDirectory(Path.Combine(Root, ".run"));
+            hostLock = new FileStream(Path.Combine(Root, ".run", "web-host.lock"), FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite);
+            while (true)
+            {
+                try { hostLock.Lock(0, 1); break; }
+                catch (IOException) { System.Threading.Thread.Sleep(500); }
+            }
             Run("bash", "scripts/web-start.sh");
             string sql = Path.Combine(Root, "tests", "PaySlipServices.Tests", "payslip-testdata.sql");
             Run("psql", "-v ON_ERROR_STOP=1 -q -h 127.0.0.1 -U ins -d conf -f \"" + sql + "\"");
@@ -22,7 +31,8 @@ namespace PaySlipServices.Tests
 
         public void Dispose()
         {
-            Run("bash", "scripts/web-stop.sh --host-only");
+            try { Run("bash", "scripts/web-stop.sh --host-only"); }
+            finally { hostLock.Dispose(); }
         }
 
         static string FindRoot()

@@ -1,0 +1,125 @@
+Imports System.Configuration
+Imports System.Data.OracleClient
+Imports System.Reflection
+Imports System.IO
+Imports System.Net
+Imports System.Threading
+Imports Xunit
+
+' The jobs share the database rows, the GenLogging instance and log4net's GlobalContext.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' The host's part for the GeneralService job tests: the database stand-in with testdb.sql
+''' (TestDatabase) and log4net configured from this project's App.config, as a host does.
+''' </summary>
+Public Class ServiceHost
+    Private Shared ReadOnly configured As New Lazy(Of Boolean)(AddressOf Configure)
+
+    ' Under Mono, System.Web's HttpRuntime (which the password service's SOAP client starts) puts
+    ' its web configuration in place of the process's at its first use, and outside a web site
+    ' that reads the entry program's file: here the test host's, not this project's App.config.
+    ' So System.Web starts here first and the configuration the tests run under is put back.
+    Private Shared Function Configure() As Boolean
+        Dim fldSystem As FieldInfo = GetType(ConfigurationManager).GetField("configSystem", BindingFlags.NonPublic Or BindingFlags.Static)
+        Dim objSystem As Object = fldSystem.GetValue(Nothing)
+        Dim strPath As String = System.Web.HttpRuntime.AppDomainAppPath
+        fldSystem.SetValue(Nothing, objSystem)
+        log4net.Config.XmlConfigurator.Configure()
+        Return True
+    End Function
+
+    Public Sub New()
+        Dim objDb As New TestDatabase()
+        Dim ok As Boolean = configured.Value
+    End Sub
+
+    ''' <summary>The first row of a query whose values bind as :p0, :p1, ...; Nothing when none.</summary>
+    Public Shared Function Row(ByVal sql As String, ByVal ParamArray values() As Object) As DataRow
+        Dim dt As DataTable = New DbUtility.DataObjectClass(TestDatabase.ConnString).getSQLDataTable(sql, Params(values))
+        Return If(dt Is Nothing OrElse dt.Rows.Count = 0, Nothing, dt.Rows(0))
+    End Function
+
+    Public Shared Sub Exec(ByVal sql As String, ByVal ParamArray values() As Object)
+        Dim objDb As New DbUtility.DataObjectClass(TestDatabase.ConnString)
+        Assert.Equal(1, objDb.ExecuteSQL(sql, Params(values)))
+    End Sub
+
+    Private Shared Function Params(ByVal values() As Object) As IDataParameter()
+        Return values.Select(Function(v, i) CType(New OracleParameter("p" & i, v), IDataParameter)).ToArray()
+    End Function
+
+    Public Shared Function SignIn(ByVal objService As GeneralService, ByVal strContext As String) As String
+        Assert.True(objService.Authenticate("GSBL_TEST", "Secret#1", strContext), objService.AuthenticationError)
+        Return objService.AuthenticationToken
+    End Function
+End Class
+
+''' <summary>
+''' The web host with the password service stand-in (scripts/web-start.sh). Test projects run in
+''' parallel and tests/PaySlipServices.Tests starts and stops the same host on 127.0.0.1:58080, so
+''' each holds the lock .run/web-host.lock while it uses the host. A host already up is used as it
+''' is and left running.
+''' </summary>
+Public Class PasswordServiceHost
+    Implements IDisposable
+    Private ReadOnly objLock As FileStream
+    Private ReadOnly strRoot As String
+    Private ReadOnly blnStarted As Boolean
+
+    Public Sub New()
+        strRoot = AppDomain.CurrentDomain.BaseDirectory
+        While Not File.Exists(Path.Combine(strRoot, "Backend.slnx"))
+            strRoot = Path.GetDirectoryName(strRoot.TrimEnd(Path.DirectorySeparatorChar))
+        End While
+        Directory.CreateDirectory(Path.Combine(strRoot, ".run"))
+        objLock = New FileStream(Path.Combine(strRoot, ".run", "web-host.lock"), FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite)
+        Do
+            Try
+                objLock.Lock(0, 1)
+                Exit Do
+            Catch ex As IOException
+                Thread.Sleep(500)
+            End Try
+        Loop
+        If Not Answers(ConfigurationManager.AppSettings("ConPwdServiceURL") & "?wsdl") Then
+            Run("scripts/web-start.sh")
+            blnStarted = True
+        End If
+    End Sub
+
+    Private Shared Function Answers(ByVal strUrl As String) As Boolean
+        Try
+            Using objClient As New WebClient()
+                objClient.DownloadString(strUrl)
+            End Using
+            Return True
+        Catch ex As WebException
+            Return False
+        End Try
+    End Function
+
+    Private Sub Run(ByVal strArgs As String)
+        Dim info As New ProcessStartInfo("bash", strArgs) With {.UseShellExecute = False, .WorkingDirectory = strRoot, .RedirectStandardError = True, .RedirectStandardOutput = True}
+        info.EnvironmentVariables("WEB_START_NO_BUILD") = "1"
+        Using p As Process = Process.Start(info)
+            Dim strErr = p.StandardError.ReadToEndAsync()
+            Dim strOut As String = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            If p.ExitCode <> 0 Then Throw New Exception("bash " & strArgs & " failed: " & strOut & strErr.Result)
+        End Using
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Try
+            If blnStarted Then Run("scripts/web-stop.sh --host-only")
+        Finally
+            objLock.Dispose()
+        End Try
+    End Sub
+End Class
+
+<CollectionDefinition("password service")>
+Public Class PasswordServiceCollection
+    Implements ICollectionFixture(Of PasswordServiceHost)
+End Class
