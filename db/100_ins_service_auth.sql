@@ -77,13 +77,13 @@ CREATE OR REPLACE FUNCTION ins.func_user_sessionid_by_tokenid(p_token_id varchar
 -- or -1 (Oracle's SIGN of now less that time). AuthenticationBL: a token is expired when > 0.
 CREATE OR REPLACE FUNCTION ins.log_time_differ(p_time varchar, p_days numeric, p_minutes numeric)
 RETURNS numeric LANGUAGE sql AS $$
-    SELECT sign(extract(epoch FROM localtimestamp(0) - (to_timestamp(p_time, 'DD/MM/YYYY HH24:MI:SS')::timestamp
+    SELECT sign(extract(epoch FROM date_trunc('second', localtimestamp) - (to_timestamp(p_time, 'DD/MM/YYYY HH24:MI:SS')::timestamp
                 + p_days * interval '1 day' + p_minutes * interval '1 minute')))::numeric $$;
 
 -- Now plus p_days and p_minutes, as 'dd/mm/yyyy hh24:mi:ss' (a batch token's expiry).
 CREATE OR REPLACE FUNCTION ins.get_future_date(p_days numeric, p_minutes numeric) RETURNS varchar
     LANGUAGE sql AS $$
-    SELECT to_char(localtimestamp(0) + p_days * interval '1 day' + p_minutes * interval '1 minute',
+    SELECT to_char(date_trunc('second', localtimestamp) + p_days * interval '1 day' + p_minutes * interval '1 minute',
                    'DD/MM/YYYY HH24:MI:SS')::varchar $$;
 
 -- "AdoNetTransAuditLogMainAppender": an Initiated record (status 0) adds the transaction's row;
@@ -98,12 +98,12 @@ BEGIN
         INSERT INTO ins.cnfgtr_trans_audit_log (num_session_id, num_transaction_id, dat_trans_date,
             txt_trans_type, txt_user_id, num_trans_type, status, txt_workflow_guid, txt_reference_no,
             num_module, txt_node_indx, txt_trans_name, txt_context_source, txt_user_role)
-        VALUES (p_session_id, p_transaction_id, localtimestamp(0), p_trans_type, p_user_id,
+        VALUES (p_session_id, p_transaction_id, date_trunc('second', localtimestamp), p_trans_type, p_user_id,
             p_num_trans_type, p_status, p_workflow_guid, p_reference_no, p_module, p_node_indx,
             p_trans_name, p_context_source, p_user_role);
     ELSE
         UPDATE ins.cnfgtr_trans_audit_log
-           SET status = p_status, dat_trans_date = localtimestamp(0), txt_trans_type = p_trans_type,
+           SET status = p_status, dat_trans_date = date_trunc('second', localtimestamp), txt_trans_type = p_trans_type,
                txt_workflow_guid = p_workflow_guid, txt_reference_no = p_reference_no,
                txt_node_indx = p_node_indx, txt_trans_name = p_trans_name,
                txt_context_source = p_context_source, txt_user_role = p_user_role

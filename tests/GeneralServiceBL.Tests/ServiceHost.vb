@@ -82,10 +82,17 @@ Public Class PasswordServiceHost
                 Thread.Sleep(500)
             End Try
         Loop
-        If Not Answers(ConfigurationManager.AppSettings("ConPwdServiceURL") & "?wsdl") Then
-            Run("scripts/web-start.sh")
-            blnStarted = True
-        End If
+        ' Another checkout's host may hold the port for a while: wait for it or for the port.
+        Dim dtmGiveUp As Date = Now.AddMinutes(3)
+        While Not Answers(ConfigurationManager.AppSettings("ConPwdServiceURL") & "?wsdl")
+            Try
+                Run("scripts/web-start.sh")
+                blnStarted = True
+                Exit While
+            Catch ex As Exception When Now < dtmGiveUp
+                Thread.Sleep(5000)
+            End Try
+        End While
     End Sub
 
     Private Shared Function Answers(ByVal strUrl As String) As Boolean
