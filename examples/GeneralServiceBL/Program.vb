@@ -16,6 +16,10 @@ Module Program
         GeneralService.Initialize()
         Dim strUser As String = If(args.Length > 0, args(0), "")
         Dim strPassword As String = If(args.Length > 1, args(1), "")
+        If String.IsNullOrEmpty(DbUtility.DataObjectClass.ConnectionString) Then
+            Console.WriteLine("No connection string from the password service (is the web host up? scripts/web-start.sh)")
+            Return
+        End If
         If strUser = "" Then
             Dim oRow As DataRow = New DbUtility.DataObjectClass().getSQLDataRow("SELECT u.userid, cnfgtr_decoder(u.upassword) FROM cnfgtr_user_mstr u WHERE u.userid IN (SELECT userid FROM cnfgtr_grp_user) ORDER BY u.userid")
             If IsNothing(oRow) Then

@@ -82,14 +82,18 @@ Public Class PasswordServiceHost
                 Thread.Sleep(500)
             End Try
         Loop
-        ' Another checkout's host may hold the port for a while: wait for it or for the port.
+        ' This checkout's host, when up, is used as it is. Another checkout's host may hold the
+        ' port for a while: the start is tried again until it is free, and that host is used
+        ' only if it is still there after three minutes.
+        Dim strUrl As String = ConfigurationManager.AppSettings("ConPwdServiceURL") & "?wsdl"
         Dim dtmGiveUp As Date = Now.AddMinutes(3)
-        While Not Answers(ConfigurationManager.AppSettings("ConPwdServiceURL") & "?wsdl")
+        While Not (File.Exists(Path.Combine(strRoot, ".run", "nginx", "nginx.pid")) AndAlso Answers(strUrl))
             Try
                 Run("scripts/web-start.sh")
                 blnStarted = True
                 Exit While
-            Catch ex As Exception When Now < dtmGiveUp
+            Catch ex As Exception When Now < dtmGiveUp OrElse Answers(strUrl)
+                If Now >= dtmGiveUp Then Exit While
                 Thread.Sleep(5000)
             End Try
         End While
