@@ -128,4 +128,4 @@ GRANT ALL ON public.cnfgtr_dir_prod_map, public.cnfgtr_priv_grp_prod_mop TO ins,
 -- cnfgtr_decoder (db/300) for the RI user reins too, who reaches it unqualified (LOGON.ClsLogin
 -- under AuthenticateRI), as through Oracle's public synonym.
 CREATE OR REPLACE FUNCTION public.cnfgtr_decoder(p_password varchar) RETURNS varchar
-    LANGUAGE sql IMMUTABLE AS $$ SELECT ins.cnfgtr_decoder(p_password) $$;
+    LANGUAGE plpgsql IMMUTABLE AS $$ BEGIN RETURN ins.cnfgtr_decoder(p_password); END $$;

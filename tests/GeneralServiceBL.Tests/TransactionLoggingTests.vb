@@ -18,13 +18,13 @@ Public Class TransactionLoggingTests
         Dim strToken As String = ServiceHost.SignIn(objService, "LOGGING")
 #Disable Warning BC40000
         objService.LogTransaction("LOGGING", "LegacyCall", "GSBL_TEST", strToken, "False", TestDatabase.ConnString, "the call stack", "Refused<#>by rule")
-#Enable Warning BC40000
         Assert.Equal("Refused. Audit Log Transaction ID - .", objService.MethodException)
         Dim rowLog As DataRow = ServiceHost.Row("select servicecontext, servicemethod, servicetokenid, servicelogdtls, num_session_id, logtype, custommessage from ins.service_transaction_log where servicetranlogid = :p0", objService.TransactionID)
         Assert.Equal({"LOGGING", "LegacyCall", strToken, "the call stack", objService.AuthenticationSessionID, "Error", "Refused<#>by rule"}, rowLog.ItemArray.Select(Function(v) v.ToString()))
         Assert.Contains("Method Name : LegacyCall", LoggedText())
         ' Skipped tracking keeps no call stack.
         objService.LogTransaction("LOGGING", "LegacyCall", "GSBL_TEST", strToken, "True", TestDatabase.ConnString, "the call stack", "")
+#Enable Warning BC40000
         Assert.True(IsDBNull(ServiceHost.Row("select servicelogdtls from ins.service_transaction_log where servicetranlogid = :p0", objService.TransactionID)(0)))
     End Sub
 
