@@ -12,7 +12,6 @@ RESET ROLE;
 
 SET ROLE confsys;
 CREATE TABLE IF NOT EXISTS confsys.cnfgtr_propstat_mstr (propstat_code varchar(20), propstat_desc varchar(200));
-CREATE TABLE IF NOT EXISTS confsys.cnfgtr_priv_grp_prod_mop (grpid varchar(50), prodindx varchar(20), mopid varchar(20));
 RESET ROLE;
 
 -- The transaction-status history (a modified proposal's earlier transaction) and the LOB

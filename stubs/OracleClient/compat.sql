@@ -62,3 +62,7 @@ BEGIN
     CREATE OPERATOR public.~~ (LEFTARG = numeric, RIGHTARG = text, FUNCTION = public.ora_num_like);
   END IF;
 END $$;
+-- TO_CHAR of a text is that text (AuthenticationBL's "to_char((select to_char(sysdate,...) from
+-- dual))"); PostgreSQL has no one-argument to_char for text.
+CREATE OR REPLACE FUNCTION public.to_char(text)
+RETURNS text LANGUAGE sql IMMUTABLE AS $$ SELECT $1 $$;

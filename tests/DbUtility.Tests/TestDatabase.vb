@@ -5,6 +5,12 @@ Imports DbUtility
 ''' Starts the PostgreSQL stand-in once (scripts/db-start.sh), loads testdb.sql and points
 ''' DataObjectClass at it as user ins.
 ''' </summary>
+''' <remarks>
+''' Under Mono, System.Web's HttpRuntime (which a SOAP client or HttpUtility starts) puts its web
+''' configuration in place of the process's at its first use, and outside a web site that holds
+''' none of the test project's appSettings. So System.Web starts here first and the test
+''' project's configuration is put back.
+''' </remarks>
 Public Class TestDatabase
     Public Const ConnString As String = "User ID=ins;Password=ins;Data Source=conf;max pool size=10"
     Private Shared ReadOnly started As New Lazy(Of Boolean)(AddressOf StartOnce)
@@ -14,6 +20,10 @@ Public Class TestDatabase
     End Sub
 
     Private Shared Function StartOnce() As Boolean
+        Dim fldSystem As Reflection.FieldInfo = GetType(Configuration.ConfigurationManager).GetField("configSystem", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        Dim objSystem As Object = fldSystem.GetValue(Nothing)
+        Dim strAppPath As String = System.Web.HttpRuntime.AppDomainAppPath
+        fldSystem.SetValue(Nothing, objSystem)
         Dim root As String = AppDomain.CurrentDomain.BaseDirectory
         While Not File.Exists(Path.Combine(root, "scripts", "db-start.sh"))
             root = Path.GetDirectoryName(root.TrimEnd(Path.DirectorySeparatorChar))
