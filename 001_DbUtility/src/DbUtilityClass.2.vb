@@ -179,9 +179,9 @@ Partial Public Class dbutil
             params(7).Direction = ParameterDirection.Output
 
             Arr_List = objObject.getProcArrayList("cnfgtr_crt_custom_request", params)
-            ' The message is read from index 0 of the result list, and null becomes an empty
-            ' string.
-            O_Msg = IIf(IsDBNull(Arr_List(0)), "", Arr_List(0))
+            ' The message is read from index 0 of the result list, and null ("NA" from
+            ' getProcArrayList) becomes an empty string.
+            O_Msg = IIf(IsDBNull(Arr_List(0)) OrElse Arr_List(0) = "NA", "", Arr_List(0))
         Catch ex As Exception
             GenerateRequest = 0
             O_Msg = ex.Message

@@ -87,9 +87,9 @@ Partial Public Class dbutil
 
             param(4).Direction = ParameterDirection.Output
             collReturnValue = objObject.getProcArrayList("proc_update_policy_no", param)
-            ' The first returned value is taken as the message. A null becomes "", which counts as
-            ' success.
-            O_Msg = IIf(IsDBNull(collReturnValue(0)), "", collReturnValue(0))
+            ' The first returned value is taken as the message. A null ("NA" from getProcArrayList)
+            ' becomes "", which counts as success.
+            O_Msg = IIf(IsDBNull(collReturnValue(0)) OrElse collReturnValue(0) = "NA", "", collReturnValue(0))
 
         Catch ex As Exception
             GenerateNumbers = 0
