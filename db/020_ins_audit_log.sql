@@ -10,7 +10,16 @@ CREATE TABLE IF NOT EXISTS ins.cnfgtr_trans_audit_log (
     dat_trans_date     timestamp,
     txt_trans_type     varchar(500),   -- "MODULE--PRODUCT--MODE"
     txt_user_id        varchar(50),
-    num_trans_type     numeric
+    num_trans_type     numeric,
+    -- the main audit row of INS.PROC_INSERT_AUDIT_LOG (db/510, dbutil.SaveMainTransactionAuditLogDetails)
+    txt_workflow_guid  varchar(50),
+    txt_reference_no   varchar(50),
+    num_status         numeric,
+    num_module         numeric,
+    txt_node_index     varchar(10),
+    txt_trans_name     varchar(100),
+    txt_context_source_type varchar(50),
+    txt_user_role      varchar(50)
 );
 
 RESET ROLE;
