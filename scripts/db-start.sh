@@ -4,6 +4,7 @@
 # the same name, passwords as their names) in database conf (the TNS alias), and loads
 # stubs/OracleClient/compat.sql and db/*.sql in order. Safe to run again: what exists is kept and
 # the same definitions are applied once more. The superuser is postgres (password postgres).
+# Then stubs/coresystem/*.sql: stand-ins for the insurer's core-system routines.
 #   ORA_PG_PORT  port (default 55432)
 #   PGDATA_DIR   cluster folder (default <repo>/.run/pg)
 set -euo pipefail
@@ -61,7 +62,7 @@ CREATE SCHEMA IF NOT EXISTS reins AUTHORIZATION reins;
 CREATE SCHEMA IF NOT EXISTS confsys AUTHORIZATION confsys;
 SQL
 
-for f in "$ROOT/stubs/OracleClient/compat.sql" "$ROOT"/db/*.sql; do
+for f in "$ROOT/stubs/OracleClient/compat.sql" "$ROOT"/db/*.sql "$ROOT"/stubs/coresystem/*.sql; do
   if [ -f "$f" ]; then psql -d conf -f - < "$f"; fi
 done
 
