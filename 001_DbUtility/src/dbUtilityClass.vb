@@ -264,7 +264,7 @@ Partial Public Class dbutil
 
                 objArrayList = objObject.getProcArrayList("CNFGTR_GET_RISK_SERIAL", objParam)
                 msg = IIf(IsDBNull(objArrayList(0)), "", objArrayList(0))
-                result = objArrayList(1)
+                result = IIf(objArrayList(1) = "NA", 0, objArrayList(1))
                 getRiskSerial = result
             Catch ex As Exception
                 getRiskSerial = -1

@@ -260,13 +260,13 @@ Partial Public Class dbutil
                 pParam(3).Direction = ParameterDirection.Output
 
                 ' The procedure's function result comes back as element 1 of the list and the
-                ' E_MSG text as element 0.
+                ' E_MSG text as element 0. getProcArrayList reports a result of 0 as "NA".
                 pParam(4).Direction = ParameterDirection.ReturnValue
 
                 Dim lvarArrList1 As ArrayList
                 lvarArrList1 = objObject.getProcArrayList("cnfgtr_update_risk_serial", pParam)
                 msg = IIf(IsDBNull(lvarArrList1(0)), "", lvarArrList1(0))
-                Dim result As Integer = lvarArrList1(1)
+                Dim result As Integer = IIf(lvarArrList1(1) = "NA", 0, lvarArrList1(1))
                 Return result
             Catch ex As Exception
                 ' -1 marks an exception. msg keeps whatever value the caller passed in.
