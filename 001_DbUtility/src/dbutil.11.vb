@@ -171,8 +171,8 @@ Partial Public Class dbutil
 
             ' If is needed rather than IIf for the outer test, because IIf evaluates every
             ' argument and comparing DBNull with 0 would throw. Null or 0 both mean no completed
-            ' transaction.
-            IsTransExists = If(IsDBNull(arrDtlFunArrLst(0)), False, IIf(arrDtlFunArrLst(0) <> 0, True, False))
+            ' transaction; getProcArrayList reports both as "NA".
+            IsTransExists = If(IsDBNull(arrDtlFunArrLst(0)) OrElse arrDtlFunArrLst(0) = "NA", False, IIf(arrDtlFunArrLst(0) <> 0, True, False))
 
             If IsTransExists = True Then
                 arrDtlFun(0) = arrDtlFunArrLst(0)
