@@ -83,9 +83,9 @@ Partial Public Class dbutil
             params(3).Direction = ParameterDirection.ReturnValue
 
             Arr_List = objObject.getProcArrayList("PROC_UPDATE_COVERWISE_LED", params)
-            ' The return value is read from index 0 of the result list and the message from index
-            ' 1.
-            ret_val = Arr_List(0)
+            ' The return value is read from index 0 of the result list (getProcArrayList reports 0
+            ' as "NA") and the message from index 1.
+            ret_val = IIf(Arr_List(0) = "NA", 0, Arr_List(0))
             O_Msg = IIf(IsDBNull(Arr_List(1)), "", Arr_List(1))
         Catch ex As Exception
             InsertCoverwiseLED = 0
