@@ -12,13 +12,15 @@ CREATE TABLE IF NOT EXISTS ins.cnfgtr_trans_audit_log (
     txt_trans_type     varchar(500),   -- "MODULE--PRODUCT--MODE"
     txt_user_id        varchar(50),
     num_trans_type     numeric,
-    status             numeric,        -- TransAuditLogStatus: 0 Initiated, 1 Success, -1 Failed
+    -- the main audit row: TransAuditLog (002) through INS.PROC_TRANS_AUDIT_LOG_MAIN (db/100) and
+    -- dbutil.SaveMainTransactionAuditLogDetails through INS.PROC_INSERT_AUDIT_LOG (db/510)
     txt_workflow_guid  varchar(100),
     txt_reference_no   varchar(100),
+    status             numeric,        -- TransAuditLogStatus: 0 Initiated, 1 Success, -1 Failed
     num_module         numeric,        -- TransAuditLogModule
-    txt_node_indx      varchar(100),
+    txt_node_index     varchar(100),
     txt_trans_name     varchar(200),
-    txt_context_source varchar(100),
+    txt_context_source_type varchar(100),
     txt_user_role      varchar(100)
 );
 

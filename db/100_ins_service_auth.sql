@@ -97,7 +97,7 @@ BEGIN
     IF p_status = 0 THEN
         INSERT INTO ins.cnfgtr_trans_audit_log (num_session_id, num_transaction_id, dat_trans_date,
             txt_trans_type, txt_user_id, num_trans_type, status, txt_workflow_guid, txt_reference_no,
-            num_module, txt_node_indx, txt_trans_name, txt_context_source, txt_user_role)
+            num_module, txt_node_index, txt_trans_name, txt_context_source_type, txt_user_role)
         VALUES (p_session_id, p_transaction_id, date_trunc('second', localtimestamp), p_trans_type, p_user_id,
             p_num_trans_type, p_status, p_workflow_guid, p_reference_no, p_module, p_node_indx,
             p_trans_name, p_context_source, p_user_role);
@@ -105,8 +105,8 @@ BEGIN
         UPDATE ins.cnfgtr_trans_audit_log
            SET status = p_status, dat_trans_date = date_trunc('second', localtimestamp), txt_trans_type = p_trans_type,
                txt_workflow_guid = p_workflow_guid, txt_reference_no = p_reference_no,
-               txt_node_indx = p_node_indx, txt_trans_name = p_trans_name,
-               txt_context_source = p_context_source, txt_user_role = p_user_role
+               txt_node_index = p_node_indx, txt_trans_name = p_trans_name,
+               txt_context_source_type = p_context_source, txt_user_role = p_user_role
          WHERE num_transaction_id = p_transaction_id AND status = 0;
     END IF;
     RETURN p_transaction_id;

@@ -35,6 +35,6 @@ INSERT INTO confsys.cnfgtr_grp_mstr VALUES ('DBU_UW', 'DBU_UW'), ('DBU_SALES', '
 DELETE FROM cnfgtr_grp_user WHERE userid IN ('DBU_U1', 'DBU_U2');
 INSERT INTO cnfgtr_grp_user VALUES ('DBU_SALES', 'DBU_U1'), ('DBU_UW', 'DBU_U2');
 DELETE FROM cnfgtr_d_all_transactions WHERE trans_id IN ('916001', '916002');
-INSERT INTO cnfgtr_d_all_transactions VALUES ('916001', 'QUOTE', 'A'), ('916002', 'UWA', 'A');
+INSERT INTO cnfgtr_d_all_transactions (trans_id, status, active_flag) VALUES ('916001', 'QUOTE', 'A'), ('916002', 'UWA', 'A');
 DELETE FROM cnfgtr_tran_stat_hist WHERE transaction_id = '916003';
 INSERT INTO cnfgtr_tran_stat_hist VALUES ('916003', '916001');

@@ -23,8 +23,8 @@ INSERT INTO gen_prop_information_tab (num_reference_number, dat_reference_date, 
 INSERT INTO gen_prop_information_tab (num_reference_number, dat_reference_date, txt_product_index, txt_customer_name, num_polciy_no, txt_policy_no_char, txt_active_flag)
     SELECT 9172000 + n, DATE '2026-02-01', 'WFP02', 'Customer ' || n, n, 'POL/L' || n, 'YES' FROM generate_series(1, 31) n;
 DELETE FROM cnfgtr_d_all_transactions WHERE trans_id = '917001' OR trans_id LIKE '9172___';
-INSERT INTO cnfgtr_d_all_transactions VALUES ('917001', 'UWA', 'A');
-INSERT INTO cnfgtr_d_all_transactions SELECT (9172000 + n)::text, 'ISSUED', 'A' FROM generate_series(1, 31) n;
+INSERT INTO cnfgtr_d_all_transactions (trans_id, status, active_flag) VALUES ('917001', 'UWA', 'A');
+INSERT INTO cnfgtr_d_all_transactions (trans_id, status, active_flag) SELECT (9172000 + n)::text, 'ISSUED', 'A' FROM generate_series(1, 31) n;
 DELETE FROM confsys.cnfgtr_propstat_mstr WHERE propstat_code = 'UWA';
 INSERT INTO confsys.cnfgtr_propstat_mstr VALUES ('UWA', 'Underwriter approved');
 DELETE FROM workflow_transaction WHERE txt_wf_trans_id = 'WFLOV';
