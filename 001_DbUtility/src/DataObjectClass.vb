@@ -1190,10 +1190,10 @@ Public Class DataObjectClass
     ''' <summary>
     ''' ReleaseComObject returns the remaining reference count, so the loop runs until the wrapper
     ''' holds none. The object is then unusable for every holder. Setting the ByVal argument to
-    ''' Nothing affects only the local copy.
+    ''' Nothing affects only the local copy. An object that is no COM wrapper has nothing to release.
     ''' </summary>
     Private Sub ReleaseCOMObject(ByVal objCOMObject As Object)
-        While (Marshal.ReleaseComObject(objCOMObject) > 0)
+        While Marshal.IsComObject(objCOMObject) AndAlso (Marshal.ReleaseComObject(objCOMObject) > 0)
         End While
         objCOMObject = Nothing
     End Sub

@@ -15,7 +15,7 @@ Public Class ExampleHost
 
     Public Sub New()
         Run("bash", "scripts/example-start.sh")
-        Run("psql", "-v ON_ERROR_STOP=1 -q -h 127.0.0.1 -U ins -d conf -f """ & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "webhost-testdata.sql") & """")
+        Run("psql", "-v ON_ERROR_STOP=1 -q ""host=127.0.0.1 user=postgres password=postgres dbname=conf"" -f """ & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "webhost-testdata.sql") & """")
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -1,5 +1,7 @@
--- Test rows for the example host's pages (loaded by ExampleHost as user ins). The message and
--- rejection tables are made here only if db/ has not made them.
+-- Test rows for the example host's pages (loaded by ExampleHost as postgres, run as user ins). The
+-- message and rejection tables are made here only if db/ has not made them.
+CREATE SCHEMA IF NOT EXISTS t_web_pkg AUTHORIZATION ins;
+SET ROLE ins;
 CREATE TABLE IF NOT EXISTS ins.gen_message_structure (txt_message_heading varchar(100), txt_message varchar(500),
     txt_alert varchar(10), txt_severity_level varchar(10), num_message_id numeric, num_product_code numeric,
     txt_prod_node_datatype varchar(50), txt_form_name varchar(100), txt_ex_type varchar(200));
@@ -16,3 +18,40 @@ DELETE FROM ins.cnfgtr_man_sys_reject_dtls WHERE txt_reject_user_id = 'webuser1'
 
 DELETE FROM cnfgtr_grp_user WHERE userid LIKE 'web_ado_%';
 INSERT INTO cnfgtr_grp_user (userid, grpid) VALUES ('web_ado_1', 'WEBGRP'), ('web_ado_2', NULL);
+
+-- The OO4O pages' database routines (a test package as schema t_web_pkg, and FN_FETCH_WEB).
+CREATE TABLE IF NOT EXISTS t_web_pkg.item (id numeric, name varchar(50));
+DELETE FROM t_web_pkg.item;
+INSERT INTO t_web_pkg.item VALUES (1, 'one'), (2, 'two'), (3, 'three');
+CREATE TABLE IF NOT EXISTS t_web_pkg.saved_ref (ref ins.reference_typ);
+DELETE FROM cnfgtr_grp_user WHERE userid LIKE 'web_inproc_%';
+DELETE FROM t_web_pkg.saved_ref;
+
+CREATE OR REPLACE FUNCTION t_web_pkg.returndata(p_min numeric, OUT p_cur refcursor)
+LANGUAGE plpgsql AS $$ BEGIN OPEN p_cur FOR SELECT id, name FROM t_web_pkg.item WHERE id >= p_min ORDER BY id; END $$;
+
+CREATE OR REPLACE FUNCTION t_web_pkg.add_group(p_user varchar, p_group varchar, OUT o_msg varchar, OUT o_count numeric)
+LANGUAGE plpgsql AS $$ BEGIN
+    INSERT INTO cnfgtr_grp_user (userid, grpid) VALUES (p_user, p_group);
+    o_msg := 'added ' || p_user;
+    SELECT count(*) INTO o_count FROM cnfgtr_grp_user WHERE userid = p_user;
+END $$;
+
+CREATE OR REPLACE FUNCTION t_web_pkg.save_ref(typeval_in ins.reference_typ, OUT e_msg varchar, OUT result numeric)
+LANGUAGE plpgsql AS $$ BEGIN
+    INSERT INTO t_web_pkg.saved_ref VALUES (typeval_in);
+    e_msg := 'saved'; result := 1;
+END $$;
+
+CREATE OR REPLACE FUNCTION t_web_pkg.fetch_ref(OUT typeval_out ins.reference_typ, reference_in ins.reference_typ, OUT e_msg varchar, OUT result numeric)
+LANGUAGE plpgsql AS $$ BEGIN
+    typeval_out := (SELECT s.ref FROM t_web_pkg.saved_ref s WHERE (s.ref).reference_num = reference_in.reference_num);
+    result := CASE WHEN typeval_out IS NULL THEN 0 ELSE 1 END;
+END $$;
+
+CREATE OR REPLACE FUNCTION ins.fn_fetch_web(OUT ntab ins.reference_typ[], reference_in ins.reference_typ, OUT retcount numeric, OUT e_msg varchar, OUT result numeric)
+LANGUAGE plpgsql AS $$ BEGIN
+    SELECT array_agg(s.ref) INTO ntab FROM t_web_pkg.saved_ref s WHERE (s.ref).reference_num = reference_in.reference_num;
+    retcount := coalesce(cardinality(ntab), 0); result := 1;
+END $$;
+RESET ROLE;

@@ -1,4 +1,5 @@
-' The example host's application: puts into Application what the DbUtility members read there.
+' The example host's application: puts into Application what the DbUtility members read there,
+' the settings of Web.config and an OO4O session with its database pool.
 Imports System.Configuration
 
 Public Class [Global]
@@ -8,5 +9,8 @@ Public Class [Global]
         For Each key As String In New String() {"con", "remoteConnection", "isMultiLingualApplicable", "defaultLanguage"}
             Application(key) = ConfigurationManager.AppSettings(key)
         Next
+        Dim objSession As New OracleInProcServer.OraSession()
+        objSession.CreateDatabasePool(1, 10, 15, ConfigurationManager.AppSettings("OraDatabase"), ConfigurationManager.AppSettings("OraConnect"), 0)
+        Application("OraSession") = objSession
     End Sub
 End Class
