@@ -1,0 +1,133 @@
+Imports System.Data.OracleClient
+Imports DbUtility
+Imports Xunit
+
+' The workflow configurator's jobs of DataAccessClass, one grouped test per job group, on rows
+' each test writes itself (ids 95xx, names DAC_*) next to the WF_DEMO definition (testdb.sql).
+Partial Public Class DataAccessConfigurationTests
+    Implements IClassFixture(Of TestDatabase)
+
+    Private Const When1 As String = "01/02/2026 10:00:00"
+    Private Const When2 As String = "02/02/2026 11:30:00"
+
+    Private Shared Sub Exec(ByVal strSQL As String, ParamArray arrValues() As String)
+        Dim objDO As New DataObjectClass()
+        objDO.ExecuteSQL(strSQL, arrValues.Select(Function(v, i) CType(New OracleParameter("p" & i, v), IDataParameter)).ToArray())
+        Assert.Equal("", objDO.ErrorMessage)
+    End Sub
+
+    Private Shared Function Rows(ByVal dt As DataTable, ByVal strColumn As String) As String()
+        Return dt.Rows.Cast(Of DataRow).Select(Function(r) r(strColumn).ToString()).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub G01_TransactionsCommitOrRollBackTheWritesBetweenThem()
+        Dim objDAL As New DataAccessClass(TestDatabase.ConnString)
+        Exec("DELETE FROM confsys.workflow_state_disp_seq WHERE txt_workflow_id = 'DAC1'")
+        objDAL.IsWorkFlowTransaction = True
+        objDAL.FetchLimit = 50
+        objDAL.BeginTransaction()
+        objDAL.BeginTransaction()
+        Assert.Equal(1, objDAL.cfSaveStateDisplaySequence("DAC1", "9001", "1", 0, When1))
+        objDAL.RollbackTransaction()
+        objDAL.RollbackTransaction()
+        Dim objReader As New DataAccessClass()
+        Assert.Empty(Rows(objReader.cfGetStateForDispSeqDataTable("DAC1", "'WFD_PROPOSAL'"), "TXT_WORKFLOW_ID").Where(Function(x) x <> ""))
+
+        objDAL.BeginTransaction()
+        Assert.Equal(1, objDAL.cfSaveStateDisplaySequence("DAC1", "9001", "1", 0, When1))
+        Assert.Equal(1, objDAL.cfSaveStateDisplaySequence("DAC1", "9002", "2", 0, When1))
+        objDAL.CommitTransaction()
+        Assert.Equal({"1", "2"}, Rows(objReader.cfGetStateForDispSeqDataTable("DAC1", "'WFD_PROPOSAL','WFD_APPROVAL'"), "TXT_STATE_DISP_SEQ"))
+        Assert.Equal("", objDAL.ErrorMessage)
+        ' A state id that is no number fails in the database and says why.
+        Assert.Equal(0, objDAL.cfSaveStateDisplaySequence("DAC1", "x", "3", 0, When1))
+        Assert.NotEqual("", objDAL.ErrorMessage)
+        Assert.True(objDAL.IsWorkFlowTransaction)
+        Assert.Equal(50, objDAL.FetchLimit)
+    End Sub
+
+    <Fact>
+    Public Sub G02_WorkflowAndProcessMasters()
+        Dim objDAL As New DataAccessClass()
+        Dim strErr As String = ""
+        Exec("DELETE FROM confsys.workflow_master WHERE txt_workflow_name LIKE 'DAC_WF%'")
+        Exec("DELETE FROM confsys.workflow_process_master WHERE txt_process_name LIKE 'DAC_PR%'")
+        Assert.Equal(1, objDAL.cfInsertWorkflow("DAC_WF1", "First", 0, When1, strErr))
+        Assert.Equal(1, objDAL.cfInsertWorkflow("DAC_WF2", "Second", 0, When1, strErr))
+        Assert.Equal(0, objDAL.cfInsertWorkflow("DAC_WF1", "Again", 0, When1, strErr))
+        Assert.Equal("Workflow Name already exists.", strErr)
+        Dim strID1 As String = objDAL.cfGetWorkflowID("DAC_WF1"), strID2 As String = objDAL.cfGetWorkflowID("DAC_WF2")
+        Assert.Equal(CInt(strID1) + 1, CInt(strID2))
+        Assert.Equal(1, objDAL.cfUpdateWorkflow(strID2, "DAC_WF3", "Third", 0, When2, strErr))
+        Dim arrNames As String() = Rows(objDAL.cfGetWorkFlowDataTable(), "TXT_WORKFLOW_NAME")
+        Assert.Contains("DAC_WF3", arrNames)
+        Assert.DoesNotContain("DAC_WF2", arrNames)
+        Assert.Equal(1, objDAL.cfDeleteWorkflow(strID1, strErr))
+        Assert.Equal("", objDAL.cfGetWorkflowID("DAC_WF1"))
+
+        Assert.Equal(1, objDAL.cfInsertProcess("DAC_PR1", 0, When1, strErr))
+        Assert.Equal(1, objDAL.cfInsertProcess("DAC_PR2", 0, When1, strErr))
+        Assert.Equal(0, objDAL.cfInsertProcess("DAC_PR2", 0, When1, strErr))
+        Assert.Equal("Process Name already exists.", strErr)
+        Dim dtProcess As DataTable = objDAL.cfGetProcessDataTable()
+        Dim strPR1 As String = dtProcess.Select("TXT_PROCESS_NAME = 'DAC_PR1'")(0)("TXT_PROCESS_ID").ToString()
+        Assert.Equal(0, objDAL.cfUpdateProcess(strPR1, "DAC_PR2", 0, When2, strErr))
+        Assert.Equal(1, objDAL.cfUpdateProcess(strPR1, "DAC_PR3", 0, When2, strErr))
+        Assert.Equal(1, objDAL.cfDeleteProcess(strPR1, strErr))
+        Assert.Equal({"DAC_PR2"}, Rows(objDAL.cfGetProcessDataTable(), "TXT_PROCESS_NAME").Where(Function(x) x.StartsWith("DAC_PR")).ToArray())
+    End Sub
+
+    ' States DAC_S1 and DAC_S2 share one start link (9501), DAC_S3 stands alone and is made
+    ' through the product configurator; DAC_S4 has no display name.
+    Friend Shared Sub DacStates()
+        Exec("DELETE FROM confsys.workflow_state_master WHERE txt_state_id BETWEEN 9501 AND 9504")
+        Exec("INSERT INTO confsys.workflow_state_master (txt_state_id, txt_state_name, txt_state_display_name, txt_state_search_name, txt_start_comp_link_id, txt_thru_prod_config) VALUES " &
+             "(9501, 'DAC_S1', 'Dac one', 'Dac No1', 9501, 0), (9502, 'DAC_S2', 'Dac two', NULL, 9501, 0), (9503, 'DAC_S3', 'Dac three', 'Dac No3', 9503, 1), (9504, 'DAC_S4', NULL, NULL, 9504, 0)")
+    End Sub
+
+    <Fact>
+    Public Sub G03_States()
+        Dim objDAL As New DataAccessClass()
+        Dim strErr As String = ""
+        DacStates()
+        Assert.Equal({"DAC_S1", "DAC_S2"}, Rows(objDAL.cfGetStateDataTable("'DAC_S1','DAC_S2','DAC_S3','DAC_S4'"), "TXT_STATE_NAME").OrderBy(Function(x) x))
+        Assert.Equal({"DAC_S1", "DAC_S2", "DAC_S3"}, Rows(objDAL.cfGetStateDataTable("'DAC_S1','DAC_S2','DAC_S3','DAC_S4'", "ALL"), "TXT_STATE_NAME").OrderBy(Function(x) x))
+        Dim arrAll As String() = Rows(objDAL.cfGetStateDataTable(), "TXT_STATE_NAME")
+        Assert.Contains("DAC_S1", arrAll)
+        Assert.DoesNotContain("DAC_S3", arrAll)
+        Assert.Equal({"DAC_S1", "DAC_S2", "DAC_S3"}, Rows(objDAL.cfGetAllStateDataTable(), "TXT_STATE_NAME").Where(Function(x) x.StartsWith("DAC_")))
+        Assert.Equal({"DAC_S1", "DAC_S3"}, Rows(objDAL.cfGetLinkDataTable("'DAC_S1', 'DAC_S3', 'DAC_S4'"), "TXT_STATE_NAME").OrderBy(Function(x) x))
+        Assert.Equal({"Dac No1", "Dac No3"}, Rows(objDAL.cfGetSearchIDDataTable("'DAC_S1','DAC_S2','DAC_S3'"), "TXT_STATE_SEARCH_NAME").OrderBy(Function(x) x))
+        Assert.Contains("Dac No3", Rows(objDAL.cfGetSearchIDDataTable(""), "TXT_STATE_SEARCH_NAME"))
+
+        Exec("DELETE FROM confsys.workflow_state_disp_seq WHERE txt_workflow_id = 'DAC3'")
+        Assert.Equal(1, objDAL.cfSaveStateDisplaySequence("DAC3", "9502", "1", 0, When1))
+        Assert.Equal(1, objDAL.cfSaveStateDisplaySequence("DAC3", "9501", "2", 0, When1))
+        Assert.Equal(1, objDAL.cfSaveStateDisplaySequence("DAC3", "9501", "3", 0, When2))
+        Assert.Equal(0, objDAL.cfSaveStateDisplaySequence("DAC3", "9503", "first", 0, When1))
+        Assert.Equal({"DAC_S2", "DAC_S1", "DAC_S3"}, Rows(objDAL.cfGetStateForDispSeqDataTable("DAC3", "'DAC_S1','DAC_S2','DAC_S3'"), "TXT_STATE_NAME"))
+        Assert.Null(objDAL.cfGetStateForDispSeqDataTable("DAC3", "DAC_S1; DROP"))
+
+        Dim strPage As String = objDAL.cfGetThruProdConfigPageID()
+        Assert.Equal("9001", strPage)
+        Assert.Equal(1, objDAL.cfUpdateState(strPage, "9502", "Dac No2", 1, New DataObjectClass(), 0, When2, strErr))
+        Assert.True(objDAL.cfIsProductConfigState("9502"))
+        Assert.Equal("1", objDAL.CheckCurrentStateID("DAC_S2"))
+        Assert.Equal(1, objDAL.cfUpdateState(strPage, "9502", "Dac No2", 0, New DataObjectClass(), 0, When2, strErr))
+        Assert.False(objDAL.cfIsProductConfigState("9502"))
+        Assert.Equal("0", objDAL.CheckCurrentStateID("DAC_S2"))
+        Assert.Equal("", objDAL.CheckCurrentStateID("DAC_NONE"))
+        Assert.Contains("Dac No2", Rows(objDAL.cfGetSearchIDDataTable("'DAC_S2'"), "TXT_STATE_SEARCH_NAME"))
+
+        Assert.True(objDAL.cfIsStartState("DAC_S1"))
+        Assert.False(objDAL.cfIsStartState("DAC_S4"))
+        Assert.True(objDAL.cfValidateWorkflow("DAC_S1", "'DAC_S1','DAC_S2'"))
+        Assert.False(objDAL.cfValidateWorkflow("DAC_S1", "'DAC_S1','DAC_S3'"))
+        Assert.True(objDAL.cfValidateWorkflowForCompletedState("DAC_S3", "'DAC_S1','DAC_S3'"))
+        Assert.False(objDAL.cfValidateWorkflowForCompletedState("DAC_S1", "'DAC_S1','DAC_S2'"))
+        Assert.Equal({"9503"}, Rows(objDAL.cfGetNotificationWorkFlowStateID("DAC_S3"), "TXT_STATE_ID"))
+        Assert.Equal({"9502"}, Rows(objDAL.cfGetNotificationStateID("Dac two"), "TXT_STATE_ID"))
+        Assert.Empty(objDAL.cfGetNotificationStateID("Nobody").Rows.Cast(Of DataRow))
+    End Sub
+End Class
