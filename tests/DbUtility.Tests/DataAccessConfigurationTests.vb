@@ -130,4 +130,49 @@ Partial Public Class DataAccessConfigurationTests
         Assert.Equal({"9502"}, Rows(objDAL.cfGetNotificationStateID("Dac two"), "TXT_STATE_ID"))
         Assert.Empty(objDAL.cfGetNotificationStateID("Nobody").Rows.Cast(Of DataRow))
     End Sub
+
+    ' Registers a transaction of the workflow (user DBU_U1 of group DBU_SALES) and returns its id.
+    Friend Shared Function NewTransaction(ByVal strWorkflow As String, Optional ByVal strLOB As String = "MOTOR") As String
+        Dim objDAL As New DataAccessClass()
+        Dim strGUID As String = Guid.NewGuid().ToString()
+        objDAL.csMapWF_ID_GUID(strGUID, strWorkflow, "DBU_U1", "1.0.0.0", "v4.0.30319", "01/02/2026 10:00:00 AM", "", "NEWPOLICY", strLOB, 0, "DBU_SALES")
+        objDAL.csUpdateWFSequenceNo(strGUID)
+        Return objDAL.cfGetWFSeqNo(strGUID)
+    End Function
+
+    <Fact>
+    Public Sub G04_AdditionalSearchNames()
+        Dim objDAL As New DataAccessClass()
+        Dim strErr As String = ""
+        DacStates()
+        Exec("DELETE FROM confsys.workflow_state_other_link WHERE txt_state_id BETWEEN 9501 AND 9504")
+        objDAL.cfInsertAdditionalSearchName("9501", "Dac Extra A", strErr)
+        objDAL.cfInsertAdditionalSearchName("9501", "Dac Extra B", strErr)
+        Dim dtLinks As DataTable = objDAL.cfGetExistingAdditionalSearchName("9501")
+        Assert.Equal({"Dac Extra A", "Dac Extra B"}, Rows(dtLinks, "TXT_STATE_SEARCH_NAME"))
+        Dim strLinkB As String = dtLinks.Rows(1)("LINK_ID").ToString()
+        objDAL.cfUpdateAdditionalSearchName(strLinkB, "Dac Extra C", strErr)
+        Assert.Equal({"Dac Extra A", "Dac Extra C"}, Rows(objDAL.cfGetAdditionalIDDataTable("'DAC_S1','DAC_S2'"), "TXT_STATE_SEARCH_NAME"))
+        Assert.Equal("", strErr)
+
+        ' A transaction gives the two search names their link ids, then changes them on a repeat.
+        Exec("DELETE FROM confsys.workflow_lob_grp_workflow_map WHERE txt_map_id = 9541")
+        Exec("INSERT INTO confsys.workflow_lob_grp_workflow_map (txt_map_id, txt_grp_id, txtlob_id, txt_process_id, txt_workflow_id) VALUES (9541, 'DBU_SALES', 'DACLOB4', 'NEWPOLICY', '9001')")
+        Dim strID As String = NewTransaction("WF_DEMO", "DACLOB4")
+        objDAL.csGUIDAdditionalLinkIDMapping(strID, "X1" & strID & ",X2" & strID, "DAC_S1", "info")
+        Assert.Equal(strID, objDAL.cfGetWorkFlowIDByAdditionalLinkIDForFetch("X2" & strID, "9501", "WF_DEMO", "DBU_SALES"))
+        objDAL.csGUIDAdditionalLinkIDMapping(strID, "Y1" & strID & ",Y2" & strID, "DAC_S1", "info", "", True)
+        Assert.Equal("", objDAL.cfGetWorkFlowIDByAdditionalLinkIDForFetch("X2" & strID, "9501", "WF_DEMO", "DBU_SALES"))
+        Assert.Equal(strID, objDAL.cfGetWorkFlowIDByAdditionalLinkIDForFetch("Y2" & strID, "9501", "WF_DEMO", "DBU_SALES"))
+        Assert.Equal("", objDAL.cfGetWorkFlowIDByAdditionalLinkIDForFetch("Y2" & strID, "9501", "WF_DEMO", "DBU_UW"))
+        Dim dtFound As DataTable = objDAL.cfGetSearchedDataRowByTransactionID("'" & strID & "'", "9501", "DACLOB4", "NEWPOLICY", "'DBU_SALES'")
+        Assert.Equal({strID}, Rows(dtFound, "TXT_WF_TRANS_ID"))
+        Assert.Equal("Dac one", dtFound.Rows(0)("TXT_STATE_DISPLAY_NAME"))
+
+        objDAL.cfDeleteAdditionalSearchName(strLinkB, strErr)
+        Assert.Equal({"Dac Extra A"}, Rows(objDAL.cfGetExistingAdditionalSearchName("9501"), "TXT_STATE_SEARCH_NAME"))
+        ' A link id that is no number is refused before any SQL.
+        objDAL.cfDeleteAdditionalSearchName("B", strErr)
+        Assert.NotEqual("", strErr)
+    End Sub
 End Class

@@ -1,0 +1,32 @@
+-- The workflow configurator's own tables beyond those of db/400 (components, additional search
+-- names, group/LOB/process maps), as DataAccessClass (001) reads and writes them. Ids made as
+-- MAX+1 are numbers stored as the code quotes them; sequences where the code asks for NEXTVAL.
+SET ROLE confsys;
+
+CREATE SEQUENCE IF NOT EXISTS confsys.seq_other_link_index;
+-- Further search names of a state (beyond WORKFLOW_STATE_MASTER.TXT_STATE_SEARCH_NAME).
+CREATE TABLE IF NOT EXISTS confsys.workflow_state_other_link (link_id numeric, txt_state_id numeric,
+    txt_state_search_name varchar(200), dat_insert_date timestamp);
+-- The component (assembly, class, method) a state runs, mapped to it as its pages are.
+CREATE TABLE IF NOT EXISTS confsys.workflow_component (txt_workflow_comp_id varchar(50), txt_component_name varchar(500),
+    txt_comp_method_name varchar(200), txt_component_path varchar(1000));
+-- Which workflow a user group runs for a LOB and process (TXT_MAP_ID), and the Silverlight pages
+-- of a map by product.
+CREATE TABLE IF NOT EXISTS confsys.workflow_lob_grp_workflow_map (txt_map_id numeric, txt_grp_id varchar(50),
+    txtlob_id varchar(50), txt_process_id varchar(50), txt_workflow_id varchar(50), num_is_silverlight numeric DEFAULT 0,
+    num_insert_trans_id numeric, dat_insert_date timestamp);
+CREATE TABLE IF NOT EXISTS confsys.wf_silverlight_workflow_map (txt_map_id varchar(50), txt_silverlight_url varchar(1000),
+    num_product_code numeric);
+
+RESET ROLE;
+CREATE OR REPLACE VIEW public.workflow_lob_grp_workflow_map AS SELECT * FROM confsys.workflow_lob_grp_workflow_map;
+GRANT ALL ON public.workflow_lob_grp_workflow_map TO ins, reins, confsys;
+
+SET ROLE ins;
+CREATE SEQUENCE IF NOT EXISTS ins.seq_link_id_mapping;
+-- The link ids a transaction gave a state's additional search names (TXT_LINK_ID_CONFIG is the
+-- WORKFLOW_STATE_OTHER_LINK row).
+CREATE TABLE IF NOT EXISTS ins.workflow_linkid_mapping_other (row_id numeric, txt_workflow_guid varchar(50),
+    txt_link_id varchar(50), txt_link_id_state numeric, txt_other_state_info varchar(200), txt_link_id_config numeric,
+    num_insert_trans_id numeric, dat_insert_date timestamp, num_modify_trans_id numeric, dat_modify_date timestamp);
+RESET ROLE;
