@@ -175,4 +175,56 @@ Partial Public Class DataAccessConfigurationTests
         objDAL.cfDeleteAdditionalSearchName("B", strErr)
         Assert.NotEqual("", strErr)
     End Sub
+
+    <Fact>
+    Public Sub G05_PagesAndComponents()
+        Dim objDAL As New DataAccessClass()
+        Dim strErr As String = ""
+        DacStates()
+        Exec("DELETE FROM confsys.workflow_component WHERE txt_component_name LIKE 'DacComp%'")
+        Exec("INSERT INTO confsys.workflow_component (txt_workflow_comp_id, txt_component_name) SELECT '9500', 'DacComp0' WHERE NOT EXISTS (SELECT 1 FROM confsys.workflow_component)")
+        Exec("DELETE FROM confsys.workflow_page_param_map WHERE txt_page_name LIKE 'Dac%'")
+        Exec("DELETE FROM confsys.workflow_state_page_map WHERE txt_state_id IN (9501, 9502)")
+        Exec("DELETE FROM confsys.workflow_wf_state_page_map WHERE txt_workflow_id = 'DAC5'")
+
+        Assert.Equal(1, objDAL.cfInsertComponent("0", "9501", "DacComp1", "Dac.dll", "Run", strErr))
+        Assert.Equal(1, objDAL.cfInsertComponent("DAC5", "9502", "DacComp2", "Dac.dll", "Check", strErr))
+        Dim rowComp As DataRow = objDAL.cfGetComponentDataRow("9501")
+        Assert.Equal("DacComp1", rowComp("TXT_COMPONENT_NAME"))
+        Assert.Equal("Check", objDAL.cfGetComponentDataRow("DAC5", "9502")("TXT_COMP_METHOD_NAME"))
+        Assert.Null(objDAL.cfGetComponentDataRow("DAC5", "9501"))
+        Assert.Equal(1, objDAL.cfUpdateComponent(rowComp("TXT_WORKFLOW_COMP_ID").ToString(), "DacComp1b", "Dac2.dll", "Go", strErr))
+        Assert.Equal("Dac2.dll", objDAL.cfGetComponentDataRow("9501")("TXT_COMPONENT_PATH"))
+        Assert.Equal(1, objDAL.cfDeleteComponent(rowComp("TXT_WORKFLOW_COMP_ID").ToString(), strErr))
+        Assert.Null(objDAL.cfGetComponentDataRow("9501"))
+
+        Assert.Equal(1, objDAL.cfInsertPage("0", "9501", False, "Dac1.aspx", "MODE", "NEW", "", 0, When1, False, strErr))
+        Assert.Equal(1, objDAL.cfInsertPage("0", "9501", True, "Dac1.aspx", "PROPOSAL", "", "Dac No3", 0, When1, False, strErr))
+        Assert.Equal(1, objDAL.cfInsertPage("DAC5", "9502", False, "Dac2.aspx", "MODE", "EDIT", "", 0, When1, True, strErr))
+        ' A state id that is no number fails, and the page row it began is rolled back.
+        Assert.Equal(0, objDAL.cfInsertPage("0", "x", False, "DacX.aspx", "MODE", "NEW", "", 0, When1, False, strErr))
+        Assert.NotEqual("", strErr)
+        Dim dtPages As DataTable = objDAL.cfGetPageParamMapDataTable("9501", True, False)
+        Assert.Equal({"MODE", "PROPOSAL"}, Rows(dtPages, "TXT_PARAM_NAME").OrderBy(Function(x) x))
+        Assert.Empty(objDAL.cfGetPageParamMapDataTable("9501", True, True).Rows.Cast(Of DataRow))
+        Assert.Equal({"EDIT"}, Rows(objDAL.cfGetPageParamMapDataTable("DAC5", "9502", False, True), "TXT_PARAM_VALUE"))
+        Assert.Empty(objDAL.cfGetPageParamMapDataTable("DAC5", "9502", True, False).Rows.Cast(Of DataRow))
+
+        Dim strDynamic As String = dtPages.Select("TXT_PARAM_NAME = 'PROPOSAL'")(0)("TXT_PAGE_PARAM_ID").ToString()
+        Assert.Equal(1, objDAL.cfUpdatePage(strDynamic, True, "Dac1.aspx", "POLICY", "", "Dac No1", 0, When2, False, strErr))
+        Assert.Equal(1, objDAL.cfUpdatePageName("0", "9501", "Dac1b.aspx", strErr))
+        Dim strID As String = NewTransaction("WF_DEMO")
+        objDAL.csGUIDLinkIDMapping(strID, "P" & strID, "DAC_S1", "")
+        Assert.Equal("Dac1b.aspx?MODE=NEW&POLICY=P" & strID, objDAL.cfGetPageURL("DAC_S1", "WF_DEMO", strID))
+        Assert.Equal(1, objDAL.cfDeletePage(strDynamic, strErr))
+        Assert.Equal("Dac1b.aspx?MODE=NEW", objDAL.cfGetPageURL("DAC_S1", "WF_DEMO", strID))
+        Assert.Equal(1, objDAL.cfUpdatePageName("DAC5", "9502", "Dac2b.aspx", strErr))
+        Assert.Equal({"Dac2b.aspx"}, Rows(objDAL.cfGetPageParamMapDataTable("DAC5", "9502", True, True), "TXT_PAGE_NAME"))
+
+        Assert.Equal(1, objDAL.cfDeletePageParamMapDataTable("9501"))
+        Assert.Equal(1, objDAL.cfDeletePageParamMapDataTable("9502", "DAC5"))
+        Assert.Empty(objDAL.cfGetPageParamMapDataTable("9501", True, False).Rows.Cast(Of DataRow))
+        Assert.Empty(objDAL.cfGetPageParamMapDataTable("DAC5", "9502", True, True).Rows.Cast(Of DataRow))
+        Assert.StartsWith("?Error=", objDAL.cfGetPageURL("DAC_S1", "WF_DEMO", strID))
+    End Sub
 End Class
