@@ -18,7 +18,20 @@ CREATE TABLE IF NOT EXISTS confsys.workflow_lob_grp_workflow_map (txt_map_id num
 CREATE TABLE IF NOT EXISTS confsys.wf_silverlight_workflow_map (txt_map_id varchar(50), txt_silverlight_url varchar(1000),
     num_product_code numeric);
 
+-- Special dependency rules: a state disables another (TXT_DISBL_STATE_DEP_ID) when a parameter
+-- compares so with a value; a mapping joins two rules (TXT_DEPENDENT_ID1/2) with an operator.
+CREATE SEQUENCE IF NOT EXISTS confsys.seq_workflow_special_dep_rule;
+CREATE SEQUENCE IF NOT EXISTS confsys.seq_workflow_special_rule_map;
+CREATE TABLE IF NOT EXISTS confsys.workflow_special_dep_rule (special_dep_rule_id numeric, txt_state_id numeric,
+    txt_disbl_state_dep_id numeric, txt_workflow_id varchar(50), txt_on_completed varchar(1), txt_param_name varchar(200),
+    txt_operator varchar(20), txt_param_value varchar(500), txt_datatype varchar(50), txt_disbl_permanently varchar(1),
+    num_insert_trans_id numeric, dat_insert_date timestamp, dat_modify_date timestamp);
+CREATE TABLE IF NOT EXISTS confsys.workflow_special_rule_mapping (txt_mapping_id numeric, txt_dependent_id1 numeric,
+    txt_dependent_id2 numeric, txt_operator varchar(20), txt_mapping_display_msg varchar(2000), dat_insert_date timestamp);
+
 RESET ROLE;
+CREATE OR REPLACE VIEW public.workflow_special_dep_rule AS SELECT * FROM confsys.workflow_special_dep_rule;
+GRANT ALL ON public.workflow_special_dep_rule TO ins, reins, confsys;
 CREATE OR REPLACE VIEW public.workflow_lob_grp_workflow_map AS SELECT * FROM confsys.workflow_lob_grp_workflow_map;
 GRANT ALL ON public.workflow_lob_grp_workflow_map TO ins, reins, confsys;
 
@@ -29,4 +42,7 @@ CREATE SEQUENCE IF NOT EXISTS ins.seq_link_id_mapping;
 CREATE TABLE IF NOT EXISTS ins.workflow_linkid_mapping_other (row_id numeric, txt_workflow_guid varchar(50),
     txt_link_id varchar(50), txt_link_id_state numeric, txt_other_state_info varchar(200), txt_link_id_config numeric,
     num_insert_trans_id numeric, dat_insert_date timestamp, num_modify_trans_id numeric, dat_modify_date timestamp);
+-- The states a transaction's special rules disabled.
+CREATE TABLE IF NOT EXISTS ins.workflow_spcl_dep_rule_trans (txt_workflow_guid varchar(50), txt_state_id numeric,
+    txt_disbl_state_dep_id numeric, txt_disbl_permanently varchar(1), num_insert_trans_id numeric);
 RESET ROLE;

@@ -227,4 +227,65 @@ Partial Public Class DataAccessConfigurationTests
         Assert.Empty(objDAL.cfGetPageParamMapDataTable("DAC5", "9502", True, True).Rows.Cast(Of DataRow))
         Assert.StartsWith("?Error=", objDAL.cfGetPageURL("DAC_S1", "WF_DEMO", strID))
     End Sub
+
+    ' Workflow DAC_WF<n> (id 950<n>) over the DAC states, its rules cleared.
+    Friend Shared Function DacWorkflow(ByVal n As Integer) As String
+        Dim strID As String = (9500 + n).ToString()
+        DacStates()
+        Exec("DELETE FROM confsys.workflow_master WHERE txt_workflow_id = @p0 OR txt_workflow_name = @p1", strID, "DAC_WF" & n)
+        Exec("INSERT INTO confsys.workflow_master (txt_workflow_id, txt_workflow_name, txt_workflow_caption) VALUES (@p0, @p1, @p2)", strID, "DAC_WF" & n, "Dac workflow " & n)
+        For Each strTable As String In {"workflow_state_dependency_rule", "workflow_app_rej_stat_dep_rule", "workflow_comp_state_dep_rule", "workflow_imd_state_dep_rule", "workflow_special_dep_rule"}
+            Exec("DELETE FROM confsys." & strTable & " WHERE txt_workflow_id = @p0", strID)
+        Next
+        Return strID
+    End Function
+
+    <Fact>
+    Public Sub G06_DependencyRules()
+        Dim objDAL As New DataAccessClass()
+        Dim strErr As String = ""
+        Dim strWF As String = DacWorkflow(6)
+        Assert.Equal(1, objDAL.cfInsertDependentState(strWF, "9501", "9502", 0, When1, strErr))
+        Assert.Equal(1, objDAL.cfInsertDependentState(strWF, "9501", "9504", 0, When1, strErr))
+        Assert.Equal(0, objDAL.cfInsertDependentState(strWF, "x", "9502", 0, When1, strErr))
+        Assert.NotEqual("", strErr)
+        Assert.Equal({"9502"}, Rows(objDAL.cfGetDependentStateDataTable(strWF, "9501"), "TXT_STATE_DEPENDENCY_ID"))
+        Assert.Equal(1, objDAL.cfInsertAppRejDependentState(strWF, "9503", "9501", 0, When1, strErr))
+        Assert.Equal(1, objDAL.cfInsertAppRejDependentState(strWF, "9503", "9502", 0, When1, strErr))
+        Assert.Equal({"9501", "9502"}, Rows(objDAL.cfGetAppRejDependentStateDataTable(strWF, "9503"), "TXT_APP_REJ_STAT_DEP_ID").OrderBy(Function(x) x))
+        Assert.Equal(1, objDAL.cfInsertCompDependentState(strWF, "9501", "9502", True, 0, When1, strErr))
+        Assert.Equal(1, objDAL.cfInsertCompDependentState(strWF, "9501", "9503", False, 0, When1, strErr))
+        Dim dtComp As DataTable = objDAL.cfGetCompDependentStateDataTable(strWF, "9501")
+        Assert.Equal({"9502:1", "9503:0"}, dtComp.Rows.Cast(Of DataRow).Select(Function(r) r(1).ToString() & ":" & r(2).ToString()).OrderBy(Function(x) x))
+
+        Assert.Equal({"DAC_S1", "DAC_S2"}, objDAL.cfGetTargetSatesforRejection("DAC_WF6", "DAC_S3").TrimEnd(","c).Split(","c).OrderBy(Function(x) x))
+        Assert.Equal("", objDAL.cfGetTargetSatesforRejection("DAC_WF6", "DAC_S1"))
+        Exec("INSERT INTO confsys.workflow_imd_state_dep_rule (txt_workflow_id, txt_state_id, txt_enable_state_id) VALUES (@p0, 9501, 9502), (@p0, 9501, 9503)", strWF)
+        Assert.Equal({"DAC_S2", "DAC_S3"}, objDAL.cfGetTargetSatesforEnableDisable("DAC_WF6", "DAC_S2").TrimEnd(","c).Split(","c).OrderBy(Function(x) x))
+        Assert.Equal({"DAC_S2", "DAC_S3"}, objDAL.GetWorkFlowSatesforEnableDisable("DAC_WF6").TrimEnd(","c).Split(","c).OrderBy(Function(x) x))
+
+        ' DAC_S1 opens once DAC_S2 and DAC_S4 are complete in the transaction.
+        Dim strID As String = NewTransaction("DAC_WF6")
+        objDAL.cfInserCompletedState(strID, "DAC_S2", "Complete", 0, When1)
+        Assert.Equal("0", objDAL.cfValidateState(strID, "DAC_S1", "'DAC_S1','DAC_S2'", "DAC_WF6"))
+        objDAL.cfInserCompletedState(strID, "DAC_S4", "Complete", 0, When1)
+        Assert.Equal("1", objDAL.cfValidateState(strID, "DAC_S1", "'DAC_S1','DAC_S2'", "DAC_WF6"))
+
+        ' Rules that name a state no longer in the workflow go.
+        Assert.Equal(1, objDAL.cfDeleteNotReferencedStatesFromDependentTable(strWF, "'DAC_S1','DAC_S2'", strErr))
+        Assert.Equal({"9502:1"}, objDAL.cfGetCompDependentStateDataTable(strWF, "9501").Rows.Cast(Of DataRow).Select(Function(r) r(1).ToString() & ":" & r(2).ToString()))
+        Assert.Empty(objDAL.cfGetAppRejDependentStateDataTable(strWF, "9503").Rows.Cast(Of DataRow))
+        Assert.Equal(1, objDAL.cfDeleteNotReferencedStatesFromDependentTable("", "'DAC_S1'", strErr, "DAC_WF6"))
+        Assert.Empty(objDAL.cfGetDependentStateDataTable(strWF, "9501").Rows.Cast(Of DataRow))
+
+        Assert.Equal(1, objDAL.cfInsertDependentState(strWF, "9502", "9501", 0, When2, strErr))
+        Assert.Equal(1, objDAL.cfInsertAppRejDependentState(strWF, "9502", "9501", 0, When2, strErr))
+        Assert.Equal(1, objDAL.cfInsertCompDependentState(strWF, "9502", "9501", False, 0, When2, strErr))
+        Assert.Equal(1, objDAL.cfDeleteDependentState(strWF, "9502", "9501", strErr))
+        Assert.Equal(1, objDAL.cfDeleteAppRejDependentState(strWF, "9502", "9501", strErr))
+        Assert.Equal(1, objDAL.cfDeleteCompDependentState(strWF, "9502", "9501", strErr))
+        Assert.Empty(objDAL.cfGetDependentStateDataTable(strWF, "9502").Rows.Cast(Of DataRow))
+        Assert.Empty(objDAL.cfGetAppRejDependentStateDataTable(strWF, "9502").Rows.Cast(Of DataRow))
+        Assert.Empty(objDAL.cfGetCompDependentStateDataTable(strWF, "9502").Rows.Cast(Of DataRow))
+    End Sub
 End Class
