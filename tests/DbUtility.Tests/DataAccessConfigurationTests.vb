@@ -288,4 +288,47 @@ Partial Public Class DataAccessConfigurationTests
         Assert.Empty(objDAL.cfGetAppRejDependentStateDataTable(strWF, "9502").Rows.Cast(Of DataRow))
         Assert.Empty(objDAL.cfGetCompDependentStateDataTable(strWF, "9502").Rows.Cast(Of DataRow))
     End Sub
+
+    <Fact>
+    Public Sub G07_SpecialRules()
+        Dim objDAL As New DataAccessClass()
+        Dim strErr As String = ""
+        Dim strWF As String = DacWorkflow(7)
+        Assert.Equal(1, objDAL.cfInsertSpecialDependentState(strWF, "9501", "9502", False, "SI", ">", "1000", "NUMBER", False, 0, When1, strErr))
+        Assert.Equal(1, objDAL.cfInsertSpecialDependentState(strWF, "9501", "9503", True, "ZONE", "=", "A", "STRING", True, 0, When1, strErr))
+        Dim dtRules As DataTable = objDAL.cfGetSpecialDependentStateDataTable(strWF, "9501")
+        Assert.Equal({"Dac three", "Dac two"}, Rows(dtRules, "TXT_STATE_DISPLAY_NAME").OrderBy(Function(x) x))
+        Dim strRule1 As String = dtRules.Select("TXT_PARAM_NAME = 'SI'")(0)("SPECIAL_DEP_RULE_ID").ToString()
+        Dim strRule2 As String = dtRules.Select("TXT_PARAM_NAME = 'ZONE'")(0)("SPECIAL_DEP_RULE_ID").ToString()
+        objDAL.cfUpdateSpecialDependentState(strRule1, strWF, "9501", "9502", False, "SI", ">=", "2000", "NUMBER", True, 0, When2, strErr)
+        Assert.Equal("", strErr)
+        Dim rowRule As DataRow = objDAL.cfGetSpecialRuleDataRow(CInt(strRule1))
+        Assert.Equal({"SI", ">=", "2000"}, {rowRule("TXT_PARAM_NAME"), rowRule("TXT_OPERATOR"), rowRule("TXT_PARAM_VALUE")})
+        Assert.Null(objDAL.cfGetSpecialRuleDataRow(-1))
+
+        objDAL.cfInsertSpecialDependencyRuleMapping(strRule1, strRule2, "AND", "Both rules", strErr)
+        Assert.Equal("1", objDAL.getRuleMappingTable(strRule1, strRule2).Rows(0)(0).ToString())
+        Assert.Equal("0", objDAL.getRuleMappingTable(strRule2, strRule1).Rows(0)(0).ToString())
+        Assert.Contains(strRule1 & ":" & strRule2, objDAL.GetRuleID().Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString() & ":" & r(1).ToString()))
+        Assert.Equal({"Both rules"}, Rows(objDAL.cfGetSpecialDependentMappingMessage(strWF, "9501"), "TXT_MAPPING_DISPLAY_MSG"))
+        Dim dtSpecial As DataTable = objDAL.cfGetSpecialRuleTable("DAC_WF7", "DAC_S1", "DAC_S2")
+        Assert.Equal({strRule1 & ":" & strRule2 & ":AND:1"}, dtSpecial.Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", r.ItemArray)))
+        dtSpecial = objDAL.cfGetSpecialRuleTable("DAC_WF7", "DAC_S1", "DAC_S3", "1")
+        Assert.Equal({strRule2 & ":::1"}, dtSpecial.Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", r.ItemArray)))
+        objDAL.cfDeleteSpecialDependencyRuleMappingByID(strRule1, strErr)
+        Assert.Equal("0", objDAL.getRuleMappingTable(strRule1, strRule2).Rows(0)(0).ToString())
+
+        Dim strID As String = NewTransaction("DAC_WF7")
+        objDAL.csInsertSpecialRuleStateInfo(strID, "DAC_S1", "DAC_S2")
+        objDAL.csInsertSpecialRuleStateInfo(strID, "DAC_S1", "DAC_S3", "1")
+        Assert.Equal("0:DAC_S1", String.Join(":", objDAL.cfGetSpecialRuleTrans(strID, "DAC_S1", "DAC_S2").Rows(0).ItemArray))
+        Assert.True(objDAL.csDeleteSpecialRuleStateInfo(strID, "DAC_S1"))
+        Assert.Null(objDAL.cfGetSpecialRuleTrans(strID, "DAC_S1", "DAC_S2"))
+        Assert.Equal("1:DAC_S1", String.Join(":", objDAL.cfGetSpecialRuleTrans(strID, "DAC_S1", "DAC_S3").Rows(0).ItemArray))
+
+        Assert.Equal(0, objDAL.cfSpecialDeleteDependentState(strWF, "9501", "-1", strErr))
+        Assert.Equal(1, objDAL.cfSpecialDeleteDependentState(strWF, "9501", strRule2, strErr))
+        Assert.Equal(1, objDAL.cfDeleteSpecialDependentState(strWF, "9501", "9502", strErr))
+        Assert.Empty(objDAL.cfGetSpecialDependentStateDataTable(strWF, "9501").Rows.Cast(Of DataRow))
+    End Sub
 End Class
