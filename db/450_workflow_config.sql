@@ -46,3 +46,47 @@ CREATE TABLE IF NOT EXISTS ins.workflow_linkid_mapping_other (row_id numeric, tx
 CREATE TABLE IF NOT EXISTS ins.workflow_spcl_dep_rule_trans (txt_workflow_guid varchar(50), txt_state_id numeric,
     txt_disbl_state_dep_id numeric, txt_disbl_permanently varchar(1), num_insert_trans_id numeric);
 RESET ROLE;
+
+-- The product configurator's reference data that the workflow designer lists: LOB directories
+-- (CONFSYS.CNFGTR_DIR_MSTR, db/410) of module M000004, their sub-directories and products, product
+-- properties (CNFGTR_NODE_DTLS: PROP_ID 36 multi-block, 37 parent product, 45 package), a
+-- product's first form, the underwriting product code of a product index, and the products a
+-- LOB's process leaves out. Reached unqualified through views in public, as Oracle's synonyms.
+-- confsys.cnfgtr_node_mstr and ins.cnfgtr_product_general_params are as in db/530 of the
+-- dbutil lookups (same definitions).
+SET ROLE confsys;
+CREATE TABLE IF NOT EXISTS confsys.cnfgtr_node_mstr (
+    nodeindx varchar(50) PRIMARY KEY,
+    nodename varchar(200),
+    nodecap  varchar(500)
+);
+CREATE TABLE IF NOT EXISTS confsys.cnfgtr_mod_node_map (modindx varchar(20), nodeindx varchar(50), show_product numeric);
+CREATE TABLE IF NOT EXISTS confsys.cnfgtr_dir_map (dirindx varchar(50), parentindx varchar(50));
+CREATE TABLE IF NOT EXISTS confsys.cnfgtr_dir_prod_map (dirindx varchar(50), nodeindx varchar(50));
+CREATE TABLE IF NOT EXISTS confsys.cnfgtr_node_dtls (nodeindx varchar(50), prop_id numeric, defval varchar(4000));
+CREATE TABLE IF NOT EXISTS confsys.cnfgtr_trans_prod_map (trnno varchar(50), nodeindx varchar(50));
+CREATE TABLE IF NOT EXISTS confsys.cnfgtr_frm_seq (trnno varchar(50), frmslno numeric, frmindx varchar(50));
+CREATE TABLE IF NOT EXISTS confsys.workflow_lob_prod_exclusion (txtlob_id varchar(50), nodeindx varchar(50),
+    txt_process_id varchar(50));
+RESET ROLE;
+SET ROLE ins;
+CREATE TABLE IF NOT EXISTS ins.uw_index_code_map (prodindex varchar(50), prodcode numeric);
+CREATE TABLE IF NOT EXISTS ins.cnfgtr_product_general_params (
+    txt_product_code varchar(10),
+    txt_param_key    varchar(100),
+    txt_param_value  varchar(4000),
+    num_applicable   numeric
+);
+RESET ROLE;
+CREATE OR REPLACE VIEW public.cnfgtr_node_mstr AS SELECT * FROM confsys.cnfgtr_node_mstr;
+CREATE OR REPLACE VIEW public.cnfgtr_mod_node_map AS SELECT * FROM confsys.cnfgtr_mod_node_map;
+CREATE OR REPLACE VIEW public.cnfgtr_dir_map AS SELECT * FROM confsys.cnfgtr_dir_map;
+CREATE OR REPLACE VIEW public.cnfgtr_dir_prod_map AS SELECT * FROM confsys.cnfgtr_dir_prod_map;
+CREATE OR REPLACE VIEW public.cnfgtr_node_dtls AS SELECT * FROM confsys.cnfgtr_node_dtls;
+CREATE OR REPLACE VIEW public.cnfgtr_trans_prod_map AS SELECT * FROM confsys.cnfgtr_trans_prod_map;
+CREATE OR REPLACE VIEW public.cnfgtr_frm_seq AS SELECT * FROM confsys.cnfgtr_frm_seq;
+CREATE OR REPLACE VIEW public.cnfgtr_dir_mstr AS SELECT * FROM confsys.cnfgtr_dir_mstr;
+CREATE OR REPLACE VIEW public.cnfgtr_priv_grp_prod_mop AS SELECT * FROM confsys.cnfgtr_priv_grp_prod_mop;
+GRANT ALL ON public.cnfgtr_node_mstr, public.cnfgtr_mod_node_map, public.cnfgtr_dir_map, public.cnfgtr_dir_prod_map,
+    public.cnfgtr_node_dtls, public.cnfgtr_trans_prod_map, public.cnfgtr_frm_seq, public.cnfgtr_dir_mstr,
+    public.cnfgtr_priv_grp_prod_mop TO ins, reins, confsys;

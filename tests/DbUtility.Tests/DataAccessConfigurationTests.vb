@@ -331,4 +331,75 @@ Partial Public Class DataAccessConfigurationTests
         Assert.Equal(1, objDAL.cfDeleteSpecialDependentState(strWF, "9501", "9502", strErr))
         Assert.Empty(objDAL.cfGetSpecialDependentStateDataTable(strWF, "9501").Rows.Cast(Of DataRow))
     End Sub
+
+    ' LOB DACLOB ("Dac Motor", sub-directory DACSUB) of module M000004 with products DACP1 and
+    ' DACP3 (code 9511, 9513) and, under DACSUB, DACP2 (9512); DACP3 is not shown. Group DBU_SALES
+    ' may use all three.
+    Friend Shared Sub DacProducts()
+        Dim strDelete As String() = {
+            "confsys.cnfgtr_dir_mstr WHERE dirindx IN ('DACLOB', 'DACSUB')", "confsys.cnfgtr_mod_node_map WHERE nodeindx LIKE 'DAC%'",
+            "confsys.cnfgtr_dir_map WHERE dirindx = 'DACSUB'", "confsys.cnfgtr_node_mstr WHERE nodeindx LIKE 'DACP%'",
+            "confsys.cnfgtr_dir_prod_map WHERE nodeindx LIKE 'DACP%'", "ins.uw_index_code_map WHERE prodindex LIKE 'DACP%'",
+            "confsys.cnfgtr_priv_grp_prod_mop WHERE prodindx LIKE 'DACP%'", "confsys.cnfgtr_node_dtls WHERE nodeindx LIKE 'DACP%'",
+            "confsys.cnfgtr_trans_prod_map WHERE trnno = 'DACT1'", "confsys.cnfgtr_frm_seq WHERE trnno = 'DACT1'",
+            "ins.cnfgtr_product_general_params WHERE txt_product_code = '9511'"}
+        For Each strItem As String In strDelete
+            Exec("DELETE FROM " & strItem)
+        Next
+        Exec("INSERT INTO confsys.cnfgtr_dir_mstr VALUES ('DACLOB', 'Dac Motor'), ('DACSUB', 'Dac Motor Sub')")
+        Exec("INSERT INTO confsys.cnfgtr_mod_node_map VALUES ('M000004', 'DACLOB', NULL), ('M000004', 'DACP1', 1), ('M000004', 'DACP2', 1), ('M000004', 'DACP3', 0)")
+        Exec("INSERT INTO confsys.cnfgtr_dir_map VALUES ('DACSUB', 'DACLOB')")
+        Exec("INSERT INTO confsys.cnfgtr_node_mstr VALUES ('DACP1', 'DacProd1', 'Dac product 1'), ('DACP2', 'DacProd2', 'Dac product 2'), ('DACP3', 'DacProd3', 'Dac product 3')")
+        Exec("INSERT INTO confsys.cnfgtr_dir_prod_map VALUES ('DACLOB', 'DACP1'), ('DACSUB', 'DACP2'), ('DACLOB', 'DACP3')")
+        Exec("INSERT INTO ins.uw_index_code_map VALUES ('DACP1', 9511), ('DACP2', 9512), ('DACP3', 9513)")
+        Exec("INSERT INTO confsys.cnfgtr_priv_grp_prod_mop VALUES ('DBU_SALES', 'DACP1', 'MOP1'), ('DBU_SALES', 'DACP2', 'MOP2'), ('DBU_SALES', 'DACP3', 'MOP1')")
+        Exec("INSERT INTO confsys.cnfgtr_node_dtls VALUES ('DACP1', 36, 'true'), ('DACP1', 37, 'DACP0'), ('DACP2', 45, 'TRUE'), ('DACP2', 36, 'false')")
+        Exec("INSERT INTO confsys.cnfgtr_trans_prod_map VALUES ('DACT1', 'DACP1')")
+        Exec("INSERT INTO confsys.cnfgtr_frm_seq VALUES ('DACT1', 2, 'DACF2'), ('DACT1', 1, 'DACF1')")
+        Exec("INSERT INTO ins.cnfgtr_product_general_params VALUES ('9511', 'DECLARATION_MODE', '2', 1)")
+    End Sub
+
+    <Fact>
+    Public Sub G08_GroupingAndMap()
+        Dim objDAL As New DataAccessClass()
+        Dim strErr As String = ""
+        Dim strWF As String = DacWorkflow(8)
+        DacProducts()
+        Exec("DELETE FROM confsys.workflow_lob_grp_workflow_map WHERE txt_grp_id LIKE 'DAC_G8%'")
+        Assert.Equal(1, objDAL.cfInsertGrouping("DAC_G8", "DACLOB", "9001", strWF, 0, When1, strErr))
+        Assert.Equal(0, objDAL.cfInsertGrouping("DAC_G8", "DACLOB", "9001", strWF, 0, When1, strErr))
+        Assert.Equal("This combination is already exists", strErr)
+        Dim rowGroup As DataRow = objDAL.cfGetGroupDetailsDataTable().Select("TXT_GRP_ID = 'DAC_G8'").Single()
+        Assert.Equal({"Dac Motor", "NEWPOLICY", "DAC_WF8"}, {rowGroup("DIRCAPTION"), rowGroup("TXT_PROCESS_NAME"), rowGroup("TXT_WORKFLOW_NAME")})
+        Assert.Equal("DAC_WF8", objDAL.cfGetWorkFlowName("DAC_G8", "DACLOB", "9001"))
+        Assert.Equal("", objDAL.cfGetWorkFlowName("DAC_G8", "DACLOB", "9002"))
+        Assert.Equal({"DACLOB"}, Rows(objDAL.cfGetLobForUserGroup("dac_g8"), "TXTLOB_ID"))
+        Assert.Equal({"9001"}, Rows(objDAL.cfGetProcessForUserGroup("DAC_G8"), "TXT_PROCESS_ID"))
+        Assert.Equal({"9001"}, Rows(objDAL.cfGetProcessForUserGroup("DAC_G8", "DACLOB"), "TXT_PROCESS_ID"))
+        Assert.Empty(objDAL.cfGetProcessForUserGroup("DAC_G8", "DACSUB").Rows.Cast(Of DataRow))
+        Assert.Equal({"9001"}, Rows(objDAL.cfGetNotificationWorkFlowProcessID(strWF, "DACLOB", "DAC_G8"), "TXT_PROCESS_ID"))
+        Assert.False(objDAL.cfProductfilterRequered("DAC_G8", "DACLOB", "9001"))
+
+        ' A Silverlight map with a page per product, then saved again with one product's page changed
+        ' and the other product left out.
+        Dim arrChild(2, 2) As String
+        arrChild(0, 0) = "" : arrChild(0, 1) = "http://sl/1" : arrChild(0, 2) = "9511"
+        arrChild(1, 0) = "" : arrChild(1, 1) = "http://sl/2" : arrChild(1, 2) = "9512"
+        Assert.Equal(1, objDAL.cfSaveGrouping("DAC_G8S", "DACLOB", "9001", strWF, 0, When1, strErr, True, arrChild, ""))
+        Dim strMap As String = objDAL.cfGetMapID("DAC_G8S", "DACLOB", "9001")
+        Assert.NotEqual("", strMap)
+        Assert.True(objDAL.cfProductfilterRequered("DAC_G8S", "DACLOB", "9001"))
+        Assert.Equal({"Dac product 1:http://sl/1", "Dac product 2:http://sl/2"}, objDAL.cfGetGroupChildDetailsDataTable(strMap).Rows.Cast(Of DataRow).Select(Function(r) r("NODECAP").ToString() & ":" & r("TXT_SILVERLIGHT_URL").ToString()).OrderBy(Function(x) x))
+        Assert.Equal("http://sl/2", objDAL.cfGetSilverLightURL("DAC_G8S", "DACLOB", "9001", "DACP2"))
+        Assert.Equal("", objDAL.cfGetSilverLightURL("DAC_G8", "DACLOB", "9001", "DACP2"))
+        Assert.StartsWith("http://sl/", objDAL.cfGetSilverLightURLWWithMapID(strMap))
+        Dim arrAgain(1, 2) As String
+        arrAgain(0, 0) = strMap : arrAgain(0, 1) = "http://sl/1b" : arrAgain(0, 2) = "9511"
+        Assert.Equal(1, objDAL.cfSaveGrouping("DAC_G8S", "DACLOB", "9001", strWF, 0, When2, strErr, True, arrAgain, strMap))
+        Assert.Equal({"Dac product 1:http://sl/1b"}, objDAL.cfGetGroupChildDetailsDataTable(strMap).Rows.Cast(Of DataRow).Select(Function(r) r("NODECAP").ToString() & ":" & r("TXT_SILVERLIGHT_URL").ToString()))
+
+        Assert.Equal(1, objDAL.cfDeleteGrouping(strMap, strErr))
+        Assert.Equal("", objDAL.cfGetMapID("DAC_G8S", "DACLOB", "9001"))
+        Assert.Equal("", objDAL.cfGetSilverLightURLWWithMapID(strMap))
+    End Sub
 End Class
