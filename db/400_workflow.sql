@@ -41,7 +41,8 @@ CREATE TABLE IF NOT EXISTS confsys.workflow_wf_state_page_map (txt_workflow_id v
     txt_page_param_id varchar(50), txt_workflow_comp_id varchar(50), num_insert_trans_id numeric, dat_insert_date timestamp);
 CREATE TABLE IF NOT EXISTS confsys.workflow_notification_config (txt_notifi_grp_id varchar(1000), txt_state_id numeric,
     txt_workflow_id varchar(50), txt_notifi_msg varchar(2000), txt_email_msg varchar(2000), txt_sms_msg varchar(2000),
-    txt_back_notif_reqd varchar(10), txt_state_owner numeric, num_insert_trans_id numeric, dat_insert_date timestamp);
+    txt_back_notif_reqd varchar(10), txt_state_owner numeric, num_insert_trans_id numeric, dat_insert_date timestamp,
+    num_modify_trans_id numeric, dat_modify_date timestamp);
 CREATE TABLE IF NOT EXISTS confsys.workflow_state_notification (txt_workflow_id varchar(50), txt_state_id numeric,
     num_mailsms numeric, num_oncomplete numeric, num_onrepeate numeric, num_is_customer numeric, txt_to_mailid varchar(2000),
     txt_message_body varchar(4000), txt_subject varchar(500), txt_attachment_doc varchar(500), txt_message_mode varchar(50));

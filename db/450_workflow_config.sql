@@ -70,7 +70,7 @@ CREATE TABLE IF NOT EXISTS confsys.workflow_lob_prod_exclusion (txtlob_id varcha
     txt_process_id varchar(50));
 RESET ROLE;
 SET ROLE ins;
-CREATE TABLE IF NOT EXISTS ins.uw_index_code_map (prodindex varchar(50), prodcode numeric);
+CREATE TABLE IF NOT EXISTS ins.uw_index_code_map (prodindex varchar(50), prodcode varchar(10));
 CREATE TABLE IF NOT EXISTS ins.cnfgtr_product_general_params (
     txt_product_code varchar(10),
     txt_param_key    varchar(100),

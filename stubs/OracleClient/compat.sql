@@ -41,3 +41,14 @@ END $$;
 -- "TO_DATE(DT_NOTIFICATION_DATE,'DD/MM/YYYY')": the date cut to what the mask holds.
 CREATE OR REPLACE FUNCTION public.to_date(timestamp, text)
 RETURNS timestamp LANGUAGE sql IMMUTABLE AS $$ SELECT oracle.to_date(pg_catalog.to_char($1, $2), $2) $$;
+-- Oracle compares a number with a character value as numbers, e.g. cfGetSilverLightURL's
+-- "NUM_PRODUCT_CODE = (SELECT PRODCODE ...)" (a numeric code against the varchar product code).
+-- Only this order: a varchar on the left would take literals ('x') away from text's =.
+CREATE OR REPLACE FUNCTION public.ora_numeric_eq_varchar(numeric, varchar)
+RETURNS boolean LANGUAGE sql IMMUTABLE AS $$ SELECT $1 = $2::numeric $$;
+DO $$
+BEGIN
+  IF NOT EXISTS (SELECT FROM pg_operator WHERE oprname = '=' AND oprleft = 'numeric'::regtype AND oprright = 'varchar'::regtype) THEN
+    CREATE OPERATOR public.= (LEFTARG = numeric, RIGHTARG = varchar, FUNCTION = public.ora_numeric_eq_varchar);
+  END IF;
+END $$;

@@ -234,7 +234,7 @@ Partial Public Class DataAccessConfigurationTests
         DacStates()
         Exec("DELETE FROM confsys.workflow_master WHERE txt_workflow_id = @p0 OR txt_workflow_name = @p1", strID, "DAC_WF" & n)
         Exec("INSERT INTO confsys.workflow_master (txt_workflow_id, txt_workflow_name, txt_workflow_caption) VALUES (@p0, @p1, @p2)", strID, "DAC_WF" & n, "Dac workflow " & n)
-        For Each strTable As String In {"workflow_state_dependency_rule", "workflow_app_rej_stat_dep_rule", "workflow_comp_state_dep_rule", "workflow_imd_state_dep_rule", "workflow_special_dep_rule"}
+        For Each strTable As String In {"workflow_state_dependency_rule", "workflow_app_rej_stat_dep_rule", "workflow_comp_state_dep_rule", "workflow_imd_state_dep_rule", "workflow_special_dep_rule", "workflow_notification_config", "workflow_state_notification"}
             Exec("DELETE FROM confsys." & strTable & " WHERE txt_workflow_id = @p0", strID)
         Next
         Return strID
@@ -401,5 +401,84 @@ Partial Public Class DataAccessConfigurationTests
         Assert.Equal(1, objDAL.cfDeleteGrouping(strMap, strErr))
         Assert.Equal("", objDAL.cfGetMapID("DAC_G8S", "DACLOB", "9001"))
         Assert.Equal("", objDAL.cfGetSilverLightURLWWithMapID(strMap))
+    End Sub
+
+    <Fact>
+    Public Sub G09_ProductReferenceAndExclusions()
+        Dim objDAL As New DataAccessClass()
+        Dim strErr As String = ""
+        Dim strWF As String = DacWorkflow(9)
+        DacProducts()
+        Dim arrLOB As String() = Rows(objDAL.cfGetLOBDataTable(), "DIRINDX")
+        Assert.Contains("DACLOB", arrLOB)
+        Assert.DoesNotContain("DACSUB", arrLOB)
+        Assert.Contains("DBU_SALES", Rows(objDAL.cfGetGroupDataTable(), "GRPID"))
+        Assert.Equal({"DACP1:9511", "DACP2:9512"}, objDAL.cfGetProductDataTable("DACLOB", "DBU_SALES").Rows.Cast(Of DataRow).Select(Function(r) r("NODEINDX").ToString() & ":" & r("PRODCODE").ToString()))
+        Assert.Empty(objDAL.cfGetProductDataTable("DACLOB", "DBU_UW").Rows.Cast(Of DataRow))
+        Assert.Equal("DACP0", objDAL.cfGetParentProduct("DACP1"))
+        Assert.Equal("", objDAL.cfGetParentProduct("DACP2"))
+        Assert.Equal("9512", objDAL.cfGetProductCode("DACP2"))
+        Assert.Equal("DACP2", objDAL.cfGetProductIndex("9512"))
+        Assert.Equal("", objDAL.cfGetProductIndex("1"))
+        Assert.Equal("DACF1", objDAL.cfGetFormIndex("DACP1"))
+        Assert.True(objDAL.cfIsMultiBlock("DACP1"))
+        Assert.False(objDAL.cfIsMultiBlock("DACP2"))
+        Assert.Equal(2, objDAL.cfProductDeclMode("DACP1"))
+        Assert.Equal(0, objDAL.cfProductDeclMode("DACP2"))
+        Assert.True(objDAL.IsPackageProduct("DACP2"))
+        Assert.False(objDAL.IsPackageProduct("DACP1"))
+        Assert.Equal({"DACLOB"}, Rows(objDAL.cfGetLOBIndxFromLOBName("dac motor"), "DIRINDX"))
+        Assert.Equal({"MOP2"}, Rows(objDAL.cfGetWorkFlowModeOfOperation("DBU_SALES", "DACP2"), "MOPID"))
+
+        Exec("DELETE FROM confsys.workflow_lob_grp_workflow_map WHERE txt_grp_id = 'DAC_G9'")
+        Exec("INSERT INTO confsys.workflow_lob_grp_workflow_map (txt_grp_id, txtlob_id, txt_process_id, txt_workflow_id) VALUES ('DAC_G9', 'DACLOB', '9001', @p0)", strWF)
+        Assert.True(objDAL.cfUpdateProcessLOBWiseExcludedProducts("9001", "DACLOB", "DACP1,DACP3,", strErr))
+        Dim dtExcluded As DataTable = objDAL.cfGetProcessLOBWiseExcludedProducts("DACLOB", "DBU_SALES")
+        Assert.Equal({"DACP1:DACP1", "DACP2:"}, dtExcluded.Rows.Cast(Of DataRow).Select(Function(r) r("NODEINDX").ToString() & ":" & r("NODE_INDEX").ToString()))
+        Assert.Equal("DACP1,DACP3", objDAL.cfGetProcessLOBWiseExcludedProdList("DAC_WF9", "DACLOB", "DAC_G9"))
+        Assert.Equal("", objDAL.cfGetProcessLOBWiseExcludedProdList("DAC_WF9", "DACLOB", "DAC_G8"))
+        Assert.True(objDAL.cfUpdateProcessLOBWiseExcludedProducts("9001", "DACLOB", "", strErr))
+        Assert.Equal("", objDAL.cfGetProcessLOBWiseExcludedProdList("DAC_WF9", "DACLOB", "DAC_G9"))
+    End Sub
+
+    <Fact>
+    Public Sub G10_GroupNotificationConfig()
+        Dim objDAL As New DataAccessClass()
+        Dim strErr As String = ""
+        Dim strWF As String = DacWorkflow(10)
+        Assert.Equal(1, objDAL.cfInsertNotification("DAC_GA", "9501", strWF, "Approve", "Mail", "Sms", "1", "1", 0, When1, strErr))
+        Assert.Equal(1, objDAL.cfInsertNotification("DAC_GB", "9502", strWF, "Check", "", "", "1", "0", 0, When1, strErr))
+        Assert.Equal(0, objDAL.cfInsertNotification("DAC_GX", "9501", strWF, "Again", "", "", "1", "1", 0, When1, strErr))
+        Assert.Equal("This combination is already exists", strErr)
+        Assert.Equal({"Dac one:DAC_GA", "Dac two:DAC_GB"}, objDAL.cfGetNotificationDetailsDataTable().Select("TXT_WORKFLOW_NAME = 'DAC_WF10'").Select(Function(r) r("TXT_STATE_DISPLAY_NAME").ToString() & ":" & r("TXT_NOTIFI_GRP_ID").ToString()))
+        Assert.True(objDAL.cfOwnerOfWorkflowStateExists(strWF, "Dac one"))
+        Assert.False(objDAL.cfOwnerOfWorkflowStateExists(strWF, "Dac two"))
+        Assert.True(objDAL.cfOwnerOfAnyOtherStateExists(strWF, "Dac two"))
+        Assert.False(objDAL.cfOwnerOfAnyOtherStateExists(strWF, "Dac one"))
+        Assert.True(objDAL.cfOwnerOfAnyStateExists(strWF))
+        Assert.True(objDAL.cfModifierOfWorkflowStateExists(strWF, "Dac two"))
+        Assert.False(objDAL.cfModifierOfWorkflowStateExists(strWF, "Dac one"))
+        Assert.True(objDAL.cfModifierOfAnyOtherStateExists(strWF, "Dac one"))
+        Assert.False(objDAL.cfModifierOfAnyOtherStateExists(strWF, "Dac two"))
+        Assert.True(objDAL.cfModifierOfAnyStateExists(strWF))
+
+        Assert.Equal(1, objDAL.cfUpdateWorkflowNotification("DAC_GC", "9501", strWF, "Approve now", "", "", "1", "1", 0, When2, strErr))
+        Assert.Equal({"DAC_GC"}, Rows(objDAL.cfGetNotificationWorkFlowDetails(strWF, "9501"), "TXT_NOTIFI_GRP_ID"))
+        Assert.Empty(objDAL.cfGetNotificationWorkFlowDetails(strWF, "9502").Rows.Cast(Of DataRow))
+        Assert.Equal({"1"}, Rows(objDAL.cfGetNotificationStatusForWF(strWF), "TXT_BACK_NOTIF_REQD"))
+        Assert.True(objDAL.cfISBackNotificationEnabledForWorkFlow("DAC_WF10"))
+        Assert.Equal(1, objDAL.cfUpdateNotifReqForWF(strWF, "0", strErr))
+        Assert.Equal({"0"}, Rows(objDAL.cfGetNotificationStatusForWF(strWF), "TXT_BACK_NOTIF_REQD"))
+        Assert.False(objDAL.cfISBackNotificationEnabledForWorkFlow("DAC_WF10"))
+        Dim strID As String = NewTransaction("DAC_WF10")
+        Assert.Equal({"DAC_S1", "DAC_S2"}, Rows(objDAL.cfGetStateforNotificationFetchToEnable(strID), "TXT_STATE_NAME").OrderBy(Function(x) x))
+
+        ' The owner's state goes only after the other groups' states.
+        Assert.Equal(0, objDAL.cfDeleteNotification("DAC_GC", "Dac one", strWF, "1", strErr))
+        Assert.Equal("Before deleting state with owner group delete states with non-owner groups first.", strErr)
+        Assert.True(objDAL.cfOwnerOfAnyStateExists(strWF))
+        Assert.Equal(1, objDAL.cfDeleteNotification("DAC_GB", "Dac two", strWF, "0", strErr))
+        Assert.Equal(1, objDAL.cfDeleteNotification("DAC_GC", "Dac one", strWF, "1", strErr))
+        Assert.False(objDAL.cfOwnerOfAnyStateExists(strWF))
     End Sub
 End Class
