@@ -30,6 +30,8 @@ CREATE TABLE IF NOT EXISTS confsys.workflow_special_rule_mapping (txt_mapping_id
     txt_dependent_id2 numeric, txt_operator varchar(20), txt_mapping_display_msg varchar(2000), dat_insert_date timestamp);
 
 RESET ROLE;
+CREATE OR REPLACE VIEW public.workflow_master AS SELECT * FROM confsys.workflow_master;
+GRANT ALL ON public.workflow_master TO ins, reins, confsys;
 CREATE OR REPLACE VIEW public.workflow_special_dep_rule AS SELECT * FROM confsys.workflow_special_dep_rule;
 GRANT ALL ON public.workflow_special_dep_rule TO ins, reins, confsys;
 CREATE OR REPLACE VIEW public.workflow_lob_grp_workflow_map AS SELECT * FROM confsys.workflow_lob_grp_workflow_map;

@@ -481,4 +481,36 @@ Partial Public Class DataAccessConfigurationTests
         Assert.Equal(1, objDAL.cfDeleteNotification("DAC_GC", "Dac one", strWF, "1", strErr))
         Assert.False(objDAL.cfOwnerOfAnyStateExists(strWF))
     End Sub
+
+    <Fact>
+    Public Sub G11_StateMailAndSmsConfig()
+        Dim objDAL As New DataAccessClass()
+        Dim strErr As String = ""
+        Dim strWF As String = DacWorkflow(11)
+        Assert.Equal(1, objDAL.cfInsertStateNotification("9501", strWF, 1, 0, 0, "a@dac.test", "Body A", "Subject A", "", 0, "Normal", 0, When1, strErr))
+        Assert.Equal(1, objDAL.cfInsertStateNotification("9501", strWF, 1, 0, 1, "", "Sms A", "", "", 1, "Normal", 0, When1, strErr))
+        Assert.Equal(1, objDAL.cfInsertStateNotification("9501", strWF, 1, 0, 0, "b@dac.test", "Approve", "Subject B", "", 0, "Approval", 0, When1, strErr))
+        Assert.Equal(1, objDAL.cfInsertStateNotification("9502", strWF, 1, 0, 0, "d@dac.test", "Body D", "Subject D", "", 0, "Normal", 0, When1, strErr))
+        Assert.Equal(0, objDAL.cfInsertStateNotification("9501", strWF, 0, 1, 0, "x@dac.test", "Again", "", "", 0, "Normal", 0, When1, strErr))
+        Assert.Equal("This combination already exists", strErr)
+        Assert.Equal({"a@dac.test", "b@dac.test", "d@dac.test"}, objDAL.cfGetStateNotificationDetailsDataTable(0).Select("TXT_WORKFLOW_NAME = 'DAC_WF11'").Select(Function(r) r("TXT_TO_MAILID").ToString()).OrderBy(Function(x) x))
+        Assert.Equal({"Sms A"}, objDAL.cfGetStateNotificationDetailsDataTable(1).Select("TXT_WORKFLOW_NAME = 'DAC_WF11'").Select(Function(r) r("TXT_MESSAGE_BODY").ToString()))
+        Assert.Equal(1, objDAL.cfUpdateWorkflowStateNotification("9501", strWF, 0, 1, 0, "c@dac.test", "Body C", "Subject C", "", 0, "Normal", 0, When2, strErr))
+
+        Dim strID As String = NewTransaction("DAC_WF11")
+        Assert.Equal({"c@dac.test"}, Rows(objDAL.cfGetStateNotificationDetails(strID, "DAC_S1", 0), "TXT_TO_MAILID"))
+        Assert.Equal({"Sms A"}, Rows(objDAL.cfGetStateNotificationDetails(strID, "DAC_S1", 1), "TXT_MESSAGE_BODY"))
+        Assert.Equal({"b@dac.test"}, Rows(objDAL.cfGetStateNotificationDetailsForApproval(strID, "DAC_S1", 0), "TXT_TO_MAILID"))
+        Assert.Empty(objDAL.cfGetStateNotificationDetails(strID, "DAC_S2", 1).Rows.Cast(Of DataRow))
+        ' DAC_S1 completes DAC_S2 with it: the mail of DAC_S2 goes too.
+        Exec("INSERT INTO confsys.workflow_comp_state_dep_rule (txt_state_id, txt_comp_state_dep_id, txt_workflow_id, txt_on_complete) VALUES (9501, 9502, @p0, 0)", strWF)
+        Assert.Equal({"d@dac.test"}, Rows(objDAL.cfGetCompleteStateDetails(strID, "DAC_S1"), "TXT_TO_MAILID"))
+        Assert.Empty(objDAL.cfGetCompleteStateDetails(strID, "DAC_S2").Rows.Cast(Of DataRow))
+
+        Assert.Equal(1, objDAL.cfDeleteStateNotification("Dac one", "DAC_WF11", 0, strErr))
+        Assert.Empty(objDAL.cfGetStateNotificationDetails(strID, "DAC_S1", 0).Rows.Cast(Of DataRow))
+        Assert.Equal({"b@dac.test"}, Rows(objDAL.cfGetStateNotificationDetailsForApproval(strID, "DAC_S1", 0), "TXT_TO_MAILID"))
+        Assert.Equal(1, objDAL.cfDeleteStateApprovalNotification("Dac one", "DAC_WF11", 0, strErr))
+        Assert.Empty(objDAL.cfGetStateNotificationDetailsForApproval(strID, "DAC_S1", 0).Rows.Cast(Of DataRow))
+    End Sub
 End Class
