@@ -92,3 +92,24 @@ CREATE OR REPLACE VIEW public.cnfgtr_priv_grp_prod_mop AS SELECT * FROM confsys.
 GRANT ALL ON public.cnfgtr_node_mstr, public.cnfgtr_mod_node_map, public.cnfgtr_dir_map, public.cnfgtr_dir_prod_map,
     public.cnfgtr_node_dtls, public.cnfgtr_trans_prod_map, public.cnfgtr_frm_seq, public.cnfgtr_dir_mstr,
     public.cnfgtr_priv_grp_prod_mop TO ins, reins, confsys;
+
+-- A LOB's approval condition, a state's approval requests kept open (1) or suppressed (0) per
+-- workflow, and which roles see only their own transactions (or, for an intermediary with
+-- NUM_CAN_PARENT_VIEW_TRANS, also those of its child intermediaries' users).
+SET ROLE confsys;
+CREATE TABLE IF NOT EXISTS confsys.workflow_appr_cond (txt_dir_indx varchar(50), txt_appr_cond varchar(4000),
+    num_insert_trans_id numeric, dat_insert_date timestamp, num_modify_trans_id numeric, dat_modify_date timestamp);
+CREATE TABLE IF NOT EXISTS confsys.workflow_approval_open_state (txt_workflow_id varchar(50), txt_state_id numeric,
+    num_aprv_open_suppress_state numeric, num_insert_trans_id numeric, num_modify_trans_id numeric,
+    dat_insert_date timestamp, dat_modify_date timestamp);
+CREATE TABLE IF NOT EXISTS confsys.wf_rolebased_trans_restriction (txt_workflow_role varchar(50),
+    num_is_restricted_trans numeric, num_can_parent_view_trans numeric);
+-- A user's category (INTERMEDIARY, ...) and code.
+CREATE TABLE IF NOT EXISTS confsys.cnfgtr_user_dtls (userid varchar(50), category varchar(50), code varchar(50));
+RESET ROLE;
+SET ROLE ins;
+CREATE TABLE IF NOT EXISTS ins.genmst_intermediary (txt_intermediary_cd varchar(50), txt_parent_intermediary_cd varchar(50));
+RESET ROLE;
+CREATE OR REPLACE VIEW public.wf_rolebased_trans_restriction AS SELECT * FROM confsys.wf_rolebased_trans_restriction;
+CREATE OR REPLACE VIEW public.cnfgtr_user_dtls AS SELECT * FROM confsys.cnfgtr_user_dtls;
+GRANT ALL ON public.wf_rolebased_trans_restriction, public.cnfgtr_user_dtls TO ins, reins, confsys;

@@ -513,4 +513,58 @@ Partial Public Class DataAccessConfigurationTests
         Assert.Equal(1, objDAL.cfDeleteStateApprovalNotification("Dac one", "DAC_WF11", 0, strErr))
         Assert.Empty(objDAL.cfGetStateNotificationDetailsForApproval(strID, "DAC_S1", 0).Rows.Cast(Of DataRow))
     End Sub
+
+    <Fact>
+    Public Sub G12_ApprovalConditionsSuppressOpenAndViewRestriction()
+        Dim objDAL As New DataAccessClass()
+        Dim strErr As String = ""
+        Dim strWF As String = DacWorkflow(12)
+        DacProducts()
+        Exec("DELETE FROM confsys.workflow_appr_cond WHERE txt_dir_indx LIKE 'DAC%'")
+        Assert.Equal(1, objDAL.cfInsertLOBApprCondDataTable("DACLOB", "SI > 100", 0, When1, strErr))
+        Assert.Equal(1, objDAL.cfInsertLOBApprCondDataTable("DACSUB", "SI > 200", 0, When1, strErr))
+        Assert.Equal(0, objDAL.cfInsertLOBApprCondDataTable("DACLOB", "SI > 300", 0, When1, strErr))
+        Assert.Equal("Approval Condition for this LOB is already defined", strErr)
+        Assert.Equal(1, objDAL.cfUpdateLOBApprCondDataTable("DACSUB", "SI > 250", 0, When2, strErr))
+        Assert.Equal({"Dac Motor Sub:SI > 250", "Dac Motor:SI > 100"}, objDAL.cfGetLOBApprCondDataTable().Select("DIRINDX LIKE 'DAC*'").Select(Function(r) r("DIRCAPTION").ToString() & ":" & r("TXT_APPR_COND").ToString()).OrderBy(Function(x) x, StringComparer.Ordinal))
+
+        ' Approval requests of a transaction's proposal are kept open at DAC_S1 and closed at DAC_S2.
+        Assert.Equal(1, objDAL.cfInsertStateApprovalSuppressOpenDetails(strWF, "9501", "1", 0, When1, strErr))
+        Assert.Equal(1, objDAL.cfInsertStateApprovalSuppressOpenDetails(strWF, "9502", "1", 0, When1, strErr))
+        Assert.Equal(1, objDAL.cfInsertStateApprovalSuppressOpenDetails(strWF, "9502", "0", 0, When2, strErr))
+        Dim dtOpen As DataTable = objDAL.cfGetStateApprovalSuppressOpenDetails(strWF, "'DAC_S1','DAC_S2','DAC_S3'")
+        Assert.Equal({"Dac one:1", "Dac three:", "Dac two:0"}, dtOpen.Rows.Cast(Of DataRow).Select(Function(r) r("TXT_STATE_DISPLAY_NAME").ToString() & ":" & r("NUM_APRV_OPEN_SUPPRESS_STATE").ToString()).OrderBy(Function(x) x, StringComparer.Ordinal))
+        Dim strID As String = NewTransaction("DAC_WF12")
+        objDAL.csGUIDLinkIDMapping(strID, "DACR" & strID, "DAC_S1", "")
+        Exec("DELETE FROM ins.cnfgtr_request WHERE trans_no LIKE 'DACR%'")
+        Exec("INSERT INTO ins.cnfgtr_request (requestid, trans_no, request_status) VALUES (9512, @p0, 'I'), (9513, 'DACR-other', 'I')", "DACR" & strID)
+        Dim Status As Func(Of String) = Function() New DataObjectClass().getSQLDataRow("SELECT string_agg(request_status, ',' ORDER BY requestid) FROM ins.cnfgtr_request WHERE trans_no LIKE 'DACR%'")(0).ToString()
+        Assert.True(objDAL.cfSuppressOpenApprovalState(strID, "DAC_S2", ""))
+        Assert.Equal("A,I", Status())
+        Assert.False(objDAL.cfSuppressOpenApprovalState(strID, "DAC_S1", "DACR" & strID))
+        Assert.Equal("I,I", Status())
+        Assert.False(objDAL.cfSuppressOpenApprovalState(strID, "DAC_S3", ""))
+        Assert.Equal(1, objDAL.cfDeleteStateApprovalSuppressOpenDetails(strWF, "9502", strErr))
+        Assert.Equal("", objDAL.cfGetStateApprovalSuppressOpenDetails(strWF, "'DAC_S2'").Rows(0)("NUM_APRV_OPEN_SUPPRESS_STATE").ToString())
+
+        ' Role DAC_AGENTS sees only its own transactions, an intermediary also its children's.
+        Exec("DELETE FROM confsys.wf_rolebased_trans_restriction WHERE txt_workflow_role LIKE 'DAC_%'")
+        Exec("DELETE FROM confsys.cnfgtr_user_dtls WHERE userid LIKE 'DBU_U%'")
+        Exec("DELETE FROM ins.genmst_intermediary WHERE txt_intermediary_cd LIKE 'DACI%'")
+        Exec("INSERT INTO confsys.cnfgtr_user_dtls VALUES ('DBU_U1', 'INTERMEDIARY', 'DACI2')")
+        Exec("INSERT INTO ins.genmst_intermediary VALUES ('DACI2', 'DACI1'), ('DACI1', NULL)")
+        Assert.Equal("1", objDAL.cfUpdateorInsertTransactionRestriction("DAC_AGENTS", 1, 1, 0))
+        Assert.Equal("1", objDAL.cfUpdateorInsertTransactionRestriction("DAC_CLERKS", 0, 0, 0))
+        Assert.Equal(" Record already exists", objDAL.cfUpdateorInsertTransactionRestriction("DAC_AGENTS", 1, 0, 0))
+        Assert.Equal({"DAC_AGENTS:Y:Y", "DAC_CLERKS:N:N"}, objDAL.cfGetTransactionRestriction().Select("TXT_WORKFLOW_ROLE LIKE 'DAC_*'").Select(Function(r) String.Join(":", r.ItemArray)).OrderBy(Function(x) x))
+        Assert.True(objDAL.IsAuthorized2Viewtransaction("DBU_U1", "DACI2", "dac_agents", "Intermediary", strID))
+        Assert.True(objDAL.IsAuthorized2Viewtransaction("OTHER", "DACI1", "DAC_AGENTS", "INTERMEDIARY", strID))
+        Assert.False(objDAL.IsAuthorized2Viewtransaction("OTHER", "DACI3", "DAC_AGENTS", "INTERMEDIARY", strID))
+        Assert.True(objDAL.IsAuthorized2Viewtransaction("OTHER", "DACI3", "DAC_CLERKS", "INTERMEDIARY", strID))
+        Assert.Equal("1", objDAL.cfUpdateorInsertTransactionRestriction("DAC_AGENTS", 1, 0, 1))
+        Assert.Equal({"DAC_AGENTS:Y:N"}, objDAL.cfGetTransactionRestriction().Select("TXT_WORKFLOW_ROLE = 'DAC_AGENTS'").Select(Function(r) String.Join(":", r.ItemArray)))
+        Assert.Equal(1, objDAL.cfDeleteTransactionRestriction("DAC_AGENTS", 1, 0))
+        Assert.True(objDAL.IsAuthorized2Viewtransaction("OTHER", "DACI3", "DAC_AGENTS", "INTERMEDIARY", strID))
+        Assert.Equal({"DAC_CLERKS"}, objDAL.cfGetTransactionRestriction().Select("TXT_WORKFLOW_ROLE LIKE 'DAC_*'").Select(Function(r) r(0).ToString()))
+    End Sub
 End Class
