@@ -4,7 +4,8 @@
 -- cnfgtr_decoder. Idempotent. No rows: the tests insert their own.
 CREATE TABLE IF NOT EXISTS confsys.cnfgtr_user_mstr (
     userid    varchar(50) PRIMARY KEY,
-    upassword varchar(200)
+    upassword varchar(200),
+    role_type varchar(20)
 );
 CREATE OR REPLACE VIEW public.cnfgtr_user_mstr AS SELECT * FROM confsys.cnfgtr_user_mstr;
 GRANT ALL ON public.cnfgtr_user_mstr TO ins, reins, confsys;

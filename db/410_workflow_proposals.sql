@@ -9,8 +9,11 @@ CREATE TABLE IF NOT EXISTS ins.gen_prop_information_tab (num_reference_number va
     num_service_tax numeric, num_stamp_duty numeric, num_total_premium numeric, num_terrorism_premium numeric,
     num_endorsement_premium numeric, num_endorsement_service_tax numeric, num_endorsement_stamp_duty numeric,
     num_endorsement_erf_amount numeric, num_endorsement_terrorism_prem numeric, num_erf_amount numeric,
-    num_net_od_premium numeric, num_net_tp_premium numeric, num_od_loading_rate numeric, num_tp_loading_rate numeric);
-CREATE TABLE IF NOT EXISTS ins.cnfgtr_d_all_transactions (trans_id varchar(50), status varchar(20), active_flag varchar(1));
+    num_net_od_premium numeric, num_net_tp_premium numeric, num_od_loading_rate numeric, num_tp_loading_rate numeric,
+    txt_customer_id varchar(50), txt_quotation_number varchar(50), num_covernote_no numeric, txt_modeofoperation varchar(50),
+    dat_policy_eff_fromdate timestamp);
+CREATE TABLE IF NOT EXISTS ins.cnfgtr_d_all_transactions (trans_id varchar(50), status varchar(20), active_flag varchar(1),
+    trans_date timestamp, prod_indx varchar(50));
 CREATE TABLE IF NOT EXISTS ins.cnfgtr_request (requestid numeric, trans_no varchar(50), txt_deal_id varchar(50),
     grpid varchar(50), forwardedgprid varchar(50), request_status varchar(1), remarks varchar(2000),
     txt_workflow_appr_guid varchar(50), approveduserid varchar(50), isapprovedandmodify varchar(1),

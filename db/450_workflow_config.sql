@@ -104,12 +104,66 @@ CREATE TABLE IF NOT EXISTS confsys.workflow_approval_open_state (txt_workflow_id
     dat_insert_date timestamp, dat_modify_date timestamp);
 CREATE TABLE IF NOT EXISTS confsys.wf_rolebased_trans_restriction (txt_workflow_role varchar(50),
     num_is_restricted_trans numeric, num_can_parent_view_trans numeric);
--- A user's category (INTERMEDIARY, ...) and code.
-CREATE TABLE IF NOT EXISTS confsys.cnfgtr_user_dtls (userid varchar(50), category varchar(50), code varchar(50));
+-- A user's name, mail, category (INTERMEDIARY, ...) and code (the intermediary's or employee's).
+CREATE TABLE IF NOT EXISTS confsys.cnfgtr_user_dtls (userid varchar(50), username varchar(200), txt_email varchar(200),
+    code varchar(20), category varchar(50));
 RESET ROLE;
 SET ROLE ins;
-CREATE TABLE IF NOT EXISTS ins.genmst_intermediary (txt_intermediary_cd varchar(50), txt_parent_intermediary_cd varchar(50));
+CREATE TABLE IF NOT EXISTS ins.genmst_intermediary (txt_intermediary_cd varchar(20), txt_mobile varchar(20),
+    txt_email varchar(200), txt_intermediary_name varchar(200), txt_parent_intermediary_cd varchar(20));
 RESET ROLE;
 CREATE OR REPLACE VIEW public.wf_rolebased_trans_restriction AS SELECT * FROM confsys.wf_rolebased_trans_restriction;
 CREATE OR REPLACE VIEW public.cnfgtr_user_dtls AS SELECT * FROM confsys.cnfgtr_user_dtls;
 GRANT ALL ON public.wf_rolebased_trans_restriction, public.cnfgtr_user_dtls TO ins, reins, confsys;
+
+-- What the proposal, policy, claim and deal lookups read besides the proposal tables of db/410:
+-- configurator parameters, the statuses a mode of operation works on, claims and their details,
+-- a proposal's clauses and conditions (saved from their temp copies), deals with their
+-- intermediaries, sub-users, verticals, employees and offices. Codes the code quotes are text.
+SET ROLE confsys;
+CREATE TABLE IF NOT EXISTS confsys.cnfgtr_parameter_table (
+    param_code  varchar(100) PRIMARY KEY,
+    param_value varchar(4000)
+);
+RESET ROLE;
+SET ROLE ins;
+CREATE TABLE IF NOT EXISTS ins.cnfgtr_modeoper_status (txt_product_code varchar(10), txt_modeoperation varchar(50),
+    txt_status varchar(20));
+CREATE TABLE IF NOT EXISTS ins.distribution_channel_tab (num_reference_number varchar(50), dat_reference_date timestamp,
+    txt_intermediary_code varchar(20));
+CREATE TABLE IF NOT EXISTS ins.claim_info (num_claim_no numeric, num_update_no numeric, txt_policy_no_char varchar(50),
+    num_net_loss numeric);
+CREATE TABLE IF NOT EXISTS ins.claim_info_details (num_claim_no numeric, num_update_no numeric, num_claimed_amount numeric);
+CREATE TABLE IF NOT EXISTS ins.clause_details_tab (num_reference_number varchar(50), dat_reference_date timestamp,
+    txt_clause_code varchar(50), txt_clause_desc varchar(4000));
+CREATE TABLE IF NOT EXISTS ins.clause_details_temp (num_reference_number varchar(50), dat_reference_date timestamp,
+    txt_clause_code varchar(50), txt_clause_desc varchar(4000));
+CREATE TABLE IF NOT EXISTS ins.condition_details_tab (num_reference_number varchar(50), dat_reference_date timestamp,
+    txt_condition_code varchar(50), txt_condition_desc varchar(4000));
+CREATE TABLE IF NOT EXISTS ins.condition_details_temp (num_reference_number varchar(50), dat_reference_date timestamp,
+    txt_condition_code varchar(50), txt_condition_desc varchar(4000));
+CREATE TABLE IF NOT EXISTS ins.gen_deal_details (txt_deal_id varchar(30), txt_intermediary_cd varchar(20),
+    num_product_cd numeric, txt_deal_status varchar(20), dat_start_dt timestamp, dat_end_dt timestamp,
+    txt_covernote_flag varchar(1), num_bank_id numeric, num_office_cd numeric, txt_subuser_cd varchar(50),
+    num_prim_mo_employee_no numeric, num_prim_vertical_cd numeric, num_sec_mo_employee_no numeric,
+    num_sec_vertical_cd numeric, num_tert_mo_employee_no numeric, num_tert_vertical_cd numeric);
+-- A child intermediary (or sub-user) working on a parent intermediary's deal.
+CREATE TABLE IF NOT EXISTS ins.gen_intr_user_deal_map (txt_intermediary_cd varchar(20), txt_child_intermediary_cd varchar(20),
+    txt_deal_id varchar(30));
+CREATE TABLE IF NOT EXISTS ins.gen_intermediary_cust_map (txt_intermediary_cd varchar(20), txt_customer_cd varchar(20));
+CREATE TABLE IF NOT EXISTS ins.genmst_vertical (num_vertical_cd numeric, txt_full_vertical_desc varchar(200));
+CREATE TABLE IF NOT EXISTS ins.genmst_employee (num_employee_cd varchar(20), txt_mobile varchar(20), txt_employee_name varchar(200));
+CREATE TABLE IF NOT EXISTS ins.genmst_office (num_office_cd numeric, txt_office varchar(200), txt_office_type varchar(50));
+RESET ROLE;
+
+-- getWorkflowApprovalStatus: 1 when the approval request of proposal I_PROPOSALID that group
+-- I_GRPID held (raised to it or forwarded to it) was approved by user I_USERID as "approved and
+-- modify", else 0.
+SET ROLE ins;
+CREATE OR REPLACE FUNCTION ins.cnfgtr_isapprovedandmodify(i_grpid varchar, i_userid varchar, i_proposalid numeric)
+RETURNS numeric LANGUAGE sql STABLE AS $$
+    SELECT CASE WHEN EXISTS (
+        SELECT 1 FROM ins.cnfgtr_request r
+         WHERE r.trans_no = i_proposalid::text AND r.request_status = 'A' AND r.isapprovedandmodify = 'Y'
+           AND i_grpid IN (r.grpid, r.forwardedgprid) AND r.approveduserid = i_userid) THEN 1 ELSE 0 END::numeric $$;
+RESET ROLE;

@@ -544,6 +544,11 @@ Partial Public Class DataAccessConfigurationTests
         Assert.False(objDAL.cfSuppressOpenApprovalState(strID, "DAC_S1", "DACR" & strID))
         Assert.Equal("I,I", Status())
         Assert.False(objDAL.cfSuppressOpenApprovalState(strID, "DAC_S3", ""))
+        ' A request approved "and modify" by a user of the group that held it.
+        Exec("INSERT INTO ins.cnfgtr_request (requestid, trans_no, grpid, forwardedgprid, request_status, approveduserid, isapprovedandmodify) VALUES (9514, '95121', 'DBU_SALES', 'DBU_UW', 'A', 'DBU_U2', 'Y')")
+        Assert.Equal("1", objDAL.getWorkflowApprovalStatus("DBU_UW", "DBU_U2", "95121"))
+        Assert.Equal("NA", objDAL.getWorkflowApprovalStatus("DBU_UW", "DBU_U1", "95121"))
+        Exec("DELETE FROM ins.cnfgtr_request WHERE requestid = 9514")
         Assert.Equal(1, objDAL.cfDeleteStateApprovalSuppressOpenDetails(strWF, "9502", strErr))
         Assert.Equal("", objDAL.cfGetStateApprovalSuppressOpenDetails(strWF, "'DAC_S2'").Rows(0)("NUM_APRV_OPEN_SUPPRESS_STATE").ToString())
 
@@ -551,8 +556,8 @@ Partial Public Class DataAccessConfigurationTests
         Exec("DELETE FROM confsys.wf_rolebased_trans_restriction WHERE txt_workflow_role LIKE 'DAC_%'")
         Exec("DELETE FROM confsys.cnfgtr_user_dtls WHERE userid LIKE 'DBU_U%'")
         Exec("DELETE FROM ins.genmst_intermediary WHERE txt_intermediary_cd LIKE 'DACI%'")
-        Exec("INSERT INTO confsys.cnfgtr_user_dtls VALUES ('DBU_U1', 'INTERMEDIARY', 'DACI2')")
-        Exec("INSERT INTO ins.genmst_intermediary VALUES ('DACI2', 'DACI1'), ('DACI1', NULL)")
+        Exec("INSERT INTO confsys.cnfgtr_user_dtls (userid, category, code) VALUES ('DBU_U1', 'INTERMEDIARY', 'DACI2')")
+        Exec("INSERT INTO ins.genmst_intermediary (txt_intermediary_cd, txt_parent_intermediary_cd) VALUES ('DACI2', 'DACI1'), ('DACI1', NULL)")
         Assert.Equal("1", objDAL.cfUpdateorInsertTransactionRestriction("DAC_AGENTS", 1, 1, 0))
         Assert.Equal("1", objDAL.cfUpdateorInsertTransactionRestriction("DAC_CLERKS", 0, 0, 0))
         Assert.Equal(" Record already exists", objDAL.cfUpdateorInsertTransactionRestriction("DAC_AGENTS", 1, 0, 0))
