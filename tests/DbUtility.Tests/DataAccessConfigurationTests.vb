@@ -4,6 +4,10 @@ Imports Xunit
 
 ' The workflow configurator's jobs of DataAccessClass, one grouped test per job group, on rows
 ' each test writes itself (ids 95xx, names DAC_*) next to the WF_DEMO definition (testdb.sql).
+' The groups change states' flags that the workflow runtime tests read: the test classes of this
+' assembly run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 Partial Public Class DataAccessConfigurationTests
     Implements IClassFixture(Of TestDatabase)
 
@@ -78,12 +82,12 @@ Partial Public Class DataAccessConfigurationTests
         Assert.Equal({"DAC_PR2"}, Rows(objDAL.cfGetProcessDataTable(), "TXT_PROCESS_NAME").Where(Function(x) x.StartsWith("DAC_PR")).ToArray())
     End Sub
 
-    ' States DAC_S1 and DAC_S2 share one start link (9501), DAC_S3 stands alone and is made
-    ' through the product configurator; DAC_S4 has no display name.
+    ' States DAC_S1 and DAC_S2 share one start link (9501), DAC_S3 stands alone; DAC_S4 has no
+    ' display name.
     Friend Shared Sub DacStates()
         Exec("DELETE FROM confsys.workflow_state_master WHERE txt_state_id BETWEEN 9501 AND 9504")
         Exec("INSERT INTO confsys.workflow_state_master (txt_state_id, txt_state_name, txt_state_display_name, txt_state_search_name, txt_start_comp_link_id, txt_thru_prod_config) VALUES " &
-             "(9501, 'DAC_S1', 'Dac one', 'Dac No1', 9501, 0), (9502, 'DAC_S2', 'Dac two', NULL, 9501, 0), (9503, 'DAC_S3', 'Dac three', 'Dac No3', 9503, 1), (9504, 'DAC_S4', NULL, NULL, 9504, 0)")
+             "(9501, 'DAC_S1', 'Dac one', 'Dac No1', 9501, 0), (9502, 'DAC_S2', 'Dac two', NULL, 9501, 0), (9503, 'DAC_S3', 'Dac three', 'Dac No3', 9503, 0), (9504, 'DAC_S4', NULL, NULL, 9504, 0)")
     End Sub
 
     <Fact>
@@ -91,11 +95,6 @@ Partial Public Class DataAccessConfigurationTests
         Dim objDAL As New DataAccessClass()
         Dim strErr As String = ""
         DacStates()
-        Assert.Equal({"DAC_S1", "DAC_S2"}, Rows(objDAL.cfGetStateDataTable("'DAC_S1','DAC_S2','DAC_S3','DAC_S4'"), "TXT_STATE_NAME").OrderBy(Function(x) x))
-        Assert.Equal({"DAC_S1", "DAC_S2", "DAC_S3"}, Rows(objDAL.cfGetStateDataTable("'DAC_S1','DAC_S2','DAC_S3','DAC_S4'", "ALL"), "TXT_STATE_NAME").OrderBy(Function(x) x))
-        Dim arrAll As String() = Rows(objDAL.cfGetStateDataTable(), "TXT_STATE_NAME")
-        Assert.Contains("DAC_S1", arrAll)
-        Assert.DoesNotContain("DAC_S3", arrAll)
         Assert.Equal({"DAC_S1", "DAC_S2", "DAC_S3"}, Rows(objDAL.cfGetAllStateDataTable(), "TXT_STATE_NAME").Where(Function(x) x.StartsWith("DAC_")))
         Assert.Equal({"DAC_S1", "DAC_S3"}, Rows(objDAL.cfGetLinkDataTable("'DAC_S1', 'DAC_S3', 'DAC_S4'"), "TXT_STATE_NAME").OrderBy(Function(x) x))
         Assert.Equal({"Dac No1", "Dac No3"}, Rows(objDAL.cfGetSearchIDDataTable("'DAC_S1','DAC_S2','DAC_S3'"), "TXT_STATE_SEARCH_NAME").OrderBy(Function(x) x))
@@ -111,9 +110,15 @@ Partial Public Class DataAccessConfigurationTests
 
         Dim strPage As String = objDAL.cfGetThruProdConfigPageID()
         Assert.Equal("9001", strPage)
+        ' DAC_S2 made through the product configurator leaves the plain state lists.
         Assert.Equal(1, objDAL.cfUpdateState(strPage, "9502", "Dac No2", 1, New DataObjectClass(), 0, When2, strErr))
         Assert.True(objDAL.cfIsProductConfigState("9502"))
         Assert.Equal("1", objDAL.CheckCurrentStateID("DAC_S2"))
+        Assert.Equal({"DAC_S1", "DAC_S3"}, Rows(objDAL.cfGetStateDataTable("'DAC_S1','DAC_S2','DAC_S3','DAC_S4'"), "TXT_STATE_NAME").OrderBy(Function(x) x))
+        Assert.Equal({"DAC_S1", "DAC_S2", "DAC_S3"}, Rows(objDAL.cfGetStateDataTable("'DAC_S1','DAC_S2','DAC_S3','DAC_S4'", "ALL"), "TXT_STATE_NAME").OrderBy(Function(x) x))
+        Dim arrAll As String() = Rows(objDAL.cfGetStateDataTable(), "TXT_STATE_NAME")
+        Assert.Contains("DAC_S1", arrAll)
+        Assert.DoesNotContain("DAC_S2", arrAll)
         Assert.Equal(1, objDAL.cfUpdateState(strPage, "9502", "Dac No2", 0, New DataObjectClass(), 0, When2, strErr))
         Assert.False(objDAL.cfIsProductConfigState("9502"))
         Assert.Equal("0", objDAL.CheckCurrentStateID("DAC_S2"))
