@@ -116,8 +116,8 @@ RESET ROLE;
 
 SET ROLE confsys;
 CREATE TABLE IF NOT EXISTS confsys.cnfgtr_priv_grp (grpid varchar(50), priv_indx varchar(20), priv_type varchar(1));
-CREATE TABLE IF NOT EXISTS confsys.cnfgtr_mod_node_map (nodeindx varchar(20), show_product numeric);
-CREATE TABLE IF NOT EXISTS confsys.cnfgtr_dir_prod_map (nodeindx varchar(20));
+CREATE TABLE IF NOT EXISTS confsys.cnfgtr_mod_node_map (modindx varchar(20), nodeindx varchar(20), show_product numeric);
+CREATE TABLE IF NOT EXISTS confsys.cnfgtr_dir_prod_map (dirindx varchar(50), nodeindx varchar(20));
 CREATE TABLE IF NOT EXISTS confsys.cnfgtr_priv_grp_prod_mop (grpid varchar(50), prodindx varchar(20), mopid varchar(20));
 RESET ROLE;
 CREATE OR REPLACE VIEW public.cnfgtr_dir_prod_map AS SELECT * FROM confsys.cnfgtr_dir_prod_map;

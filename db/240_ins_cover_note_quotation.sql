@@ -26,7 +26,9 @@ CREATE TABLE IF NOT EXISTS ins.gen_prop_information_tab (
     num_service_tax numeric, num_stamp_duty numeric, num_total_premium numeric, num_terrorism_premium numeric,
     num_endorsement_premium numeric, num_endorsement_service_tax numeric, num_endorsement_stamp_duty numeric,
     num_endorsement_erf_amount numeric, num_endorsement_terrorism_prem numeric, num_erf_amount numeric,
-    num_net_od_premium numeric, num_net_tp_premium numeric, num_od_loading_rate numeric, num_tp_loading_rate numeric
+    num_net_od_premium numeric, num_net_tp_premium numeric, num_od_loading_rate numeric, num_tp_loading_rate numeric,
+    -- read by DataAccessClass's proposal and policy lookups (db/450)
+    num_covernote_no numeric, txt_modeofoperation varchar(50)
 );
 CREATE TABLE IF NOT EXISTS ins.customer_details (
     customer_id varchar(50) PRIMARY KEY

@@ -7,7 +7,8 @@ CREATE TABLE IF NOT EXISTS confsys.cnfgtr_user_mstr (
     upassword varchar(200),
     startdate timestamp,    -- a batch user (AuthenticationBL.BatchUserIsValid) is valid from
     enddate   timestamp,    -- startdate to enddate with status ACTIVE
-    status    varchar(20)
+    status    varchar(20),
+    role_type varchar(20)
 );
 CREATE OR REPLACE VIEW public.cnfgtr_user_mstr AS SELECT * FROM confsys.cnfgtr_user_mstr;
 GRANT ALL ON public.cnfgtr_user_mstr TO ins, reins, confsys;

@@ -1,7 +1,45 @@
--- The transaction-status history that the workflow jobs read (GeneralService's proposal lookups,
--- the engine's approval checks, the policy LOV). Columns as their statements name them. The
--- proposal table GEN_PROP_INFORMATION_TAB is in db/240, the register of all transactions and the
--- approval requests (CNFGTR_D_ALL_TRANSACTIONS, CNFGTR_REQUEST) in db/545.
+-- The register of all transactions (written by INS.CNFGTR_SAVE_PRODUCT, db/545), the approval
+-- requests and the transaction-status history that the workflow jobs read (GeneralService's
+-- proposal lookups, the engine's approval checks, the policy LOV). Columns as their statements
+-- name them. The proposal table GEN_PROP_INFORMATION_TAB is in db/240.
+SET ROLE ins;
+CREATE TABLE IF NOT EXISTS ins.cnfgtr_d_all_transactions (
+    trans_id            varchar(50) PRIMARY KEY,   -- a link id of the workflow, compared as text
+    trans_date          timestamp,
+    prod_indx           varchar(50),
+    status              varchar(50),
+    active_flag         varchar(1),
+    num_repeat          numeric,
+    num_insert_trans_id numeric,
+    dat_insert_date     timestamp,
+    num_modify_trans_id numeric,
+    num_app_session_id  numeric,
+    txt_web_session_id  varchar(50),
+    txt_user_id         varchar(50),
+    num_office_code     numeric,
+    txt_user_grp_name   varchar(100)
+);
+
+CREATE TABLE IF NOT EXISTS ins.cnfgtr_request (
+    requestid              numeric PRIMARY KEY,
+    trans_no               varchar(50),    -- a link id of the workflow, compared as text
+    txt_deal_id            varchar(50),
+    forwardedgprid         varchar(50),
+    approveduserid         varchar(50),
+    isapprovedandmodify    varchar(1),
+    trans_date             timestamp,
+    office_code            numeric,
+    userid                 varchar(50),
+    grpid                  varchar(50),
+    prod_name              varchar(50),
+    remarks                varchar(2000),
+    request_status         varchar(1),     -- R raised, I in approval, A approved
+    txt_workflow_appr_guid varchar(50),
+    dat_request_date       timestamp,
+    num_modify_trans_id    numeric
+);
+RESET ROLE;
+
 SET ROLE confsys;
 CREATE TABLE IF NOT EXISTS confsys.cnfgtr_propstat_mstr (propstat_code varchar(20), propstat_desc varchar(200));
 RESET ROLE;

@@ -1,26 +1,9 @@
 -- Product save and custom requests of dbutil (001_DbUtility, dbutil.3 and DbUtilityClass.2):
 -- INS.CNFGTR_SAVE_PRODUCT (SaveProduct/SaveProductNew) records the reference's transaction in the
--- register of all transactions, ins.cnfgtr_d_all_transactions (the table the workflow and proposal
--- queries read by TRANS_ID, STATUS, PROD_INDX, ACTIVE_FLAG), and returns 1; cnfgtr_crt_custom_request
--- (GenerateRequest) raises a request (status 'R') for the reference in ins.cnfgtr_request.
+-- register of all transactions, ins.cnfgtr_d_all_transactions (db/410), and returns 1;
+-- cnfgtr_crt_custom_request (GenerateRequest) raises a request (status 'R') for the reference in
+-- ins.cnfgtr_request (db/410).
 SET ROLE ins;
-
-CREATE TABLE IF NOT EXISTS ins.cnfgtr_d_all_transactions (
-    trans_id            varchar(50) PRIMARY KEY,   -- a link id of the workflow, compared as text
-    trans_date          timestamp,
-    prod_indx           varchar(50),
-    status              varchar(50),
-    active_flag         varchar(1),
-    num_repeat          numeric,
-    num_insert_trans_id numeric,
-    dat_insert_date     timestamp,
-    num_modify_trans_id numeric,
-    num_app_session_id  numeric,
-    txt_web_session_id  varchar(50),
-    txt_user_id         varchar(50),
-    num_office_code     numeric,
-    txt_user_grp_name   varchar(100)
-);
 
 CREATE OR REPLACE FUNCTION ins.cnfgtr_save_product(product_index varchar, repeat numeric, insert_trans_id numeric,
     insert_date timestamp, num_reference_number numeric, dat_reference_date timestamp, txt_status varchar,
@@ -45,25 +28,6 @@ BEGIN
 END $$;
 
 CREATE SEQUENCE IF NOT EXISTS ins.seq_cnfgtr_request;
-
-CREATE TABLE IF NOT EXISTS ins.cnfgtr_request (
-    requestid              numeric PRIMARY KEY,
-    trans_no               varchar(50),    -- a link id of the workflow, compared as text
-    txt_deal_id            varchar(50),
-    forwardedgprid         varchar(50),
-    approveduserid         varchar(50),
-    isapprovedandmodify    varchar(1),
-    trans_date             timestamp,
-    office_code            numeric,
-    userid                 varchar(50),
-    grpid                  varchar(50),
-    prod_name              varchar(50),
-    remarks                varchar(2000),
-    request_status         varchar(1),     -- R raised, I in approval, A approved
-    txt_workflow_appr_guid varchar(50),
-    dat_request_date       timestamp,
-    num_modify_trans_id    numeric
-);
 
 CREATE OR REPLACE FUNCTION ins.cnfgtr_crt_custom_request(i_ref_no numeric, i_ref_date timestamp, i_office_code numeric,
     i_user_id varchar, i_grp_id varchar, i_prod_name varchar, i_remarks varchar, OUT o_msg varchar)

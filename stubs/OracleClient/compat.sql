@@ -48,15 +48,22 @@ CREATE OR REPLACE FUNCTION public.ora_trim(text) RETURNS text LANGUAGE sql IMMUT
 CREATE OR REPLACE FUNCTION public.ora_trim(numeric) RETURNS numeric LANGUAGE sql IMMUTABLE AS $$ SELECT $1 $$;
 -- Oracle compares a NUMBER with a character column as numbers and matches a NUMBER with LIKE
 -- through its text, e.g. GetWorkFlowPolicyLOV's "A.NUM_REFERENCE_NUMBER = B.TRANS_ID" and
--- "A.NUM_REFERENCE_NUMBER LIKE '...%'".
+-- "A.NUM_REFERENCE_NUMBER LIKE '...%'", cfGetWorkflowPropDetails' "T1.TXT_LINK_ID =
+-- T2.NUM_REFERENCE_NUMBER". The character side is varchar on the left and text on the right, so
+-- that a quoted literal beside a column ('x') still takes that column's own = .
 CREATE OR REPLACE FUNCTION public.ora_num_eq_text(numeric, varchar)
 RETURNS boolean LANGUAGE sql IMMUTABLE AS $$ SELECT $1 = CAST($2 AS numeric) $$;
+CREATE OR REPLACE FUNCTION public.ora_text_eq_num(text, numeric)
+RETURNS boolean LANGUAGE sql IMMUTABLE AS $$ SELECT CAST($1 AS numeric) = $2 $$;
 CREATE OR REPLACE FUNCTION public.ora_num_like(numeric, text)
 RETURNS boolean LANGUAGE sql IMMUTABLE AS $$ SELECT CAST($1 AS text) LIKE $2 $$;
 DO $$
 BEGIN
   IF NOT EXISTS (SELECT FROM pg_operator WHERE oprname = '=' AND oprleft = 'numeric'::regtype AND oprright = 'varchar'::regtype) THEN
     CREATE OPERATOR public.= (LEFTARG = numeric, RIGHTARG = varchar, FUNCTION = public.ora_num_eq_text);
+  END IF;
+  IF NOT EXISTS (SELECT FROM pg_operator WHERE oprname = '=' AND oprleft = 'text'::regtype AND oprright = 'numeric'::regtype) THEN
+    CREATE OPERATOR public.= (LEFTARG = text, RIGHTARG = numeric, FUNCTION = public.ora_text_eq_num);
   END IF;
   IF NOT EXISTS (SELECT FROM pg_operator WHERE oprname = '~~' AND oprleft = 'numeric'::regtype AND oprright = 'text'::regtype) THEN
     CREATE OPERATOR public.~~ (LEFTARG = numeric, RIGHTARG = text, FUNCTION = public.ora_num_like);

@@ -148,6 +148,6 @@ DELETE FROM confsys.cnfgtr_dir_prod_map WHERE nodeindx BETWEEN '9101' AND '9104'
 DELETE FROM confsys.cnfgtr_priv_grp_prod_mop WHERE prodindx BETWEEN '9101' AND '9104';
 INSERT INTO confsys.cnfgtr_node_mstr (nodeindx, nodename) VALUES ('9101', 'GSBL_SECTION'), ('9102', 'GSBL_DIRECT'), ('9103', 'GSBL_BARRED'), ('9104', 'GSBL_OTHER');
 INSERT INTO confsys.cnfgtr_priv_grp VALUES ('UW_APPROVER', '9101', 'P'), ('UW_APPROVER', '9102', 'P'), ('UW_APPROVER', '9103', 'P'), ('UW_MAKER', '9104', 'P');
-INSERT INTO confsys.cnfgtr_mod_node_map VALUES ('9101', 1), ('9102', 1), ('9103', 1), ('9104', 1);
-INSERT INTO confsys.cnfgtr_dir_prod_map VALUES ('9102');
+INSERT INTO confsys.cnfgtr_mod_node_map (nodeindx, show_product) VALUES ('9101', 1), ('9102', 1), ('9103', 1), ('9104', 1);
+INSERT INTO confsys.cnfgtr_dir_prod_map (nodeindx) VALUES ('9102');
 INSERT INTO confsys.cnfgtr_priv_grp_prod_mop (grpid, prodindx) VALUES ('UW_APPROVER', '9103');
