@@ -47,7 +47,8 @@ CREATE TABLE IF NOT EXISTS confsys.workflow_state_notification (txt_workflow_id 
     num_mailsms numeric, num_oncomplete numeric, num_onrepeate numeric, num_is_customer numeric, txt_to_mailid varchar(2000),
     txt_message_body varchar(4000), txt_subject varchar(500), txt_attachment_doc varchar(500), txt_message_mode varchar(50),
     num_insert_trans_id numeric, dat_insert_date timestamp, num_modify_trans_id numeric, dat_modify_date timestamp);
-CREATE TABLE IF NOT EXISTS confsys.cnfgtr_grp_mstr (grpid varchar(50), grpname varchar(200));
+-- NUM_MULTIPLE_PARENT 1: the group's pending requests escalate to its parents (db/610).
+CREATE TABLE IF NOT EXISTS confsys.cnfgtr_grp_mstr (grpid varchar(50), grpname varchar(200), num_multiple_parent numeric);
 
 RESET ROLE;
 -- Reached unqualified by the code (Oracle's public synonyms).

@@ -36,7 +36,11 @@ CREATE TABLE IF NOT EXISTS ins.cnfgtr_request (
     request_status         varchar(1),     -- R raised, I in approval, A approved
     txt_workflow_appr_guid varchar(50),
     dat_request_date       timestamp,
-    num_modify_trans_id    numeric
+    num_modify_trans_id    numeric,
+    -- read and written by the approval escalation (MessageUtility, EscalationService; db/610)
+    fromuser varchar(50), generate_date timestamp, assignid varchar(50), product_name varchar(200),
+    customer_name varchar(200), customer_id varchar(50), moduleindx varchar(50), txt_intermediary_cd varchar(20),
+    txt_intermediary_name varchar(200), num_insert_trans_id numeric, dat_insert_date timestamp, dat_modify_date timestamp
 );
 RESET ROLE;
 

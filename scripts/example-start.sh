@@ -22,6 +22,8 @@ bash scripts/example-stop.sh --host-only
 
 mkdir -p "$SITE/bin" "$RUN/example-nginx/logs" "$RUN/example-nginx/tmp"
 cp -r examples/WebHost/src/bin/Debug/net48/. "$SITE/bin/"
+# GeneralServiceBL's mail writes its attachments into attach/ of the site, beside its images.
+mkdir -p "$SITE/attach"; cp 002_GeneralServiceBL/src/attach/* "$SITE/attach/"
 
 setsid mono "$SITE/bin/translatorLib.exe" 58182 </dev/null >"$RUN/example-translator.out" 2>&1 &
 echo $! >"$RUN/example-translator.pid"
@@ -40,3 +42,4 @@ curl -sf -o /dev/null "$url" || { echo "example host failed on $url (see $RUN/ex
 echo "Translation (D18):    http://127.0.0.1:58180/translate.ashx?text=...&key=...[&lang=...][&multilingual=No]"
 echo "ADO helpers (D16):    http://127.0.0.1:58180/ado.ashx"
 echo "Messages (D17):       http://127.0.0.1:58180/message.aspx?msgid=...&prod=...&values=...&error=..."
+echo "Escalation (G11a):    http://127.0.0.1:58180/escalate.ashx   (mail: scripts/mail-sms-start.sh)"

@@ -148,7 +148,7 @@ Public Class EscalationService
             aListParent = aListParentGrp
 
             ' Example: keys 5 and 9 give '5' , '9'.
-            parentLongString = String.Join("' , '", aListChildGrp.ToArray(GetType(String)))
+            parentLongString = String.Join("' , '", CType(aListChildGrp.ToArray(GetType(String)), String()))
             parentLongString = "'" & parentLongString & "'"
 
             objNewTable.Columns.Add("GROUPNAME")

@@ -1030,7 +1030,7 @@ Friend Class MessageUtility
             DtTblOrginalData = objLVDObject.getSQLDataTable(strQry)
             strQry = "select OFFICE_CODE,to_char(HOLIDAY,'DD/MM/YYYY') as HOLIDAY from CNFGTR_HOLIDAY_MSTR"
             DtTblEmailFormBody = objLVDObject.getSQLDataTable(strQry)
-            strQry = "SELECT MAX(REQUESTID) FROM cnfgtr_request a,confsys.cnfgtr_grp_mstr b,confsys.workflow_escalation_rules c WHERE (a.grpid = b.grpname) AND b.grpname = c.txt_group_name AND b.num_multiple_parent = 1 AND a.request_status = 'I' ORDER BY a.requestid"
+            strQry = "SELECT MAX(REQUESTID) FROM cnfgtr_request a,confsys.cnfgtr_grp_mstr b,confsys.workflow_escalation_rules c WHERE (a.grpid = b.grpname) AND b.grpname = c.txt_group_name AND b.num_multiple_parent = 1 AND a.request_status = 'I'"
             DtTblLVRequestID = objLVDObject.getSQLDataTable(strQry)
             LVRequestIDLimit = CDec(DtTblLVRequestID.Rows(0)(0))
             While True
@@ -1151,7 +1151,7 @@ Friend Class MessageUtility
 
                                             For IntLoop1 As Integer = 0 To dvLeaveDetails.Count - 1
                                                 If DateTime.Compare(DateTime.ParseExact(dclass.FormatString(strEsEffectiveDate, "dd/MM/yyyy"), "dd/MM/yyyy", Fmt), DateTime.ParseExact(dclass.FormatString(dvLeaveDetails(IntLoop1)("HOLIDAY").ToString(), "dd/MM/yyyy"), "dd/MM/yyyy", Fmt)) >= 0 Then
-                                                    If DateTime.Compare(DateTime.ParseExact(dclass.FormatString(dvLeaveDetails(IntLoop1)("HOLIDAY").ToString(), "dd/MM/yyyy"), "dd/MM/yyyy", Fmt), DateTime.ParseExact(dclass.FormatString(maxEscalationDate, "dd/MM/yyyy"), "dd/MM/yyyy", Fmt).AddDays(CInt(WFDateArr(iLocalCounter)))) > 0 Then
+                                                    If DateTime.Compare(DateTime.ParseExact(dclass.FormatString(dvLeaveDetails(IntLoop1)("HOLIDAY").ToString(), "dd/MM/yyyy"), "dd/MM/yyyy", Fmt), DateTime.ParseExact(dclass.FormatString(maxEscalationDate, "dd/MM/yyyy"), "dd/MM/yyyy", Fmt).AddDays(CInt(WFDateArr(iLocalCounter)))) >= 0 Then
 
                                                         If DateTime.Compare(DateTime.ParseExact(dclass.FormatString(maxEscalationDate, "dd/MM/yyyy"), "dd/MM/yyyy", Fmt).AddDays(CInt(WFDateArr(iLocalCounter))), DateTime.ParseExact(dclass.FormatString(dvLeaveDetails(IntLoop1)("HOLIDAY").ToString(), "dd/MM/yyyy"), "dd/MM/yyyy", Fmt)) = 0 Then
                                                             If Not boolLVDoProcess Then

@@ -4,11 +4,13 @@ Imports Xunit
 ''' <summary>
 ''' Starts the database, the SMTP stand-in and the SMS gateway stand-in (scripts/mail-sms-start.sh)
 ''' for the mail and SMS tests, reads back what they received, and stops the two stand-ins after
-''' the last of these tests.
+''' the last of these tests. The WebHost tests start and stop the same stand-ins in parallel, so
+''' each holds the lock .run/mail-sms-use.lock while it uses them.
 ''' </summary>
 Public Class MailSmsStandIns
     Implements IDisposable
     Public ReadOnly Root As String
+    Private ReadOnly objLock As FileStream
 
     Public Sub New()
         Dim db As New TestDatabase()
@@ -16,6 +18,16 @@ Public Class MailSmsStandIns
         While Not File.Exists(Path.Combine(Root, "scripts", "mail-sms-start.sh"))
             Root = Path.GetDirectoryName(Root.TrimEnd(Path.DirectorySeparatorChar))
         End While
+        Directory.CreateDirectory(Path.Combine(Root, ".run"))
+        objLock = New FileStream(Path.Combine(Root, ".run", "mail-sms-use.lock"), FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite)
+        Do
+            Try
+                objLock.Lock(0, 1)
+                Exit Do
+            Catch ex As IOException
+                Threading.Thread.Sleep(500)
+            End Try
+        Loop
         Run("mail-sms-start.sh")
     End Sub
 
@@ -57,7 +69,11 @@ Public Class MailSmsStandIns
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Run("mail-sms-stop.sh")
+        Try
+            Run("mail-sms-stop.sh")
+        Finally
+            objLock.Dispose()
+        End Try
     End Sub
 End Class
 

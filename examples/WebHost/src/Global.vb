@@ -1,5 +1,5 @@
 ' The example host's application: puts into Application what the DbUtility members read there,
-' the settings of Web.config and an OO4O session with its database pool.
+' the settings of Web.config, an OO4O session with its database pool and the WF3 runtime.
 Imports System.Configuration
 
 Public Class [Global]
@@ -12,5 +12,8 @@ Public Class [Global]
         Dim objSession As New OracleInProcServer.OraSession()
         objSession.CreateDatabasePool(1, 10, 15, ConfigurationManager.AppSettings("OraDatabase"), ConfigurationManager.AppSettings("OraConnect"), 0)
         Application("OraSession") = objSession
+        ' The WF3 runtime and its scheduler, which GeneralService's approval escalation runs its workflows on.
+        Application("WorkFlowRunTimeObject") = New System.Workflow.Runtime.WorkflowRuntime()
+        Application("WorkFlowService") = New System.Workflow.Runtime.Hosting.ManualWorkflowSchedulerService()
     End Sub
 End Class
