@@ -1,5 +1,5 @@
 -- Product save and custom requests of dbutil (001_DbUtility, dbutil.3 and DbUtilityClass.2):
--- INS.CNFGTR_SAVE_PRODUCT (SaveProduct/SaveProductNew) records the reference's transaction in the
+-- INS.CNFGTR_SAVE_PRODUCT (SaveProduct/SaveProductNew; SaveProductTemp, which binds no user group) records the reference's transaction in the
 -- register of all transactions, ins.cnfgtr_d_all_transactions (db/410), and returns 1;
 -- cnfgtr_crt_custom_request (GenerateRequest) raises a request (status 'R') for the reference in
 -- ins.cnfgtr_request (db/410).
@@ -7,7 +7,7 @@ SET ROLE ins;
 
 CREATE OR REPLACE FUNCTION ins.cnfgtr_save_product(product_index varchar, repeat numeric, insert_trans_id numeric,
     insert_date timestamp, num_reference_number numeric, dat_reference_date timestamp, txt_status varchar,
-    v_appsessionid numeric, v_websessionid varchar, v_userid varchar, v_office_code numeric, usergrpname varchar,
+    v_appsessionid numeric, v_websessionid varchar, v_userid varchar, v_office_code numeric, usergrpname varchar DEFAULT NULL,
     OUT e_msg varchar, OUT result numeric)
 LANGUAGE plpgsql AS $$
 BEGIN

@@ -291,16 +291,16 @@ ErrorHandler:
             arrvaraParam(3).Direction = ParameterDirection.Output
             arrvaraParam(4).Direction = ParameterDirection.ReturnValue
             arrvListOut = objObject.getProcArrayList("PROC_UW_CALC_CANC_ENDT_PREMIUM", arrvaraParam)
-            ' Here index 0 is read as the message and index 1 as the premium balance.
-            O_Msg = IIf(IsDBNull(arrvListOut.Item(0)), "", arrvListOut.Item(0))
-            npremiumbal = IIf(IsDBNull(arrvListOut.Item(1)), 0, arrvListOut.Item(1))
+            ' The list follows the parameters: index 0 is the premium balance and index 1 the
+            ' message; getProcArrayList reports a null or zero value as "NA".
+            O_Msg = IIf(IsDBNull(arrvListOut.Item(1)), "", IIf(arrvListOut.Item(1) = "NA", "", arrvListOut.Item(1)))
+            npremiumbal = IIf(IsDBNull(arrvListOut.Item(0)), 0, IIf(arrvListOut.Item(0) = "NA", 0, arrvListOut.Item(0)))
         Catch e As Exception
             InsertCancellationData_Temp = 0
             O_Msg = e.Message
         Finally
-            ' Success needs an empty O_Msg and a premium balance of zero or more. Unlike the other
-            ' procedures, "NA" is not accepted as success here. If an exception is raised first,
-            ' the balance stays 0 and O_Msg holds the exception text, so the result is 0.
+            ' Success needs an empty O_Msg and a premium balance of zero or more. If an exception is
+            ' raised first, the balance stays 0 and O_Msg holds the exception text, so the result is 0.
             If O_Msg = "" And npremiumbal >= 0 Then
                 InsertCancellationData_Temp = 1
             Else

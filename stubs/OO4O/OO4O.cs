@@ -3,11 +3,14 @@
 // System.Data.OracleClient stand-in (PostgreSQL).
 // - OraDatabase.ExecuteSQL runs the PL/SQL blocks the code builds, "Begin NAME(:a,:b); End;" and
 //   "declare x T; Begin :x := NAME(:a,:b); end;", as a call of the PostgreSQL function NAME with
-//   the input binds as named arguments; output binds (IOType 2) take the function's result columns
-//   of the same name, the ":x :=" bind its column "x" or its value. Binds are cast by ServerType
-//   (1 varchar, 2 numeric, 12 timestamp); an object bind (ServerType 108 with an object name) is
-//   a PostgreSQL composite type passed and returned as its attributes; a cursor output
-//   (ServerType 102) comes back as an ADODB.Recordset.
+//   the input binds as its arguments in the order written (PL/SQL passes them by position; the
+//   function's further parameters take their defaults); output binds (IOType 2) take the
+//   function's result column of the same name, else the one at their place among the outputs,
+//   the ":x :=" bind its column "x" or its value. A date, or text bound as a date (ServerType 12,
+//   read in the current culture as OO4O converts it), goes as a timestamp, other values as
+//   text that PostgreSQL converts to the parameter's type (as Oracle converts a bind); an object
+//   bind (ServerType 108 with an object name) is a PostgreSQL composite type passed and returned
+//   as its attributes; a cursor output (ServerType 102) comes back as an ADODB.Recordset.
 // - Object types are OraObject (attributes by name); INS.REFERENCE_TYP is ReferenceTyp, whose
 //   attributes the code reads as properties.
 using System;
@@ -85,30 +88,35 @@ namespace OracleInProcServer
             var cmd = new OracleCommand("", connection);
             foreach (var p in binds.Where(p => p.IOType != 2))
             {
-                string bind = "p" + args.Count, arg = p.Name.ToLowerInvariant();
+                string bind = "p" + args.Count;
                 if (p.ServerType == 108 && !string.IsNullOrEmpty(p.ObjectName))
                 {
-                    args.Add("\"" + arg + "\" => json_populate_record(NULL::" + p.ObjectName + ", CAST(:" + bind + " AS json))");
+                    args.Add("json_populate_record(NULL::" + p.ObjectName + ", CAST(:" + bind + " AS json))");
                     cmd.Parameters.Add(new OracleParameter(bind, p.Value is OraObject o ? o.ToJson() : (object)DBNull.Value));
                 }
                 else
                 {
-                    args.Add("\"" + arg + "\" => CAST(:" + bind + " AS " + SqlType(p) + ")");
-                    cmd.Parameters.Add(new OracleParameter(bind, p.Value ?? DBNull.Value));
+                    args.Add(":" + bind);
+                    cmd.Parameters.Add(p.Value is DateTime || (p.ServerType == 12 && p.Value is string s && s.Length > 0)
+                        ? new OracleParameter(bind, OracleType.DateTime) { Value = p.Value }
+                        : new OracleParameter(bind, OracleType.VarChar) { Value = p.Value is DBNull || p.Value == null ? (object)DBNull.Value : Convert.ToString(p.Value, CultureInfo.InvariantCulture) });
                 }
             }
-            cmd.CommandText = "SELECT to_json(t)::text FROM " + m.Groups["name"].Value + "(" + string.Join(", ", args) + ") t";
+            cmd.CommandText = "SELECT json_build_array(t)::text FROM " + m.Groups["name"].Value + "(" + string.Join(", ", args) + ") t";
             var own = transaction == null ? connection.BeginTransaction() : null;
             cmd.Transaction = transaction ?? own;
             try
             {
-                object json = new JavaScriptSerializer().DeserializeObject(cmd.ExecuteScalar() as string ?? "null");
+                // The result as a one-element array (Mono's JavaScriptSerializer reads no bare value).
+                object json = ((object[])new JavaScriptSerializer().DeserializeObject(cmd.ExecuteScalar() as string ?? "[null]"))[0];
                 var row = json as Dictionary<string, object>;
                 var outputs = binds.Where(p => p.IOType != 1).ToList();
                 var taken = new HashSet<string>(StringComparer.OrdinalIgnoreCase);
-                foreach (var p in outputs)
+                for (int i = 0; i < outputs.Count; i++)
                 {
-                    string key = row?.Keys.FirstOrDefault(k => string.Equals(k, p.Name, StringComparison.OrdinalIgnoreCase));
+                    var p = outputs[i];
+                    string key = row?.Keys.FirstOrDefault(k => string.Equals(k, p.Name, StringComparison.OrdinalIgnoreCase))
+                                 ?? (outputs.Count > 1 ? row?.Keys.ElementAtOrDefault(i) : null);
                     if (key != null) { taken.Add(key); p.Value = FromJson(row[key], p, cmd.Transaction); }
                     else if (outputs.Count == 1 && !m.Groups["target"].Success) p.Value = FromJson(json, p, cmd.Transaction);
                 }
@@ -123,18 +131,6 @@ namespace OracleInProcServer
             }
             catch { own?.Rollback(); throw; }
             return 0;
-        }
-
-        private static string SqlType(OraParameter p)
-        {
-            switch (p.ServerType)
-            {
-                case 1: case 5: case 9: case 96: return "varchar";
-                case 2: case 3: case 4: case 7: return "numeric";
-                case 12: return "timestamp";
-            }
-            object v = p.Value;
-            return v is DateTime ? "timestamp" : v is string || v == null || v is DBNull ? "varchar" : "numeric";
         }
 
         private object FromJson(object v, OraParameter p, OracleTransaction tx)

@@ -6,14 +6,14 @@
 -- Loaded by scripts/db-start.sh after db/.
 SET ROLE ins;
 
--- InsertACData, finalized transactions.
+-- InsertACData, finalized transactions; InsertACDataTemp (OO4O) passes the first 25 by position.
 CREATE OR REPLACE FUNCTION ins.proc_uw_populate_ac_data_call(i_reff_no numeric, i_reff_date timestamp,
     i_fetch_ref_no numeric, i_fetch_ref_date timestamp, i_fetch_mode numeric, i_policy_no varchar, i_endt_number varchar,
     i_dept_code numeric, i_prod_code numeric, i_area_off_cd varchar, i_customer_id varchar, i_prop_status varchar,
     i_net_prem numeric, i_ser_tax numeric, i_stamp_duty numeric, i_erf_amount numeric, i_commision numeric,
     i_intermediary_cd varchar, i_transferfees numeric, i_payercustid varchar, i_user_group varchar, i_totalsi numeric,
-    i_endorsementsi numeric, i_trans_id numeric, i_trans_date timestamp, i_modeofoperation varchar,
-    i_ismultiblock numeric, i_productindex varchar, OUT o_msg varchar)
+    i_endorsementsi numeric, i_trans_id numeric, i_trans_date timestamp, i_modeofoperation varchar DEFAULT NULL,
+    i_ismultiblock numeric DEFAULT NULL, i_productindex varchar DEFAULT NULL, OUT o_msg varchar)
 LANGUAGE sql AS $$ SELECT CASE WHEN i_reff_no IS NULL THEN 'Reference number is required' END::varchar $$;
 
 -- InsertACData, transactions not yet finalized (InsertACData4TempToTabDataTransfer).
@@ -27,7 +27,12 @@ CREATE OR REPLACE FUNCTION ins.proc_uw_calc_canc_endt_premium(i_reff_no numeric,
     i_fetch_reff_no numeric, i_fetch_reff_date timestamp, OUT o_retval numeric, OUT o_msg varchar)
 LANGUAGE sql AS $$ SELECT 0::numeric, CASE WHEN i_reff_no IS NULL THEN 'Reference number is required' END::varchar $$;
 
--- InsertCoverwiseLED (o_msg is bound as the return value).
+-- InsertCancellationData_Temp (the reference alone).
+CREATE OR REPLACE FUNCTION ins.proc_uw_calc_canc_endt_premium(i_ref_no numeric, i_ref_date timestamp, i_rate numeric,
+    OUT o_retval numeric, OUT o_msg varchar)
+LANGUAGE sql AS $$ SELECT 0::numeric, CASE WHEN i_ref_no IS NULL THEN 'Reference number is required' END::varchar $$;
+
+-- InsertCoverwiseLED (o_msg is bound as the return value) and InsertCoverwiseLEDTemp.
 CREATE OR REPLACE FUNCTION ins.proc_update_coverwise_led(i_ref_no numeric, i_ref_date timestamp,
     OUT o_retval numeric, OUT o_msg varchar)
 LANGUAGE sql AS $$ SELECT CASE WHEN i_ref_no IS NULL THEN -1 ELSE 0 END::numeric,

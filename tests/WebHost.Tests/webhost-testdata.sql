@@ -46,3 +46,13 @@ LANGUAGE plpgsql AS $$ BEGIN
     retcount := coalesce(cardinality(ntab), 0); result := 1;
 END $$;
 RESET ROLE;
+
+-- The ...Temp forms' page (temp.ashx): risk 1 of reference 96501 in the working copy, and a raised
+-- request 96502 to forward.
+SET ROLE ins;
+DELETE FROM ins.cnfgtr_risk_grid_detail_temp WHERE num_reference_number = 96501;
+INSERT INTO ins.cnfgtr_risk_grid_detail_temp (num_reference_number, dat_reference_date, num_risk_serial, blk_id, num_section_id, txt_node_indx, txt_value)
+    VALUES (96501, current_date, 1, 1, 1, 'N1', 'risk one');
+DELETE FROM ins.cnfgtr_request WHERE requestid = 96502;
+INSERT INTO ins.cnfgtr_request (requestid, trans_no, request_status) VALUES (96502, '96501', 'R');
+RESET ROLE;
