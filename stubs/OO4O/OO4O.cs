@@ -11,6 +11,8 @@
 //   text that PostgreSQL converts to the parameter's type (as Oracle converts a bind); an object
 //   bind (ServerType 108 with an object name) is a PostgreSQL composite type passed and returned
 //   as its attributes; a cursor output (ServerType 102) comes back as an ADODB.Recordset.
+// - "BEGIN EXECUTE IMMEDIATE <text> INTO :x USING …; end;" runs the one query the text gives; an
+//   object table is a PostgreSQL typed table, and a REF comes back as the object it points to.
 // - Object types are OraObject (attributes by name); INS.REFERENCE_TYP is ReferenceTyp, whose
 //   attributes the code reads as properties.
 using System;
@@ -47,6 +49,9 @@ namespace OracleInProcServer
         private static readonly Regex Block = new Regex(
             @"^\s*(?:declare\s+\w+\s+\w+\s*;\s*)?begin\s+(?::(?<target>\w+)\s*:=\s*)?(?<name>[\w$#.]+)\s*\((?<args>[^)]*)\)\s*;\s*end\s*;\s*$",
             RegexOptions.IgnoreCase | RegexOptions.Singleline);
+        private static readonly Regex Immediate = new Regex(
+            @"^\s*begin\s+execute\s+immediate\s+(?<text>.+?)\s+into\s+:(?<into>\w+)\s+using\s+(?<using>[^;]+?)\s*;\s*end\s*;\s*$",
+            RegexOptions.IgnoreCase | RegexOptions.Singleline);
         private readonly OracleConnection connection;
         private OracleTransaction transaction;
 
@@ -81,6 +86,8 @@ namespace OracleInProcServer
 
         public int ExecuteSQL(string sql)
         {
+            Match im = Immediate.Match(sql);
+            if (im.Success) return ExecuteImmediate(im);
             Match m = Block.Match(sql);
             if (!m.Success) throw new NotSupportedException("OO4O stand-in: not a call block: " + sql);
             var binds = m.Groups["args"].Value.Split(',').Select(a => a.Trim()).Where(a => a.StartsWith(":")).Select(a => Parameters[a.Substring(1)]).ToList();
@@ -130,6 +137,44 @@ namespace OracleInProcServer
                 own?.Commit();
             }
             catch { own?.Rollback(); throw; }
+            return 0;
+        }
+
+        // "BEGIN EXECUTE IMMEDIATE <text> INTO :x USING :a, :b; end;" with one query: the database
+        // evaluates the text (its binds by name), the query's binds take the USING binds in the
+        // order they appear, and :x its one value. Object tables are typed tables: the query's
+        // REF(c) of its FROM alias c comes back as the row's object, and c.attr.field is read as
+        // (c.attr).field.
+        private int ExecuteImmediate(Match m)
+        {
+            string text = m.Groups["text"].Value, query;
+            using (var cmd = new OracleCommand("SELECT " + text, connection) { Transaction = transaction })
+            {
+                foreach (OraParameter p in Parameters)
+                    if (Regex.IsMatch(text, ":" + Regex.Escape(p.Name) + @"\b", RegexOptions.IgnoreCase)) cmd.Parameters.Add(new OracleParameter(p.Name, p.Value));
+                query = (string)cmd.ExecuteScalar();
+            }
+            string alias = Regex.Match(query, @"\bfrom\s+[\w$#.]+\s+(\w+)", RegexOptions.IgnoreCase).Groups[1].Value;
+            query = Regex.Replace(query, @"\bref\s*\(\s*(\w+)\s*\)", "to_json($1)::text", RegexOptions.IgnoreCase);
+            query = Regex.Replace(query, @"\b(\w+)\.(\w+)\.(\w+)\b", x => string.Equals(x.Groups[1].Value, alias, StringComparison.OrdinalIgnoreCase)
+                ? "(" + x.Groups[1].Value + "." + x.Groups[2].Value + ")." + x.Groups[3].Value : x.Value);
+            var values = m.Groups["using"].Value.Split(',').Select(a => Parameters[a.Trim().TrimStart(':')].Value).ToList();
+            var run = new OracleCommand("", connection) { Transaction = transaction };
+            run.CommandText = Regex.Replace(query, @"(?<![:\w]):\w+", x =>
+            {
+                object v = values[run.Parameters.Count];
+                string bind = "b" + run.Parameters.Count;
+                run.Parameters.Add(new OracleParameter(bind, OracleType.VarChar) { Value = v is DBNull ? v : Convert.ToString(v, CultureInfo.InvariantCulture) });
+                return ":" + bind;
+            });
+            var into = Parameters[m.Groups["into"].Value];
+            using (var r = run.ExecuteReader())
+            {
+                if (!r.Read()) throw new InvalidOperationException("ORA-01403: no data found");
+                object v = r.GetValue(0);
+                into.Value = v is string json && (into.ServerType == 108 || into.ServerType == 110)
+                    ? OraObject.FromJson(new JavaScriptSerializer().DeserializeObject(json), into.ObjectName, false) : v;
+            }
             return 0;
         }
 

@@ -56,3 +56,16 @@ INSERT INTO ins.cnfgtr_risk_grid_detail_temp (num_reference_number, dat_referenc
 DELETE FROM ins.cnfgtr_request WHERE requestid = 96502;
 INSERT INTO ins.cnfgtr_request (requestid, trans_no, request_status) VALUES (96502, '96501', 'R');
 RESET ROLE;
+
+-- ReturnReference's page (ref.ashx): an object table of t_web_pkg.ref_obj with the row of reference 96601.
+SET ROLE ins;
+DO $$ BEGIN
+    IF to_regtype('t_web_pkg.ref_obj') IS NULL THEN
+        CREATE TYPE t_web_pkg.ref_obj AS (reference ins.reference_typ, note varchar(50));
+    END IF;
+END $$;
+CREATE TABLE IF NOT EXISTS t_web_pkg.ref_tab OF t_web_pkg.ref_obj;
+DELETE FROM t_web_pkg.ref_tab;
+INSERT INTO t_web_pkg.ref_tab VALUES (ROW(96601, current_date, 'NEW')::ins.reference_typ, 'web ref'),
+    (ROW(96602, current_date, 'NEW')::ins.reference_typ, 'other ref');
+RESET ROLE;
