@@ -27,6 +27,8 @@ mkdir -p "$SITE/attach"; cp 002_GeneralServiceBL/src/attach/* "$SITE/attach/"
 
 setsid mono "$SITE/bin/translatorLib.exe" 58182 </dev/null >"$RUN/example-translator.out" 2>&1 &
 echo $! >"$RUN/example-translator.pid"
+# The pages reach the translator at once: wait until it listens.
+for _ in $(seq 60); do (exec 3<>/dev/tcp/127.0.0.1/58182) 2>/dev/null && break; sleep 0.5; done
 setsid fastcgi-mono-server4 /applications=/:examples/WebHost/ --root="$ROOT" \
     --socket=tcp:127.0.0.1:58181 --logfile="$RUN/example-fastcgi.log" --loglevels=Standard \
     </dev/null >"$RUN/example-fastcgi.out" 2>&1 &

@@ -3,11 +3,16 @@
 // System.Data.OracleClient stand-in (PostgreSQL).
 // - OraDatabase.ExecuteSQL runs the PL/SQL blocks the code builds, "Begin NAME(:a,:b); End;" and
 //   "declare x T; Begin :x := NAME(:a,:b); end;", as a call of the PostgreSQL function NAME with
-//   the input binds as named arguments; output binds (IOType 2) take the function's result columns
-//   of the same name, the ":x :=" bind its column "x" or its value. Binds are cast by ServerType
-//   (1 varchar, 2 numeric, 12 timestamp); an object bind (ServerType 108 with an object name) is
-//   a PostgreSQL composite type passed and returned as its attributes; a cursor output
-//   (ServerType 102) comes back as an ADODB.Recordset.
+//   the input binds as its arguments in the order written (PL/SQL passes them by position; the
+//   function's further parameters take their defaults); output binds (IOType 2) take the
+//   function's result column of the same name, else the one at their place among the outputs,
+//   the ":x :=" bind its column "x" or its value. A date, or text bound as a date (ServerType 12,
+//   read in the current culture as OO4O converts it), goes as a timestamp, other values as
+//   text that PostgreSQL converts to the parameter's type (as Oracle converts a bind); an object
+//   bind (ServerType 108 with an object name) is a PostgreSQL composite type passed and returned
+//   as its attributes; a cursor output (ServerType 102) comes back as an ADODB.Recordset.
+// - "BEGIN EXECUTE IMMEDIATE <text> INTO :x USING …; end;" runs the one query the text gives; an
+//   object table is a PostgreSQL typed table, and a REF comes back as the object it points to.
 // - Object types are OraObject (attributes by name); INS.REFERENCE_TYP is ReferenceTyp, whose
 //   attributes the code reads as properties.
 using System;
@@ -44,6 +49,9 @@ namespace OracleInProcServer
         private static readonly Regex Block = new Regex(
             @"^\s*(?:declare\s+\w+\s+\w+\s*;\s*)?begin\s+(?::(?<target>\w+)\s*:=\s*)?(?<name>[\w$#.]+)\s*\((?<args>[^)]*)\)\s*;\s*end\s*;\s*$",
             RegexOptions.IgnoreCase | RegexOptions.Singleline);
+        private static readonly Regex Immediate = new Regex(
+            @"^\s*begin\s+execute\s+immediate\s+(?<text>.+?)\s+into\s+:(?<into>\w+)\s+using\s+(?<using>[^;]+?)\s*;\s*end\s*;\s*$",
+            RegexOptions.IgnoreCase | RegexOptions.Singleline);
         private readonly OracleConnection connection;
         private OracleTransaction transaction;
 
@@ -78,6 +86,8 @@ namespace OracleInProcServer
 
         public int ExecuteSQL(string sql)
         {
+            Match im = Immediate.Match(sql);
+            if (im.Success) return ExecuteImmediate(im);
             Match m = Block.Match(sql);
             if (!m.Success) throw new NotSupportedException("OO4O stand-in: not a call block: " + sql);
             var binds = m.Groups["args"].Value.Split(',').Select(a => a.Trim()).Where(a => a.StartsWith(":")).Select(a => Parameters[a.Substring(1)]).ToList();
@@ -85,30 +95,35 @@ namespace OracleInProcServer
             var cmd = new OracleCommand("", connection);
             foreach (var p in binds.Where(p => p.IOType != 2))
             {
-                string bind = "p" + args.Count, arg = p.Name.ToLowerInvariant();
+                string bind = "p" + args.Count;
                 if (p.ServerType == 108 && !string.IsNullOrEmpty(p.ObjectName))
                 {
-                    args.Add("\"" + arg + "\" => json_populate_record(NULL::" + p.ObjectName + ", CAST(:" + bind + " AS json))");
+                    args.Add("json_populate_record(NULL::" + p.ObjectName + ", CAST(:" + bind + " AS json))");
                     cmd.Parameters.Add(new OracleParameter(bind, p.Value is OraObject o ? o.ToJson() : (object)DBNull.Value));
                 }
                 else
                 {
-                    args.Add("\"" + arg + "\" => CAST(:" + bind + " AS " + SqlType(p) + ")");
-                    cmd.Parameters.Add(new OracleParameter(bind, p.Value ?? DBNull.Value));
+                    args.Add(":" + bind);
+                    cmd.Parameters.Add(p.Value is DateTime || (p.ServerType == 12 && p.Value is string s && s.Length > 0)
+                        ? new OracleParameter(bind, OracleType.DateTime) { Value = p.Value }
+                        : new OracleParameter(bind, OracleType.VarChar) { Value = p.Value is DBNull || p.Value == null ? (object)DBNull.Value : Convert.ToString(p.Value, CultureInfo.InvariantCulture) });
                 }
             }
-            cmd.CommandText = "SELECT to_json(t)::text FROM " + m.Groups["name"].Value + "(" + string.Join(", ", args) + ") t";
+            cmd.CommandText = "SELECT json_build_array(t)::text FROM " + m.Groups["name"].Value + "(" + string.Join(", ", args) + ") t";
             var own = transaction == null ? connection.BeginTransaction() : null;
             cmd.Transaction = transaction ?? own;
             try
             {
-                object json = new JavaScriptSerializer().DeserializeObject(cmd.ExecuteScalar() as string ?? "null");
+                // The result as a one-element array (Mono's JavaScriptSerializer reads no bare value).
+                object json = ((object[])new JavaScriptSerializer().DeserializeObject(cmd.ExecuteScalar() as string ?? "[null]"))[0];
                 var row = json as Dictionary<string, object>;
                 var outputs = binds.Where(p => p.IOType != 1).ToList();
                 var taken = new HashSet<string>(StringComparer.OrdinalIgnoreCase);
-                foreach (var p in outputs)
+                for (int i = 0; i < outputs.Count; i++)
                 {
-                    string key = row?.Keys.FirstOrDefault(k => string.Equals(k, p.Name, StringComparison.OrdinalIgnoreCase));
+                    var p = outputs[i];
+                    string key = row?.Keys.FirstOrDefault(k => string.Equals(k, p.Name, StringComparison.OrdinalIgnoreCase))
+                                 ?? (outputs.Count > 1 ? row?.Keys.ElementAtOrDefault(i) : null);
                     if (key != null) { taken.Add(key); p.Value = FromJson(row[key], p, cmd.Transaction); }
                     else if (outputs.Count == 1 && !m.Groups["target"].Success) p.Value = FromJson(json, p, cmd.Transaction);
                 }
@@ -125,16 +140,42 @@ namespace OracleInProcServer
             return 0;
         }
 
-        private static string SqlType(OraParameter p)
+        // "BEGIN EXECUTE IMMEDIATE <text> INTO :x USING :a, :b; end;" with one query: the database
+        // evaluates the text (its binds by name), the query's binds take the USING binds in the
+        // order they appear, and :x its one value. Object tables are typed tables: the query's
+        // REF(c) of its FROM alias c comes back as the row's object, and c.attr.field is read as
+        // (c.attr).field.
+        private int ExecuteImmediate(Match m)
         {
-            switch (p.ServerType)
+            string text = m.Groups["text"].Value, query;
+            using (var cmd = new OracleCommand("SELECT " + text, connection) { Transaction = transaction })
             {
-                case 1: case 5: case 9: case 96: return "varchar";
-                case 2: case 3: case 4: case 7: return "numeric";
-                case 12: return "timestamp";
+                foreach (OraParameter p in Parameters)
+                    if (Regex.IsMatch(text, ":" + Regex.Escape(p.Name) + @"\b", RegexOptions.IgnoreCase)) cmd.Parameters.Add(new OracleParameter(p.Name, p.Value));
+                query = (string)cmd.ExecuteScalar();
             }
-            object v = p.Value;
-            return v is DateTime ? "timestamp" : v is string || v == null || v is DBNull ? "varchar" : "numeric";
+            string alias = Regex.Match(query, @"\bfrom\s+[\w$#.]+\s+(\w+)", RegexOptions.IgnoreCase).Groups[1].Value;
+            query = Regex.Replace(query, @"\bref\s*\(\s*(\w+)\s*\)", "to_json($1)::text", RegexOptions.IgnoreCase);
+            query = Regex.Replace(query, @"\b(\w+)\.(\w+)\.(\w+)\b", x => string.Equals(x.Groups[1].Value, alias, StringComparison.OrdinalIgnoreCase)
+                ? "(" + x.Groups[1].Value + "." + x.Groups[2].Value + ")." + x.Groups[3].Value : x.Value);
+            var values = m.Groups["using"].Value.Split(',').Select(a => Parameters[a.Trim().TrimStart(':')].Value).ToList();
+            var run = new OracleCommand("", connection) { Transaction = transaction };
+            run.CommandText = Regex.Replace(query, @"(?<![:\w]):\w+", x =>
+            {
+                object v = values[run.Parameters.Count];
+                string bind = "b" + run.Parameters.Count;
+                run.Parameters.Add(new OracleParameter(bind, OracleType.VarChar) { Value = v is DBNull ? v : Convert.ToString(v, CultureInfo.InvariantCulture) });
+                return ":" + bind;
+            });
+            var into = Parameters[m.Groups["into"].Value];
+            using (var r = run.ExecuteReader())
+            {
+                if (!r.Read()) throw new InvalidOperationException("ORA-01403: no data found");
+                object v = r.GetValue(0);
+                into.Value = v is string json && (into.ServerType == 108 || into.ServerType == 110)
+                    ? OraObject.FromJson(new JavaScriptSerializer().DeserializeObject(json), into.ObjectName, false) : v;
+            }
+            return 0;
         }
 
         private object FromJson(object v, OraParameter p, OracleTransaction tx)
