@@ -13,6 +13,8 @@ Imports DbUtility
 ''' </remarks>
 Public Class TestDatabase
     Public Const ConnString As String = "User ID=ins;Password=ins;Data Source=conf;max pool size=10"
+    ''' <summary>The repository's folder.</summary>
+    Public Shared ReadOnly Root As String = FindRoot()
     Private Shared ReadOnly started As New Lazy(Of Boolean)(AddressOf StartOnce)
 
     Public Sub New()
@@ -24,11 +26,7 @@ Public Class TestDatabase
         Dim objSystem As Object = fldSystem.GetValue(Nothing)
         Dim strAppPath As String = System.Web.HttpRuntime.AppDomainAppPath
         fldSystem.SetValue(Nothing, objSystem)
-        Dim root As String = AppDomain.CurrentDomain.BaseDirectory
-        While Not File.Exists(Path.Combine(root, "scripts", "db-start.sh"))
-            root = Path.GetDirectoryName(root.TrimEnd(Path.DirectorySeparatorChar))
-        End While
-        Run("bash", Path.Combine(root, "scripts", "db-start.sh"))
+        Run("bash", "scripts/db-start.sh")
         Dim port As String = If(Environment.GetEnvironmentVariable("ORA_PG_PORT"), "55432")
         Environment.SetEnvironmentVariable("PGPASSWORD", "ins")
         Run("psql", "-q -v ON_ERROR_STOP=1 -h 127.0.0.1 -p " & port & " -U ins -d conf -f " & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "testdb.sql"))
@@ -36,12 +34,40 @@ Public Class TestDatabase
         Return True
     End Function
 
-    Private Shared Sub Run(ByVal exe As String, ByVal args As String)
-        Dim info As New ProcessStartInfo(exe, args) With {.UseShellExecute = False, .RedirectStandardError = True}
+    Private Shared Function FindRoot() As String
+        Dim dir As String = AppDomain.CurrentDomain.BaseDirectory
+        While Not File.Exists(Path.Combine(dir, "Backend.slnx"))
+            dir = Path.GetDirectoryName(dir.TrimEnd(Path.DirectorySeparatorChar))
+        End While
+        Return dir
+    End Function
+
+    ''' <summary>Runs a program in Root (the web start without its build); it must succeed.</summary>
+    Public Shared Sub Run(ByVal exe As String, ByVal args As String)
+        Dim info As New ProcessStartInfo(exe, args) With {.UseShellExecute = False, .WorkingDirectory = Root, .RedirectStandardError = True, .RedirectStandardOutput = True}
+        info.EnvironmentVariables("WEB_START_NO_BUILD") = "1"
         Using p As Process = Process.Start(info)
-            Dim err As String = p.StandardError.ReadToEnd()
+            Dim err = p.StandardError.ReadToEndAsync()
+            Dim out As String = p.StandardOutput.ReadToEnd()
             p.WaitForExit()
-            If p.ExitCode <> 0 Then Throw New Exception(exe & " " & args & " failed: " & err)
+            If p.ExitCode <> 0 Then Throw New Exception(exe & " " & args & " failed: " & out & err.Result)
         End Using
     End Sub
+
+    ''' <summary>
+    ''' Waits for the lock .run/name, which test projects running in parallel take while they use
+    ''' a host that another of them starts and stops; it is held until the stream is disposed.
+    ''' </summary>
+    Public Shared Function HoldLock(ByVal name As String) As FileStream
+        Directory.CreateDirectory(Path.Combine(Root, ".run"))
+        Dim objLock As New FileStream(Path.Combine(Root, ".run", name), FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite)
+        Do
+            Try
+                objLock.Lock(0, 1)
+                Return objLock
+            Catch ex As IOException
+                Threading.Thread.Sleep(500)
+            End Try
+        Loop
+    End Function
 End Class

@@ -2,7 +2,6 @@ Imports System.Configuration
 Imports System.Data.OracleClient
 Imports System.IO
 Imports System.Net
-Imports System.Threading
 Imports Xunit
 
 ' The jobs share the database rows, the GenLogging instance and log4net's GlobalContext.
@@ -55,28 +54,14 @@ End Class
 Public Class PasswordServiceHost
     Implements IDisposable
     Private ReadOnly objLock As FileStream
-    Private ReadOnly strRoot As String
     Private ReadOnly blnStarted As Boolean
 
     Public Sub New()
-        strRoot = AppDomain.CurrentDomain.BaseDirectory
-        While Not File.Exists(Path.Combine(strRoot, "Backend.slnx"))
-            strRoot = Path.GetDirectoryName(strRoot.TrimEnd(Path.DirectorySeparatorChar))
-        End While
-        Directory.CreateDirectory(Path.Combine(strRoot, ".run"))
-        objLock = New FileStream(Path.Combine(strRoot, ".run", "web-host.lock"), FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite)
-        Do
-            Try
-                objLock.Lock(0, 1)
-                Exit Do
-            Catch ex As IOException
-                Thread.Sleep(500)
-            End Try
-        Loop
+        objLock = TestDatabase.HoldLock("web-host.lock")
         ' This checkout's host, when up, is used as it is.
         Dim strUrl As String = ConfigurationManager.AppSettings("ConPwdServiceURL") & "?wsdl"
-        If Not (File.Exists(Path.Combine(strRoot, ".run", "nginx", "nginx.pid")) AndAlso Answers(strUrl)) Then
-            Run("scripts/web-start.sh")
+        If Not (File.Exists(Path.Combine(TestDatabase.Root, ".run", "nginx", "nginx.pid")) AndAlso Answers(strUrl)) Then
+            TestDatabase.Run("bash", "scripts/web-start.sh")
             blnStarted = True
         End If
     End Sub
@@ -92,20 +77,9 @@ Public Class PasswordServiceHost
         End Try
     End Function
 
-    Private Sub Run(ByVal strArgs As String)
-        Dim info As New ProcessStartInfo("bash", strArgs) With {.UseShellExecute = False, .WorkingDirectory = strRoot, .RedirectStandardError = True, .RedirectStandardOutput = True}
-        info.EnvironmentVariables("WEB_START_NO_BUILD") = "1"
-        Using p As Process = Process.Start(info)
-            Dim strErr = p.StandardError.ReadToEndAsync()
-            Dim strOut As String = p.StandardOutput.ReadToEnd()
-            p.WaitForExit()
-            If p.ExitCode <> 0 Then Throw New Exception("bash " & strArgs & " failed: " & strOut & strErr.Result)
-        End Using
-    End Sub
-
     Public Sub Dispose() Implements IDisposable.Dispose
         Try
-            If blnStarted Then Run("scripts/web-stop.sh --host-only")
+            If blnStarted Then TestDatabase.Run("bash", "scripts/web-stop.sh --host-only")
         Finally
             objLock.Dispose()
         End Try

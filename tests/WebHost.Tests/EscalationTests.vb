@@ -12,7 +12,7 @@ Public Class EscalationTests
 
     <Fact>
     Public Sub EscalatesThePendingRequestsOnTheirDayUnlessItIsAHoliday()
-        SmtpStandIn.Psql("-f """ & Path.Combine(ExampleHost.Root, "examples", "WebHost", "escalation-requests.sql") & """")
+        ExampleHost.Psql("-f """ & Path.Combine(ExampleHost.Root, "examples", "WebHost", "escalation-requests.sql") & """")
         Dim mailDir As String = Path.Combine(ExampleHost.Root, ".run", "mail", "new")
         Dim before As New HashSet(Of String)(Directory.GetFiles(mailDir))
 
@@ -58,31 +58,14 @@ Public Class SmtpStandIn
                 Thread.Sleep(500)
             End Try
         Loop
-        Run("bash", "scripts/mail-sms-start.sh")
+        ExampleHost.Run("bash", "scripts/mail-sms-start.sh")
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Try
-            Run("bash", "scripts/mail-sms-stop.sh")
+            ExampleHost.Run("bash", "scripts/mail-sms-stop.sh")
         Finally
             objLock.Dispose()
         End Try
-    End Sub
-
-    ''' <summary>Runs psql as postgres on database conf with the given arguments.</summary>
-    Public Shared Sub Psql(ByVal args As String)
-        Run("psql", "-v ON_ERROR_STOP=1 -q ""host=127.0.0.1 user=postgres password=postgres dbname=conf"" " & args)
-    End Sub
-
-    Private Shared Sub Run(ByVal exe As String, ByVal args As String)
-        Dim info As New ProcessStartInfo(exe, args) With {.WorkingDirectory = ExampleHost.Root, .UseShellExecute = False,
-            .RedirectStandardOutput = True, .RedirectStandardError = True}
-        info.EnvironmentVariables("PGPORT") = If(Environment.GetEnvironmentVariable("ORA_PG_PORT"), "55432")
-        Using p As Process = Process.Start(info)
-            Dim err = p.StandardError.ReadToEndAsync()
-            Dim out As String = p.StandardOutput.ReadToEnd()
-            p.WaitForExit()
-            If p.ExitCode <> 0 Then Throw New Exception(exe & " " & args & " failed (" & p.ExitCode & "):" & vbLf & out & err.Result)
-        End Using
     End Sub
 End Class

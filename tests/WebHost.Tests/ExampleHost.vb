@@ -15,7 +15,7 @@ Public Class ExampleHost
 
     Public Sub New()
         Run("bash", "scripts/example-start.sh")
-        Run("psql", "-v ON_ERROR_STOP=1 -q ""host=127.0.0.1 user=postgres password=postgres dbname=conf"" -f """ & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "webhost-testdata.sql") & """")
+        Psql("-f """ & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "webhost-testdata.sql") & """")
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -36,6 +36,11 @@ Public Class ExampleHost
         Return Run("psql", "-v ON_ERROR_STOP=1 -q -tA -h 127.0.0.1 -U ins -d conf -c """ & statement.Replace("""", "\""") & """").Trim()
     End Function
 
+    ''' <summary>Runs psql as postgres on database conf with the given arguments.</summary>
+    Public Shared Sub Psql(ByVal args As String)
+        Run("psql", "-v ON_ERROR_STOP=1 -q ""host=127.0.0.1 user=postgres password=postgres dbname=conf"" " & args)
+    End Sub
+
     Private Shared Function FindRoot() As String
         Dim dir As String = AppDomain.CurrentDomain.BaseDirectory
         While Not File.Exists(Path.Combine(dir, "Backend.slnx"))
@@ -44,7 +49,7 @@ Public Class ExampleHost
         Return dir
     End Function
 
-    Private Shared Function Run(ByVal exe As String, ByVal args As String) As String
+    Friend Shared Function Run(ByVal exe As String, ByVal args As String) As String
         Dim info As New ProcessStartInfo(exe, args) With {.WorkingDirectory = Root, .UseShellExecute = False,
             .RedirectStandardOutput = True, .RedirectStandardError = True}
         info.EnvironmentVariables("WEB_START_NO_BUILD") = "1"
