@@ -1,6 +1,6 @@
 -- The register of all transactions (written by INS.CNFGTR_SAVE_PRODUCT, db/545), the approval
--- requests and the transaction-status history that the workflow jobs read (GeneralService's
--- proposal lookups, the engine's approval checks, the policy LOV). Columns as their statements
+-- requests with their approvals, the RI mappings and the transaction-status history that the
+-- workflow jobs read (GeneralService's proposal lookups, the engine's approval checks, the policy LOV). Columns as their statements
 -- name them. The proposal table GEN_PROP_INFORMATION_TAB is in db/240.
 SET ROLE ins;
 CREATE TABLE IF NOT EXISTS ins.cnfgtr_d_all_transactions (
@@ -42,6 +42,10 @@ CREATE TABLE IF NOT EXISTS ins.cnfgtr_request (
     customer_name varchar(200), customer_id varchar(50), moduleindx varchar(50), txt_intermediary_cd varchar(20),
     txt_intermediary_name varchar(200), num_insert_trans_id numeric, dat_insert_date timestamp, dat_modify_date timestamp
 );
+-- An approver's remarks on a request (cfApprovalRemarksDetails) and the reinsurance underwriting
+-- mappings of a reference (cfIsRIApprovalApproved), as their statements read them.
+CREATE TABLE IF NOT EXISTS ins.cnfgtr_request_approval (requestid numeric, date_of_approval timestamp, remarks varchar(2000));
+CREATE TABLE IF NOT EXISTS ins.cnfgtr_ri_uw_map (ref_no varchar(50));
 RESET ROLE;
 
 SET ROLE confsys;

@@ -1,11 +1,9 @@
 -- The audit and rule logs that dbutil (001_DbUtility, dbutil.vb and dbutil.11) writes through
 -- getProcArrayList: INS.PROC_INSERT_AUDIT_LOG (the main row in ins.cnfgtr_trans_audit_log, db/020,
--- with a new transaction id when none is given), INS.PROC_INSERT_AUDIT_LOG_DTLS_UW (one
--- underwriting step), INS.BLAZE_LOG_XML and INS.BLAZE_LOG_TAB (a rule run logged for two
--- references; '1' when logged).
+-- with a new transaction id from the table's one sequence, db/100, when none is given),
+-- INS.PROC_INSERT_AUDIT_LOG_DTLS_UW (one underwriting step), INS.BLAZE_LOG_XML and
+-- INS.BLAZE_LOG_TAB (a rule run logged for two references; '1' when logged).
 SET ROLE ins;
-
-CREATE SEQUENCE IF NOT EXISTS ins.seq_audit_log_trans_id;
 
 CREATE OR REPLACE FUNCTION ins.proc_insert_audit_log(i_num_auth_token_id varchar, i_num_transaction_id varchar,
     i_dat_trans_date timestamp, i_txt_trans_type varchar, i_txt_user_id varchar, i_num_trans_type numeric,
@@ -17,7 +15,7 @@ BEGIN
     IF i_num_transaction_id ~ '^\s*\d+\s*$' THEN
         o_num_transaction_id := i_num_transaction_id::numeric;
     ELSIF i_num_transaction_id IS NULL THEN
-        o_num_transaction_id := nextval('ins.seq_audit_log_trans_id');
+        o_num_transaction_id := nextval('ins.seq_audit_trans_id');
     ELSE
         o_txt_error_text := 'Transaction id is not a number: ' || i_num_transaction_id;
         RETURN;

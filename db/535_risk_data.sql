@@ -87,12 +87,14 @@ LANGUAGE sql AS $$
 
 CREATE OR REPLACE FUNCTION ins.update_pkg_section_date(i_trans_id_new numeric, i_trans_dt_new timestamp, OUT o_errtxt varchar)
 LANGUAGE plpgsql AS $$
+DECLARE n integer;
 BEGIN
     UPDATE ins.cnfgtr_risk_grid_detail SET dat_section_date = i_trans_dt_new
     WHERE num_reference_number = i_trans_id_new AND dat_reference_date = i_trans_dt_new;
+    GET DIAGNOSTICS n = ROW_COUNT;
     UPDATE ins.cnfgtr_otherdtls_grid SET dat_section_date = i_trans_dt_new
     WHERE num_reference_number = i_trans_id_new AND dat_reference_date = i_trans_dt_new;
-    IF NOT FOUND THEN o_errtxt := 'No sections for reference ' || coalesce(i_trans_id_new::text, ''); END IF;
+    IF n = 0 AND NOT FOUND THEN o_errtxt := 'No sections for reference ' || coalesce(i_trans_id_new::text, ''); END IF;
 END $$;
 
 -- Copy_Repeatable_Blocks: the blocks of risk RSKSRL under the old reference become risk NEWSRL of

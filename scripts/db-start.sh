@@ -53,6 +53,8 @@ BEGIN
 END $$;
 SELECT 'CREATE DATABASE conf' WHERE NOT EXISTS (SELECT FROM pg_database WHERE datname = 'conf') \gexec
 ALTER DATABASE conf SET search_path = "$user", public, oracle, pg_catalog;
+-- Date text is read day first, as the product writes it (culture en-US with dd/MM/yyyy).
+ALTER DATABASE conf SET DateStyle = 'ISO, DMY';
 SQL
 
 psql -d conf <<'SQL'

@@ -73,3 +73,19 @@ END $$;
 -- dual))"); PostgreSQL has no one-argument to_char for text.
 CREATE OR REPLACE FUNCTION public.to_char(text)
 RETURNS text LANGUAGE sql IMMUTABLE AS $$ SELECT $1 $$;
+-- Oracle's || takes NULL as empty text and gives NULL only when the result is empty, e.g.
+-- ClsCoverntQuataReport's "e.electrical || '/-'", "/-" for a null amount. These have the argument
+-- types of pg_catalog's || for text, so they stand in its place (public comes first in the path).
+CREATE OR REPLACE FUNCTION public.ora_concat(text, text) RETURNS text LANGUAGE sql STABLE AS $$ SELECT nullif(concat($1, $2), '') $$;
+CREATE OR REPLACE FUNCTION public.ora_concat(anynonarray, text) RETURNS text LANGUAGE sql STABLE AS $$ SELECT nullif(concat($1, $2), '') $$;
+CREATE OR REPLACE FUNCTION public.ora_concat(text, anynonarray) RETURNS text LANGUAGE sql STABLE AS $$ SELECT nullif(concat($1, $2), '') $$;
+DO $$
+DECLARE t text[];
+BEGIN
+  FOREACH t SLICE 1 IN ARRAY ARRAY[['text', 'text'], ['anynonarray', 'text'], ['text', 'anynonarray']] LOOP
+    IF NOT EXISTS (SELECT FROM pg_operator WHERE oprname = '||' AND oprnamespace = 'public'::regnamespace
+                   AND oprleft = t[1]::regtype AND oprright = t[2]::regtype) THEN
+      EXECUTE format('CREATE OPERATOR public.|| (LEFTARG = %s, RIGHTARG = %s, FUNCTION = public.ora_concat)', t[1], t[2]);
+    END IF;
+  END LOOP;
+END $$;

@@ -137,6 +137,8 @@ Public Class DataAccessWorkFlowTests
         Dim strID As String = NewTransaction("WF_DEMO")
         objDAL.csGUIDLinkIDMapping(strID, "916002", "WFD_PROPOSAL", "")
         Assert.False(objDAL.cfIsApprovalPending(strID))
+        Exec("DELETE FROM cnfgtr_request WHERE trans_no = '916002'")
+        Exec("DELETE FROM cnfgtr_request_approval WHERE requestid = 91602")
         Exec("INSERT INTO cnfgtr_request (requestid, trans_no, grpid, request_status, remarks, txt_workflow_appr_guid) VALUES (91601, '916002', :p0, 'I', 'Check premium', :p1)", "DBU_UW", strID)
         Exec("INSERT INTO cnfgtr_request (requestid, trans_no, grpid, request_status, remarks, txt_workflow_appr_guid) VALUES (91602, '916002', :p0, 'I', 'Check premium', :p1)", "DBU_SALES", strID)
         Assert.True(objDAL.cfIsApprovalPending(strID))
@@ -147,6 +149,20 @@ Public Class DataAccessWorkFlowTests
         Exec("UPDATE cnfgtr_request SET request_status = 'R' WHERE txt_workflow_appr_guid = :p0", strID)
         Assert.True(objDAL.cfIsApprovalRejected(strID))
         Assert.False(objDAL.cfIsApprovalPending(strID))
+        ' The approver's remarks beside the request's reason.
+        Exec("INSERT INTO cnfgtr_request_approval (requestid, date_of_approval, remarks) VALUES (91602, DATE '2026-11-26', 'Premium too low')")
+        Dim drRemarks As DataRow = objDAL.cfApprovalRemarksDetails(strID).Rows.Cast(Of DataRow).Single()
+        Assert.Equal({"REJECTED", "DBU_SALES", "26/11/2026", "Premium too low", "Check premium"}, drRemarks.ItemArray.Take(5).Select(Function(v) v.ToString()))
+
+        ' RI approval: an RI transaction with a reinsurance mapping of its link id.
+        Exec("DELETE FROM cnfgtr_d_all_transactions WHERE trans_id = '916002'")
+        Exec("DELETE FROM cnfgtr_ri_uw_map WHERE ref_no = '916002'")
+        Exec("INSERT INTO cnfgtr_d_all_transactions (trans_id, status) VALUES ('916002', 'RI')")
+        Assert.False(objDAL.cfIsRIApprovalApproved(strID))
+        Exec("INSERT INTO cnfgtr_ri_uw_map (ref_no) VALUES ('916002')")
+        Assert.True(objDAL.cfIsRIApprovalApproved(strID))
+        Exec("UPDATE cnfgtr_d_all_transactions SET status = 'nri' WHERE trans_id = '916002'")
+        Assert.False(objDAL.cfIsRIApprovalApproved(strID))
     End Sub
 
     <Fact>

@@ -32,10 +32,10 @@ Public Class MessageDatabaseTests
     Public Sub ShownErrorsAreLoggedToTheMessageLog()
         Dim objMsg As New clsConfExHandlingBL()
         Dim objDb As New DataObjectClass()
-        objMsg.csLogError("It's wrong", "9102", "2026-12-01", "USER9", "E7", "stack")
+        objMsg.csLogError("It's wrong", "9102", "26/11/2026", "USER9", "E7", "stack")
         Dim row As DataRow = objDb.getSQLDataRow("select txt_error_msg, dat_ref_date from ins.cnfgtr_message_log where num_ref_no = 9102 and txt_user_id = 'USER9'")
         Assert.Equal("It's wrong", row("TXT_ERROR_MSG"))
-        Assert.Equal(New Date(2026, 12, 1), row("DAT_REF_DATE"))
+        Assert.Equal(New Date(2026, 11, 26), row("DAT_REF_DATE"))
 
         objDb.ExecuteSQL("delete from ins.cnfgtr_message_log where num_ref_no = 9102")
     End Sub

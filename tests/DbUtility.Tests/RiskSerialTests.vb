@@ -13,18 +13,18 @@ Public Class RiskSerialTests
     <Fact>
     Public Sub BlocksAreCopiedToANewRiskAndSerialsFollow()
         Dim objDb As New DataObjectClass()
-        Dim day As New Date(2026, 10, 6)
+        Dim day As New Date(2026, 10, 26)
         For Each t As String In New String() {"cnfgtr_risk_grid_detail", "cnfgtr_risk_grid_detail_temp", "cnfgtr_risk_serial"}
             objDb.ExecuteSQL("delete from ins." & t & " where num_reference_number between 9121 and 9123")
         Next
         For Each t As String In New String() {"cnfgtr_risk_grid_detail", "cnfgtr_risk_grid_detail_temp"}
-            objDb.ExecuteSQL("insert into ins." & t & " (num_reference_number, dat_reference_date, num_risk_serial, blk_id, num_section_id) values (9121, date '2026-10-06', 1, 1, 1), (9121, date '2026-10-06', 1, 2, 1)")
+            objDb.ExecuteSQL("insert into ins." & t & " (num_reference_number, dat_reference_date, num_risk_serial, blk_id, num_section_id) values (9121, date '2026-10-26', 1, 1, 1), (9121, date '2026-10-26', 1, 2, 1)")
         Next
         Dim util As New dbutil()
         Dim msg As String = ""
 
-        Assert.Equal(1, util.Copy_Repeatable_Blocks("9121", "2026-10-06", "9122", "2026-10-06", 1, 2, "Y", msg, objDb))
-        Assert.Equal(1, util.Copy_Repeatable_Blocks("9121", "2026-10-06", "9122", "2026-10-06", 1, 2, "Y", msg, objDb))
+        Assert.Equal(1, util.Copy_Repeatable_Blocks("9121", "2026-10-26", "9122", "2026-10-26", 1, 2, "Y", msg, objDb))
+        Assert.Equal(1, util.Copy_Repeatable_Blocks("9121", "2026-10-26", "9122", "2026-10-26", 1, 2, "Y", msg, objDb))
         Assert.Equal(2D, objDb.getSQLDataRow("select count(*) from ins.cnfgtr_risk_grid_detail_temp where num_reference_number = 9122 and num_risk_serial = 2")(0))
         Assert.Equal(2, util.getRiskSerial(New Reference With {.REFERENCE_NUM = 9122, .REFERENCE_DATE = day}, msg, objDb))
         Assert.Equal(0, util.getRiskSerial(New Reference With {.REFERENCE_NUM = 9123, .REFERENCE_DATE = day}, msg, objDb))

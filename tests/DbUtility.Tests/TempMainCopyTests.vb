@@ -17,7 +17,7 @@ Public Class TempMainCopyTests
         For Each t As String In New String() {"cnfgtr_risk_grid_detail", "cnfgtr_risk_grid_detail_temp", "cnfgtr_otherdtls_grid", "cnfgtr_otherdtls_grid_temp"}
             objDb.ExecuteSQL("delete from ins." & t & " where num_reference_number between 9111 and 9113")
         Next
-        objDb.ExecuteSQL("insert into ins.cnfgtr_risk_grid_detail (num_reference_number, dat_reference_date, num_risk_serial, blk_id, num_section_id, txt_value) values (9111, date '2026-10-05', 1, 1, 1, 'car'), (9111, date '2026-10-05', 1, 2, 2, 'van')")
+        objDb.ExecuteSQL("insert into ins.cnfgtr_risk_grid_detail (num_reference_number, dat_reference_date, num_risk_serial, blk_id, num_section_id, txt_value) values (9111, date '2026-10-05', 1, 1, 1, 'car'), (9111, date '2026-10-05', 1, 2, 2, 'van'), (9113, date '2026-10-05', 1, 1, 1, 'bike')")
         objDb.ExecuteSQL("insert into ins.cnfgtr_otherdtls_grid (num_reference_number, dat_reference_date, num_risk_serial, blk_id, num_section_id, txt_value) values (9111, date '2026-10-05', 1, 1, 1, 'driver')")
         Dim util As New dbutil()
         Dim msg As String = ""
@@ -35,6 +35,7 @@ Public Class TempMainCopyTests
         Assert.Equal(0, Count("cnfgtr_otherdtls_grid", 9113))
         Assert.Equal(1, util.UpdateSectionDateAfterPackageFinalize("9112", day, msg, objDb))
         Assert.Equal(1, Count("cnfgtr_risk_grid_detail", 9112, " and dat_section_date = date '2026-10-05'"))
+        Assert.Equal(1, util.UpdateSectionDateAfterPackageFinalize("9113", day, msg, objDb))
         Assert.Equal(0, util.UpdateSectionDateAfterPackageFinalize("9119", day, msg, objDb))
 
         Assert.True(util.RemoveDataFromTemporaryTable("9111", day))

@@ -2,8 +2,8 @@ Imports System.IO
 Imports DbUtility
 
 ''' <summary>
-''' Starts the PostgreSQL stand-in once (scripts/db-start.sh), loads testdb.sql and points
-''' DataObjectClass at it as user ins.
+''' Starts the PostgreSQL stand-in once (scripts/db-start.sh), loads testdb.sql, points
+''' DataObjectClass at it as user ins and sets the hosts' culture.
 ''' </summary>
 ''' <remarks>
 ''' Under Mono, System.Web's HttpRuntime (which a SOAP client or HttpUtility starts) puts its web
@@ -26,6 +26,11 @@ Public Class TestDatabase
         Dim objSystem As Object = fldSystem.GetValue(Nothing)
         Dim strAppPath As String = System.Web.HttpRuntime.AppDomainAppPath
         fldSystem.SetValue(Nothing, objSystem)
+        ' The culture the hosts set (GeneralService, GeneralServiceBL): en-US, short dates day first.
+        Dim objCulture As New Globalization.CultureInfo("en-US", False)
+        objCulture.DateTimeFormat.ShortDatePattern = "dd/MM/yyyy"
+        Globalization.CultureInfo.DefaultThreadCurrentCulture = objCulture
+        Threading.Thread.CurrentThread.CurrentCulture = objCulture
         Run("bash", "scripts/db-start.sh")
         Dim port As String = If(Environment.GetEnvironmentVariable("ORA_PG_PORT"), "55432")
         Environment.SetEnvironmentVariable("PGPASSWORD", "ins")

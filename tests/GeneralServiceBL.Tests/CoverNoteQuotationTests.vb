@@ -14,13 +14,14 @@ Public Class CoverNoteQuotationTests
                         objCN.PERIOD_OF_VALIDITY, objCN.VEHICLE_MAKE, objCN.PRODUCT_NAME, objCN.BRANCH_OFFICE_NAME, objCN.NAME_OF_INSURED))
     End Sub
 
+    ' A null amount shows as "/-", as Oracle's || gives it (NONELECTRICAL).
     <Fact>
     Public Sub QuotationDetailsAddUpThePremium()
         Dim objResult As GeneralServiceResult = New GeneralService().GetQuatationDetails("918001")
         Assert.Equal("", objResult.ErrorMsg)
         Dim objQ As clsQuotationDTLS = objResult.ClsQuotationDTLS(0)
-        Assert.Equal("5501|Private Car Package|300000/-|310000/-|2900/-|9|1,50,000.00/-|151100/-|153100/-|153409/-",
-            String.Join("|", objQ.POLICY_NO, objQ.PRODUCT_NAME, objQ.VEHICLE_IDV, objQ.TOTAL_IDV, objQ.NET_PREMIUM, objQ.EDUCATION_CESS,
+        Assert.Equal("5501|Private Car Package|300000/-|310000/-|10000/-|/-|2900/-|9|1,50,000.00/-|151100/-|153100/-|153409/-",
+            String.Join("|", objQ.POLICY_NO, objQ.PRODUCT_NAME, objQ.VEHICLE_IDV, objQ.TOTAL_IDV, objQ.ELECTRICAL, objQ.NONELECTRICAL, objQ.NET_PREMIUM, objQ.EDUCATION_CESS,
                         objQ.PAID_DRIVER_ENDT_IMT_28_B2, objQ.TOTAL_LIABILITY_PREMIUM, objQ.TOTAL_PACKAGE_PREMIUM_AB, objQ.TOTAL_PREMIUM_PAYABLE))
     End Sub
 
