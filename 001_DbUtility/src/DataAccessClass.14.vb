@@ -96,7 +96,7 @@ Partial Public Class DataAccessClass
                                                 stSQL = "insert into CONFSYS.WF_SILVERLIGHT_WORKFLOW_MAP(TXT_MAP_ID,TXT_SILVERLIGHT_URL,NUM_PRODUCT_CODE) values('" & Replace(arrChildgroup(I, 0).ToString, "'", "''") & "','" & Replace(arrChildgroup(I, 1).ToString, "'", "''") & "'," & (Convert.ToDecimal(arrChildgroup(I, 2))) & ")"
                                                 objDataObject.ExecuteSQL(stSQL)
                                             Else
-                                                stSQL = "update CONFSYS.WF_SILVERLIGHT_WORKFLOW_MAP  set TXT_SILVERLIGHT_URL='" & Replace(arrChildgroup(I, 1).ToString, "'", "''") & "',NUM_PRODUCT_CODE=" & (Convert.ToDecimal(arrChildgroup(I, 2))) & " where TXT_MAP_ID='" & Replace(arrChildgroup(I, 0).ToString, "'", "''") & "'"
+                                                stSQL = "update CONFSYS.WF_SILVERLIGHT_WORKFLOW_MAP  set TXT_SILVERLIGHT_URL='" & Replace(arrChildgroup(I, 1).ToString, "'", "''") & "',NUM_PRODUCT_CODE=" & (Convert.ToDecimal(arrChildgroup(I, 2))) & " where TXT_MAP_ID='" & Replace(arrChildgroup(I, 0).ToString, "'", "''") & "' and NUM_PRODUCT_CODE = " & (Convert.ToDecimal(arrChildgroup(I, 2)))
                                                 objDataObject.ExecuteSQL(stSQL)
                                             End If
                                         Else

@@ -300,7 +300,7 @@ Friend Class GeneralServiceBL
             strSQL = "SELECT NUM_CURR_RATE,NUM_CURR_RATE_INVERSE FROM(SELECT NUM_CURR_RATE,NUM_CURR_RATE_INVERSE " & _
                 "FROM CONFSYS.CNFGTR_FOREX_RATE_MSTR_LOG WHERE TXT_CURR_BASE_SYM='" & _
                 Replace(objBaseCurrency.CurrencySymbol, "'", "''") & "' AND TXT_CURR_SYM='" & _
-                Replace(objCurrency.CurrencySymbol, "'", "''") & "' AND TO_DATE( '" & objDate.ToString("dd/MM/yyyy HH:mm:ss tt") & "', 'DD/MM/YYYY HH:MI:SS AM')" & _
+                Replace(objCurrency.CurrencySymbol, "'", "''") & "' AND TO_DATE( '" & objDate.ToString("dd/MM/yyyy hh:mm:ss tt") & "', 'DD/MM/YYYY HH:MI:SS AM')" & _
                 " > DAT_CURR_INSERT_DATE" & _
                 " ORDER BY DAT_CURR_INSERT_DATE DESC)WHERE ROWNUM=1"
 
@@ -384,7 +384,7 @@ Friend Class GeneralServiceBL
             strSQL = "SELECT NUM_CURR_RATE,NUM_CURR_RATE_INVERSE FROM(SELECT NUM_CURR_RATE,NUM_CURR_RATE_INVERSE " & _
                 "FROM CONFSYS.CNFGTR_FOREX_RATE_MSTR_LOG WHERE TXT_CURR_BASE_SYM='" & _
                 Replace(objBaseCurrency.CurrencySymbol, "'", "''") & "' AND TXT_CURR_SYM='" & _
-                Replace(objCurrency.CurrencySymbol, "'", "''") & "' AND TO_DATE( '" & objDate.ToString("dd/MM/yyyy HH:mm:ss tt") & "', 'DD/MM/YYYY HH:MI:SS AM')" & _
+                Replace(objCurrency.CurrencySymbol, "'", "''") & "' AND TO_DATE( '" & objDate.ToString("dd/MM/yyyy hh:mm:ss tt") & "', 'DD/MM/YYYY HH:MI:SS AM')" & _
                 " > DAT_CURR_INSERT_DATE" & _
                 " ORDER BY DAT_CURR_INSERT_DATE DESC)WHERE ROWNUM=1"
             dTable = objDO.getSQLDataRow(strSQL)

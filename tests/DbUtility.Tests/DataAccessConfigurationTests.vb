@@ -385,8 +385,8 @@ Partial Public Class DataAccessConfigurationTests
         Assert.Equal({"9001"}, Rows(objDAL.cfGetNotificationWorkFlowProcessID(strWF, "DACLOB", "DAC_G8"), "TXT_PROCESS_ID"))
         Assert.False(objDAL.cfProductfilterRequered("DAC_G8", "DACLOB", "9001"))
 
-        ' A Silverlight map with a page per product, then saved again with one product's page changed
-        ' and the other product left out.
+        ' A Silverlight map with a page per product, saved again with both pages changed, then with
+        ' one product's page changed and the other product left out.
         Dim arrChild(2, 2) As String
         arrChild(0, 0) = "" : arrChild(0, 1) = "http://sl/1" : arrChild(0, 2) = "9511"
         arrChild(1, 0) = "" : arrChild(1, 1) = "http://sl/2" : arrChild(1, 2) = "9512"
@@ -398,6 +398,11 @@ Partial Public Class DataAccessConfigurationTests
         Assert.Equal("http://sl/2", objDAL.cfGetSilverLightURL("DAC_G8S", "DACLOB", "9001", "DACP2"))
         Assert.Equal("", objDAL.cfGetSilverLightURL("DAC_G8", "DACLOB", "9001", "DACP2"))
         Assert.StartsWith("http://sl/", objDAL.cfGetSilverLightURLWWithMapID(strMap))
+        Dim arrBoth(2, 2) As String
+        arrBoth(0, 0) = strMap : arrBoth(0, 1) = "http://sl/1b" : arrBoth(0, 2) = "9511"
+        arrBoth(1, 0) = strMap : arrBoth(1, 1) = "http://sl/2b" : arrBoth(1, 2) = "9512"
+        Assert.Equal(1, objDAL.cfSaveGrouping("DAC_G8S", "DACLOB", "9001", strWF, 0, When2, strErr, True, arrBoth, strMap))
+        Assert.Equal("9511:http://sl/1b,9512:http://sl/2b", New DataObjectClass().getSQLDataRow("SELECT string_agg(num_product_code || ':' || txt_silverlight_url, ',' ORDER BY num_product_code) FROM confsys.wf_silverlight_workflow_map WHERE txt_map_id = '" & strMap & "'")(0))
         Dim arrAgain(1, 2) As String
         arrAgain(0, 0) = strMap : arrAgain(0, 1) = "http://sl/1b" : arrAgain(0, 2) = "9511"
         Assert.Equal(1, objDAL.cfSaveGrouping("DAC_G8S", "DACLOB", "9001", strWF, 0, When2, strErr, True, arrAgain, strMap))

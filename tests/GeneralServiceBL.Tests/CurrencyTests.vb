@@ -28,7 +28,8 @@ Public Class CurrencyTests
         Assert.Equal(8000.0, objService.ConvertCurrencyLog(Cur("INR"), Cur("USD"), 100, True, datRate).CurrencyAmountConverted)
         Assert.Equal(0.012, objService.GetExchangeRate(Cur("INR"), Cur("USD")).ExchangeRate)
         Assert.Equal(0.0125, objService.GetExchangeRateLog(Cur("INR"), Cur("USD"), datRate).ExchangeRate)
-        Assert.Equal(84.75, objService.GetExchangeRateLog(Cur("INR"), Cur("USD"), datRate.AddMonths(6)).ExchangeRateInverse)
+        ' An afternoon time (15:45) finds the latest rate logged before it.
+        Assert.Equal(84.75, objService.GetExchangeRateLog(Cur("INR"), Cur("USD"), datRate.AddMonths(6).AddHours(5.25)).ExchangeRateInverse)
 
         Dim dtRates As DataTable = objService.GetExRateForTargetCurrency("INR")
         Assert.Equal(1, dtRates.Rows.Count)

@@ -18,5 +18,7 @@ Public Class MessagePageTests
         ' The table was read once: a changed row shows only after the cache drops it.
         ExampleHost.Sql("UPDATE ins.gen_message_structure SET txt_message = 'Changed' WHERE num_message_id = 9601")
         Assert.Contains("Limit:, Amount 100 over 200", ExampleHost.GetPage(query, cookies))
+        ' A query without URL keeps the session's.
+        Assert.Equal("Policy/NewPolicy.aspx", ExampleHost.Sql("SELECT string_agg(DISTINCT txt_navigation_path, ',') FROM ins.cnfgtr_man_sys_reject_dtls WHERE txt_reject_user_id = 'webuser1'"))
     End Sub
 End Class

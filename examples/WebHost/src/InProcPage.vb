@@ -27,7 +27,12 @@ Public Class InProcPage
         out.Append(objData.getObject("INS.REFERENCE_TYP").TypeName & vbLf)
 
         Dim cursorParams As New ArrayList From {Param(pkg, "P_MIN", context.Request("min"), 1, 2), Param(pkg, "P_CUR", DBNull.Value, 2, 102)}
-        For Each row As DataRow In objData.getCursorDataTable(cursorParams, "P_CUR").Rows
+        Dim dtCursor As DataTable = objData.getCursorDataTable(cursorParams, "P_CUR")
+        If dtCursor Is Nothing Then
+            context.Response.Write("getCursorDataTable: " & objData.ErrorMessage & vbLf)
+            Return
+        End If
+        For Each row As DataRow In dtCursor.Rows
             out.Append(String.Join(",", row.ItemArray) & vbLf)
         Next
 

@@ -20,7 +20,7 @@ Public Class MessagePage
     Protected Overrides Sub OnLoad(ByVal e As EventArgs)
         MyBase.OnLoad(e)
         For Each key As String In New String() {"URL", "ModeOfOperation", "AppUserID"}
-            If Request(key) IsNot Nothing Then Session(key) = Request(key)
+            If Request.QueryString(key) IsNot Nothing Then Session(key) = Request.QueryString(key)
         Next
         Dim objMsg As New DbUtility.clsConfExHandlingBL()
         Dim strMessage As String = objMsg.cfGetFixedMessage("", Request("msgid"), Request("prod"), "", Request("values"))

@@ -26,8 +26,8 @@ Public Class TypesPage
         Dim strMsg As String = ""
 
         Dim objRef As Object = objDbUtil.GetReferenceType(req("prod"), req("module"), req("status"), strMsg, objData)
-        If objRef Is Nothing Then
-            context.Response.Write("GetReferenceType: " & objData.ErrorMessage & vbLf)
+        If objRef Is Nothing OrElse IsDBNull(objRef) Then
+            context.Response.Write("GetReferenceType: " & objData.ErrorMessage & strMsg & vbLf)
             Return
         End If
         out.Append(Show(objRef) & vbLf)
