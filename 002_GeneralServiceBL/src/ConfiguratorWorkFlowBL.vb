@@ -159,7 +159,7 @@ Namespace Global.ConfiguratorWorkFlowBL
             Dim strLVStateID As String = Rows(objLVDAL.cfGetAllStateDataTable()).Where(Function(r) r("TXT_STATE_NAME").ToString = strLVState).Select(Function(r) r("TXT_STATE_ID").ToString).FirstOrDefault()
             For Each drLVConfig As DataRow In Rows(objLVDAL.cfGetNotificationDetailsDataTable())
                 If drLVConfig("TXT_WORKFLOW_NAME").ToString = objLVParams.WorkFlowName AndAlso drLVConfig("TXT_STATE_ID").ToString = strLVStateID AndAlso Not IsDBNull(drLVConfig("TXT_NOTIFI_GRP_ID")) Then
-                    objLVDAL.cfInsertNotificationTrans(objLVParams.GUIDWorkFlow, strLVStateID, objLVParams.UserRole, drLVConfig("TXT_NOTIFI_GRP_ID").ToString, objLVParams.LOBName, objLVParams.WorkFlowProcessName, "PENDING", drLVConfig("TXT_NOTIFI_MSG").ToString, objLVParams.WorkFlowName, strLVErr, 0, "")
+                    objLVDAL.cfInsertNotificationTrans(objLVParams.GUIDWorkFlow, strLVStateID, objLVParams.UserRole, drLVConfig("TXT_NOTIFI_GRP_ID").ToString, objLVParams.LOBName, objLVParams.WorkFlowProcessName, "PENDING", drLVConfig("TXT_NOTIFI_MSG").ToString, Rows(objLVDAL.cfGetWorkflowCaptionFromWFGuid(objLVParams.GUIDWorkFlow)).Select(Function(r) r(0).ToString).FirstOrDefault(), strLVErr, 0, "")
                 End If
             Next
             Dim objLVMsg As New Global.GeneralServiceBL.MessageUtility()

@@ -50,6 +50,7 @@ Public Class WorkFlowTests
         Assert.Equal("WFD_APPROVAL", objState.GetLastVisitedState)
         ' WFD_APPROVAL notifies group WF_APPROVERS.
         Assert.Equal(1, CInt(New DbUtility.DataAccessClass().cfCheckNotification(strGUID, "9002").Rows(0)(0)))
+        Assert.Equal("Demo workflow", ServiceHost.Row("SELECT txt_workflow_caption FROM workflow_notification_trans WHERE txt_workflow_guid = :p0", strGUID)(0))
         Assert.Equal("WFD_APPROVAL:WFD_POLICY", objService.GetWorkFlowPossibleStates("WF_DEMO", strGUID, "WFD_PROPOSAL:WFD_APPROVAL:WFD_POLICY"))
         Assert.Equal("<table><tr><td>Proposal</td><td>P" & strGUID & "</td></tr></table>", objService.GetWorkFlowMessageHtml(strGUID))
         Assert.Equal("Proposal", objService.GetWorkFlowMessageList(strGUID).ConfWFHelper.WFMessageList(0).ItemLabel)
