@@ -162,7 +162,7 @@ Namespace Global.ConfiguratorWorkFlowBL
                     objLVDAL.cfInsertNotificationTrans(objLVParams.GUIDWorkFlow, strLVStateID, objLVParams.UserRole, drLVConfig("TXT_NOTIFI_GRP_ID").ToString, objLVParams.LOBName, objLVParams.WorkFlowProcessName, "PENDING", drLVConfig("TXT_NOTIFI_MSG").ToString, Rows(objLVDAL.cfGetWorkflowCaptionFromWFGuid(objLVParams.GUIDWorkFlow)).Select(Function(r) r(0).ToString).FirstOrDefault(), strLVErr, 0, "")
                 End If
             Next
-            Dim objLVMsg As New Global.GeneralServiceBL.MessageUtility()
+            Dim objLVMsg As New Global.GeneralServiceBL.MessageUtility(New Global.GeneralServiceBL.GeneralService().GenServiceParam)
             For Each drLVMail As DataRow In Rows(objLVDAL.cfGetStateNotificationDetails(objLVParams.GUIDWorkFlow, strLVState, 0))
                 objLVMsg.SendMailFunc(drLVMail("TXT_TO_MAILID").ToString, objLVParams.SystemMailSender, drLVMail("TXT_SUBJECT").ToString, drLVMail("TXT_MESSAGE_BODY").ToString, "")
             Next

@@ -116,7 +116,7 @@ Public Class GeneralService
         AuthenticationBL.Initialize()
     End Sub
 
-    Private ReadOnly Property GenServiceParam() As GeneralServiceParam
+    Friend ReadOnly Property GenServiceParam() As GeneralServiceParam
         Get
             Return objCVGenServiceParam
         End Get

@@ -2,8 +2,14 @@ Imports Xunit
 
 ' G10: the workflow jobs of GeneralService on the WF_DEMO definition
 ' (examples/GeneralServiceBL/workflow-definition.sql, loaded by testdb.sql).
+<Collection("MailSms")>
 Public Class WorkFlowTests
     Implements IClassFixture(Of TestDatabase)
+    Private ReadOnly standIns As MailSmsStandIns
+
+    Public Sub New(ByVal fixture As MailSmsStandIns)
+        standIns = fixture
+    End Sub
 
     Friend Shared Function Initiate() As String
         Return New GeneralService().InitiateWorkFlow(New Dictionary(Of String, String) From {
@@ -58,6 +64,24 @@ Public Class WorkFlowTests
         Assert.Equal("Policy.aspx?PROPOSAL=P" & strGUID, Move(strGUID, "A" & strGUID, "WFD_APPROVAL").ConfWFHelper.WFStateAction)
         Assert.Equal("WFD_POLICY", objService.GetWorkFlowState(strGUID).WorkFlowStateInfo.GetLastVisitedState)
     End Sub
+    <Fact>
+    Public Sub EnteringAStateSendsItsMailAndSms()
+        Dim strMark As String = Guid.NewGuid().ToString("N")
+        Dim objDO As New DbUtility.DataObjectClass()
+        Dim arrMark() As IDataParameter = {New System.Data.OracleClient.OracleParameter("mark", strMark)}
+        ' WFD_APPROVAL's rules: a mail (0) and an SMS (1).
+        objDO.ExecuteSQL("INSERT INTO confsys.workflow_state_notification (txt_workflow_id, txt_state_id, num_mailsms, txt_to_mailid, txt_subject, txt_message_body, txt_message_mode) VALUES ('9001', 9002, 0, 'uw@client.test', 'Approve ' || :mark, 'Proposal waits', 'Mail'), ('9001', 9002, 1, '9800000009', NULL, 'Approve ' || :mark, 'SMS')", arrMark)
+        Try
+            Dim strGUID As String = Initiate().Split("*"c)(0)
+            Assert.Equal("", Move(strGUID, "P" & strGUID, "WFD_PROPOSAL").ErrorText)
+            Assert.Contains("X-RcptTo: uw@client.test", Assert.Single(standIns.Mails("Subject: Approve " & strMark)))
+            Assert.Equal("9800000009", Assert.Single(standIns.Sms(strMark))(1))
+            Assert.Equal(2, standIns.StatusRows(strMark).Select("is_success = 'S'").Length)
+        Finally
+            objDO.ExecuteSQL("DELETE FROM confsys.workflow_state_notification WHERE txt_subject = 'Approve ' || :mark OR txt_message_body = 'Approve ' || :mark", arrMark)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub UnknownTransactionIsRefused()
         Assert.Equal("Invalid workflow transaction W0", Move("W0", "P0", "WFD_PROPOSAL").ErrorText)
