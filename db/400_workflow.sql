@@ -139,30 +139,16 @@ BEGIN
     END IF;
 END $$;
 
--- RollbackWorkFlowTransaction: undoes what a failed step recorded for state WFStateName of
--- transaction WFTransactionID (its completion, its visit, the link id StateLinkIdData mapped to
--- it) and makes the last state still visited current again. ERRTXT 'NA' on success, else why not.
+-- RollbackWorkFlowTransaction: called after the engine has rolled back the failed step's own
+-- database transaction, which undoes all the step recorded; what earlier steps committed stays.
+-- ERRTXT 'NA' on success, else why not.
 CREATE OR REPLACE FUNCTION ins.workflow_rollback_handler(wftransactionid varchar, wfstatename varchar, wfstatetype varchar,
     statelinkiddata varchar, stateotherinfo varchar, userid varchar, userrole varchar, OUT errtxt varchar)
 LANGUAGE plpgsql AS $$
-DECLARE
-    v_state numeric;
-    v_last numeric;
 BEGIN
     IF NOT EXISTS (SELECT 1 FROM ins.workflow_transaction WHERE txt_wf_trans_id = wftransactionid) THEN
         errtxt := 'Workflow transaction ' || coalesce(wftransactionid, '') || ' not found';
         RETURN;
-    END IF;
-    SELECT txt_state_id INTO v_state FROM confsys.workflow_state_master WHERE txt_state_name = wfstatename;
-    DELETE FROM ins.workflow_completed_state WHERE txt_workflow_guid = wftransactionid AND txt_completed_state_id = v_state;
-    DELETE FROM ins.workflow_linkid_mapping WHERE txt_workflow_guid = wftransactionid AND txt_link_id_state = v_state
-       AND txt_link_id = statelinkiddata;
-    DELETE FROM ins.workflow_state_transition_dtls WHERE txt_workflow_guid = wftransactionid AND txt_visited_state_id = v_state;
-    SELECT txt_visited_state_id INTO v_last FROM ins.workflow_state_transition_dtls
-     WHERE txt_workflow_guid = wftransactionid ORDER BY dat_insert_date DESC LIMIT 1;
-    IF v_last IS NOT NULL THEN
-        UPDATE ins.workflow_state_transition SET txt_current_state_id = v_last, dat_modify_date = localtimestamp(0)
-         WHERE txt_workflow_guid = wftransactionid;
     END IF;
     errtxt := 'NA';
 END $$;

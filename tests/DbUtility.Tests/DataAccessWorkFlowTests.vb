@@ -82,7 +82,7 @@ Public Class DataAccessWorkFlowTests
     End Sub
 
     <Fact>
-    Public Sub RollbackUndoesTheStateAndTheErrorIsLogged()
+    Public Sub RollbackKeepsWhatWasCommittedAndTheErrorIsLogged()
         Dim objDAL As New DataAccessClass()
         Dim strID As String = NewTransaction("WF_DEMO")
         objDAL.csInsertOrUpdateCurrentState(strID, "WFD_PROPOSAL", 0, When1)
@@ -92,10 +92,11 @@ Public Class DataAccessWorkFlowTests
         objDAL.csGUIDLinkIDMapping(strID, "A" & strID, "WFD_APPROVAL", "")
         objDAL.cfInserCompletedState(strID, "WFD_APPROVAL", "Complete", 0, When2)
         Dim strErr As String = Nothing
+        ' The engine has already rolled back the failed step's own transaction; what was committed stays.
         Assert.True(objDAL.RollbackWorkFlowTransaction(strID, "WFD_APPROVAL", "NEXT", "A" & strID, "", "DBU_U1", "DBU_SALES", strErr))
-        Assert.False(objDAL.cfCompleteState("WF_DEMO", strID, "WFD_APPROVAL"))
-        Assert.Equal("WFD_PROPOSAL", objDAL.cfGetLastVisitedState(strID))
-        Assert.Null(objDAL.cfGetLinkIDDataTable(strID).Rows.Cast(Of DataRow).FirstOrDefault())
+        Assert.True(objDAL.cfCompleteState("WF_DEMO", strID, "WFD_APPROVAL"))
+        Assert.Equal("WFD_APPROVAL", objDAL.cfGetLastVisitedState(strID))
+        Assert.Equal("A" & strID, objDAL.cfGetLinkIDDataTable(strID).Rows(0)("TXT_LINK_ID"))
         Assert.False(objDAL.RollbackWorkFlowTransaction("W0", "WFD_APPROVAL", "NEXT", "", "", "DBU_U1", "DBU_SALES", strErr))
         Assert.Equal("Workflow transaction W0 not found", strErr)
 

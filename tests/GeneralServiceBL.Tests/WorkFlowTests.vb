@@ -25,11 +25,15 @@ Public Class WorkFlowTests
         Return New GeneralService().SetWorkFlowStates(strLinkID, dicParams)
     End Function
 
-    Private Shared Function MoveWith(ByVal strGUID As String, ByVal strKey As String, ByVal strValue As String) As GeneralServiceResult
+    ' A request on WFD_PROPOSAL with link id P<GUID> and the items given as key, value, ...
+    Private Shared Function MoveWith(ByVal strGUID As String, ByVal ParamArray arrItems() As String) As GeneralServiceResult
         Dim dicParams As New Dictionary(Of String, String) From {
             {"WORKFLOW_NAME", "WF_DEMO"}, {"GUID_WORKFLOW", strGUID}, {"LOB", "MOTOR"}, {"PROCESS_NAME", "NEWPOLICY"},
             {"UserRole", "WF_GROUP"}, {"AppUserID", "WF_USER"}, {"AppSessionID", "S1"}, {"SystemMailSender", "wf@127.0.0.1"},
-            {"SessionIsNothing", "False"}, {"CURRENT_STATE", "WFD_PROPOSAL"}, {"PAGE_ACTION", "NEXT"}, {strKey, strValue}}
+            {"SessionIsNothing", "False"}, {"CURRENT_STATE", "WFD_PROPOSAL"}, {"PAGE_ACTION", "NEXT"}}
+        For i As Integer = 0 To arrItems.Length - 2 Step 2
+            dicParams(arrItems(i)) = arrItems(i + 1)
+        Next
         Return New GeneralService().SetWorkFlowStates("P" & strGUID, dicParams)
     End Function
 
@@ -90,14 +94,18 @@ Public Class WorkFlowTests
     <Fact>
     Public Sub FailingStepIsRolledBackAndLogged()
         Dim strGUID As String = Initiate().Split("*"c)(0)
-        ' A link id longer than its column makes the link mapping step fail.
-        Dim objResult As GeneralServiceResult = Move(strGUID, New String("X"c, 60), "WFD_PROPOSAL")
+        Assert.Equal("", MoveWith(strGUID).ErrorText)
+        ' Other state info longer than its column makes the link mapping step fail.
+        Dim objResult As GeneralServiceResult = MoveWith(strGUID, "UPDATE_LINK_ID", "1", "OTHER_STATE_INFO", New String("X"c, 201))
         Assert.Contains("value too long", objResult.ErrorText)
         Assert.True(objResult.ConfWFHelper.WFTransRolledback)
         Assert.False(objResult.ConfWFHelper.BaseTransRBFailed)
+        ' What the steps before it recorded stays.
         Dim objState As WorkFlowStateInfo = New GeneralService().GetWorkFlowState(strGUID).WorkFlowStateInfo
-        Assert.Equal("", objState.GetCompltedSates)
-        Assert.Equal("WFD_PROPOSAL", objState.GetLastVisitedState)
+        Assert.Equal("WFD_PROPOSAL", objState.GetCompltedSates)
+        Assert.Equal("WFD_PROPOSAL,WFD_APPROVAL", objState.GetVisitedStates)
+        Assert.Equal("WFD_APPROVAL", objState.GetLastVisitedState)
+        Assert.Equal("P" & strGUID, Assert.Single(objResult.ConfWFHelper.GetLinkIDData).LinkID)
         ' The next request that asks for the error log gets the logged error back.
         Assert.Equal(objResult.ErrorText, MoveWith(strGUID, "ErrorLogCheck", "1").ErrorText)
     End Sub
