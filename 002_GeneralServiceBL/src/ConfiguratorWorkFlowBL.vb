@@ -62,9 +62,11 @@ Namespace Global.ConfiguratorWorkFlowBL
                 Dim strLVGUIDWF As String = objLVParams.GUIDWorkFlow
                 If Not lstLVStates.Contains(strLVState) Then Throw New Exception("State " & strLVState & " is not a state of workflow " & objLVParams.WorkFlowName)
                 objLVDAL.csUpdateNotificationStatus(strLVGUIDWF, objLVParams.AppUserID, 0)
-                If Not String.IsNullOrEmpty(strLVLinkID) Then
-                    Dim strLVUpdate As String = objLVParams.ParamItem("UPDATE_LINK_ID")
-                    objLVDAL.csGUIDLinkIDMapping(strLVGUIDWF, strLVLinkID, strLVState, If(objLVParams.OtherStateInfo, ""), strLVAction, strLVUpdate = "1" OrElse UCase(strLVUpdate) = "TRUE", 0)
+                Dim strLVUpdate As String = objLVParams.ParamItem("UPDATE_LINK_ID")
+                Dim blnLVUpdate As Boolean = strLVUpdate = "1" OrElse UCase(strLVUpdate) = "TRUE"
+                ' One mapping per link id and state: a link id already mapped to the state is not added again.
+                If Not String.IsNullOrEmpty(strLVLinkID) AndAlso (blnLVUpdate OrElse Not Rows(objLVDAL.cfGetLinkIDDataTable(strLVGUIDWF)).Any(Function(r) r("TXT_LINK_ID").ToString = strLVLinkID AndAlso r("TXT_STATE_NAME").ToString = strLVState)) Then
+                    objLVDAL.csGUIDLinkIDMapping(strLVGUIDWF, strLVLinkID, strLVState, If(objLVParams.OtherStateInfo, ""), strLVAction, blnLVUpdate, 0)
                     Check(objLVDAL)
                 End If
                 If Not String.IsNullOrEmpty(objLVParams.WorkFlowMessage) Then

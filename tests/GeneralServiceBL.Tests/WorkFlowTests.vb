@@ -122,6 +122,12 @@ Public Class WorkFlowTests
         Assert.Equal("Premium above limit", objResult.ConfWFHelper.GetApprovalMsg(0).Remarks)
         Assert.Equal("UW_HEAD", objResult.ConfWFHelper.GetApprovalMsg(0).Group)
         Assert.Equal("", New GeneralService().GetWorkFlowState(strGUID).WorkFlowStateInfo.GetCompltedSates)
+        ' Submitted again while held, then approved: the link id stays mapped once.
+        Assert.Equal("", Move(strGUID, "P" & strGUID, "WFD_PROPOSAL").ConfWFHelper.WFStateAction)
+        objDO.ExecuteSQL("UPDATE cnfgtr_request SET request_status = 'A' WHERE txt_workflow_appr_guid = :guid", New IDataParameter() {New System.Data.OracleClient.OracleParameter("guid", strGUID)})
+        objResult = Move(strGUID, "P" & strGUID, "WFD_PROPOSAL")
+        Assert.Equal("Approval.aspx?PROPOSAL=P" & strGUID, objResult.ConfWFHelper.WFStateAction)
+        Assert.Equal("P" & strGUID, Assert.Single(objResult.ConfWFHelper.GetLinkIDData).LinkID)
     End Sub
 
     <Fact>
