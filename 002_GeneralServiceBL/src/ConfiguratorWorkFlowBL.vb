@@ -62,9 +62,11 @@ Namespace Global.ConfiguratorWorkFlowBL
                 Dim strLVGUIDWF As String = objLVParams.GUIDWorkFlow
                 If Not lstLVStates.Contains(strLVState) Then Throw New Exception("State " & strLVState & " is not a state of workflow " & objLVParams.WorkFlowName)
                 objLVDAL.csUpdateNotificationStatus(strLVGUIDWF, objLVParams.AppUserID, 0)
-                If Not String.IsNullOrEmpty(strLVLinkID) Then
-                    Dim strLVUpdate As String = objLVParams.ParamItem("UPDATE_LINK_ID")
-                    objLVDAL.csGUIDLinkIDMapping(strLVGUIDWF, strLVLinkID, strLVState, If(objLVParams.OtherStateInfo, ""), strLVAction, strLVUpdate = "1" OrElse UCase(strLVUpdate) = "TRUE", 0)
+                Dim strLVUpdate As String = objLVParams.ParamItem("UPDATE_LINK_ID")
+                Dim blnLVUpdate As Boolean = strLVUpdate = "1" OrElse UCase(strLVUpdate) = "TRUE"
+                ' One mapping per link id and state: a link id already mapped to the state is not added again.
+                If Not String.IsNullOrEmpty(strLVLinkID) AndAlso (blnLVUpdate OrElse Not Rows(objLVDAL.cfGetLinkIDDataTable(strLVGUIDWF)).Any(Function(r) r("TXT_LINK_ID").ToString = strLVLinkID AndAlso r("TXT_STATE_NAME").ToString = strLVState)) Then
+                    objLVDAL.csGUIDLinkIDMapping(strLVGUIDWF, strLVLinkID, strLVState, If(objLVParams.OtherStateInfo, ""), strLVAction, blnLVUpdate, 0)
                     Check(objLVDAL)
                 End If
                 If Not String.IsNullOrEmpty(objLVParams.WorkFlowMessage) Then
@@ -159,10 +161,10 @@ Namespace Global.ConfiguratorWorkFlowBL
             Dim strLVStateID As String = Rows(objLVDAL.cfGetAllStateDataTable()).Where(Function(r) r("TXT_STATE_NAME").ToString = strLVState).Select(Function(r) r("TXT_STATE_ID").ToString).FirstOrDefault()
             For Each drLVConfig As DataRow In Rows(objLVDAL.cfGetNotificationDetailsDataTable())
                 If drLVConfig("TXT_WORKFLOW_NAME").ToString = objLVParams.WorkFlowName AndAlso drLVConfig("TXT_STATE_ID").ToString = strLVStateID AndAlso Not IsDBNull(drLVConfig("TXT_NOTIFI_GRP_ID")) Then
-                    objLVDAL.cfInsertNotificationTrans(objLVParams.GUIDWorkFlow, strLVStateID, objLVParams.UserRole, drLVConfig("TXT_NOTIFI_GRP_ID").ToString, objLVParams.LOBName, objLVParams.WorkFlowProcessName, "PENDING", drLVConfig("TXT_NOTIFI_MSG").ToString, objLVParams.WorkFlowName, strLVErr, 0, "")
+                    objLVDAL.cfInsertNotificationTrans(objLVParams.GUIDWorkFlow, strLVStateID, objLVParams.UserRole, drLVConfig("TXT_NOTIFI_GRP_ID").ToString, objLVParams.LOBName, objLVParams.WorkFlowProcessName, "PENDING", drLVConfig("TXT_NOTIFI_MSG").ToString, Rows(objLVDAL.cfGetWorkflowCaptionFromWFGuid(objLVParams.GUIDWorkFlow)).Select(Function(r) r(0).ToString).FirstOrDefault(), strLVErr, 0, "")
                 End If
             Next
-            Dim objLVMsg As New Global.GeneralServiceBL.MessageUtility()
+            Dim objLVMsg As New Global.GeneralServiceBL.MessageUtility(New Global.GeneralServiceBL.GeneralService().GenServiceParam)
             For Each drLVMail As DataRow In Rows(objLVDAL.cfGetStateNotificationDetails(objLVParams.GUIDWorkFlow, strLVState, 0))
                 objLVMsg.SendMailFunc(drLVMail("TXT_TO_MAILID").ToString, objLVParams.SystemMailSender, drLVMail("TXT_SUBJECT").ToString, drLVMail("TXT_MESSAGE_BODY").ToString, "")
             Next

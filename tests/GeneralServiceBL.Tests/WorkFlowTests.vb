@@ -2,8 +2,14 @@ Imports Xunit
 
 ' G10: the workflow jobs of GeneralService on the WF_DEMO definition
 ' (examples/GeneralServiceBL/workflow-definition.sql, loaded by testdb.sql).
+<Collection("MailSms")>
 Public Class WorkFlowTests
     Implements IClassFixture(Of TestDatabase)
+    Private ReadOnly standIns As MailSmsStandIns
+
+    Public Sub New(ByVal fixture As MailSmsStandIns)
+        standIns = fixture
+    End Sub
 
     Friend Shared Function Initiate() As String
         Return New GeneralService().InitiateWorkFlow(New Dictionary(Of String, String) From {
@@ -19,11 +25,15 @@ Public Class WorkFlowTests
         Return New GeneralService().SetWorkFlowStates(strLinkID, dicParams)
     End Function
 
-    Private Shared Function MoveWith(ByVal strGUID As String, ByVal strKey As String, ByVal strValue As String) As GeneralServiceResult
+    ' A request on WFD_PROPOSAL with link id P<GUID> and the items given as key, value, ...
+    Private Shared Function MoveWith(ByVal strGUID As String, ByVal ParamArray arrItems() As String) As GeneralServiceResult
         Dim dicParams As New Dictionary(Of String, String) From {
             {"WORKFLOW_NAME", "WF_DEMO"}, {"GUID_WORKFLOW", strGUID}, {"LOB", "MOTOR"}, {"PROCESS_NAME", "NEWPOLICY"},
             {"UserRole", "WF_GROUP"}, {"AppUserID", "WF_USER"}, {"AppSessionID", "S1"}, {"SystemMailSender", "wf@127.0.0.1"},
-            {"SessionIsNothing", "False"}, {"CURRENT_STATE", "WFD_PROPOSAL"}, {"PAGE_ACTION", "NEXT"}, {strKey, strValue}}
+            {"SessionIsNothing", "False"}, {"CURRENT_STATE", "WFD_PROPOSAL"}, {"PAGE_ACTION", "NEXT"}}
+        For i As Integer = 0 To arrItems.Length - 2 Step 2
+            dicParams(arrItems(i)) = arrItems(i + 1)
+        Next
         Return New GeneralService().SetWorkFlowStates("P" & strGUID, dicParams)
     End Function
 
@@ -50,6 +60,7 @@ Public Class WorkFlowTests
         Assert.Equal("WFD_APPROVAL", objState.GetLastVisitedState)
         ' WFD_APPROVAL notifies group WF_APPROVERS.
         Assert.Equal(1, CInt(New DbUtility.DataAccessClass().cfCheckNotification(strGUID, "9002").Rows(0)(0)))
+        Assert.Equal("Demo workflow", ServiceHost.Row("SELECT txt_workflow_caption FROM workflow_notification_trans WHERE txt_workflow_guid = :p0", strGUID)(0))
         Assert.Equal("WFD_APPROVAL:WFD_POLICY", objService.GetWorkFlowPossibleStates("WF_DEMO", strGUID, "WFD_PROPOSAL:WFD_APPROVAL:WFD_POLICY"))
         Assert.Equal("<table><tr><td>Proposal</td><td>P" & strGUID & "</td></tr></table>", objService.GetWorkFlowMessageHtml(strGUID))
         Assert.Equal("Proposal", objService.GetWorkFlowMessageList(strGUID).ConfWFHelper.WFMessageList(0).ItemLabel)
@@ -58,6 +69,24 @@ Public Class WorkFlowTests
         Assert.Equal("WFD_POLICY", objService.GetWorkFlowState(strGUID).WorkFlowStateInfo.GetLastVisitedState)
     End Sub
     <Fact>
+    Public Sub EnteringAStateSendsItsMailAndSms()
+        Dim strMark As String = Guid.NewGuid().ToString("N")
+        Dim objDO As New DbUtility.DataObjectClass()
+        Dim arrMark() As IDataParameter = {New System.Data.OracleClient.OracleParameter("mark", strMark)}
+        ' WFD_APPROVAL's rules: a mail (0) and an SMS (1).
+        objDO.ExecuteSQL("INSERT INTO confsys.workflow_state_notification (txt_workflow_id, txt_state_id, num_mailsms, txt_to_mailid, txt_subject, txt_message_body, txt_message_mode) VALUES ('9001', 9002, 0, 'uw@client.test', 'Approve ' || :mark, 'Proposal waits', 'Mail'), ('9001', 9002, 1, '9800000009', NULL, 'Approve ' || :mark, 'SMS')", arrMark)
+        Try
+            Dim strGUID As String = Initiate().Split("*"c)(0)
+            Assert.Equal("", Move(strGUID, "P" & strGUID, "WFD_PROPOSAL").ErrorText)
+            Assert.Contains("X-RcptTo: uw@client.test", Assert.Single(standIns.Mails("Subject: Approve " & strMark)))
+            Assert.Equal("9800000009", Assert.Single(standIns.Sms(strMark))(1))
+            Assert.Equal(2, standIns.StatusRows(strMark).Select("is_success = 'S'").Length)
+        Finally
+            objDO.ExecuteSQL("DELETE FROM confsys.workflow_state_notification WHERE txt_subject = 'Approve ' || :mark OR txt_message_body = 'Approve ' || :mark", arrMark)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub UnknownTransactionIsRefused()
         Assert.Equal("Invalid workflow transaction W0", Move("W0", "P0", "WFD_PROPOSAL").ErrorText)
     End Sub
@@ -65,14 +94,18 @@ Public Class WorkFlowTests
     <Fact>
     Public Sub FailingStepIsRolledBackAndLogged()
         Dim strGUID As String = Initiate().Split("*"c)(0)
-        ' A link id longer than its column makes the link mapping step fail.
-        Dim objResult As GeneralServiceResult = Move(strGUID, New String("X"c, 60), "WFD_PROPOSAL")
+        Assert.Equal("", MoveWith(strGUID).ErrorText)
+        ' Other state info longer than its column makes the link mapping step fail.
+        Dim objResult As GeneralServiceResult = MoveWith(strGUID, "UPDATE_LINK_ID", "1", "OTHER_STATE_INFO", New String("X"c, 201))
         Assert.Contains("value too long", objResult.ErrorText)
         Assert.True(objResult.ConfWFHelper.WFTransRolledback)
         Assert.False(objResult.ConfWFHelper.BaseTransRBFailed)
+        ' What the steps before it recorded stays.
         Dim objState As WorkFlowStateInfo = New GeneralService().GetWorkFlowState(strGUID).WorkFlowStateInfo
-        Assert.Equal("", objState.GetCompltedSates)
-        Assert.Equal("WFD_PROPOSAL", objState.GetLastVisitedState)
+        Assert.Equal("WFD_PROPOSAL", objState.GetCompltedSates)
+        Assert.Equal("WFD_PROPOSAL,WFD_APPROVAL", objState.GetVisitedStates)
+        Assert.Equal("WFD_APPROVAL", objState.GetLastVisitedState)
+        Assert.Equal("P" & strGUID, Assert.Single(objResult.ConfWFHelper.GetLinkIDData).LinkID)
         ' The next request that asks for the error log gets the logged error back.
         Assert.Equal(objResult.ErrorText, MoveWith(strGUID, "ErrorLogCheck", "1").ErrorText)
     End Sub
@@ -89,6 +122,12 @@ Public Class WorkFlowTests
         Assert.Equal("Premium above limit", objResult.ConfWFHelper.GetApprovalMsg(0).Remarks)
         Assert.Equal("UW_HEAD", objResult.ConfWFHelper.GetApprovalMsg(0).Group)
         Assert.Equal("", New GeneralService().GetWorkFlowState(strGUID).WorkFlowStateInfo.GetCompltedSates)
+        ' Submitted again while held, then approved: the link id stays mapped once.
+        Assert.Equal("", Move(strGUID, "P" & strGUID, "WFD_PROPOSAL").ConfWFHelper.WFStateAction)
+        objDO.ExecuteSQL("UPDATE cnfgtr_request SET request_status = 'A' WHERE txt_workflow_appr_guid = :guid", New IDataParameter() {New System.Data.OracleClient.OracleParameter("guid", strGUID)})
+        objResult = Move(strGUID, "P" & strGUID, "WFD_PROPOSAL")
+        Assert.Equal("Approval.aspx?PROPOSAL=P" & strGUID, objResult.ConfWFHelper.WFStateAction)
+        Assert.Equal("P" & strGUID, Assert.Single(objResult.ConfWFHelper.GetLinkIDData).LinkID)
     End Sub
 
     <Fact>
