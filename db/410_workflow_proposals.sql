@@ -1,7 +1,8 @@
 -- The register of all transactions (written by INS.CNFGTR_SAVE_PRODUCT, db/545), the approval
 -- requests with their approvals, the RI mappings and the transaction-status history that the
--- workflow jobs read (GeneralService's proposal lookups, the engine's approval checks, the policy LOV). Columns as their statements
--- name them. The proposal table GEN_PROP_INFORMATION_TAB is in db/240.
+-- workflow jobs read (GeneralService's proposal lookups, the engine's approval checks, the policy
+-- LOV). Columns as their statements name them. The proposal table GEN_PROP_INFORMATION_TAB is in
+-- db/240.
 SET ROLE ins;
 CREATE TABLE IF NOT EXISTS ins.cnfgtr_d_all_transactions (
     trans_id            varchar(50) PRIMARY KEY,   -- a link id of the workflow, compared as text
