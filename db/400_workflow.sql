@@ -105,7 +105,8 @@ END $$;
 
 -- cfGetPageURL: the state's page with its parameters, "Page.aspx?NAME=value&...", from the
 -- workflow's own page map or else the state's; a dynamic parameter takes the link id that the
--- transaction mapped to the state of that search name. A state with no page gives an Error= item.
+-- transaction mapped to the state of that search name; a row without a parameter name adds no item.
+-- A state with no page gives an Error= item.
 CREATE OR REPLACE FUNCTION ins.workflow_get_url_for_state(workflow_name varchar, state_name varchar, workflow_guid varchar,
     OUT state_url varchar) LANGUAGE plpgsql AS $$
 DECLARE
@@ -116,10 +117,10 @@ BEGIN
     SELECT s.txt_state_id INTO v_state FROM confsys.workflow_state_master s WHERE s.txt_state_name = state_name;
     WITH params AS (
     SELECT p.txt_page_param_id::numeric AS n, p.txt_page_name AS page,
-           p.txt_param_name || '=' || coalesce(p.txt_param_value,
+           CASE WHEN p.txt_param_name <> '' THEN p.txt_param_name || '=' || coalesce(p.txt_param_value,
                (SELECT max(m.txt_link_id) FROM ins.workflow_linkid_mapping m
                   JOIN confsys.workflow_state_master s ON s.txt_state_id = m.txt_link_id_state
-                 WHERE m.txt_workflow_guid = workflow_guid AND s.txt_state_search_name = p.txt_dynamic_param_val), '') AS item
+                 WHERE m.txt_workflow_guid = workflow_guid AND s.txt_state_search_name = p.txt_dynamic_param_val), '') END AS item
       FROM confsys.workflow_page_param_map p
      WHERE p.txt_page_param_id IN (
            SELECT x.txt_page_param_id FROM confsys.workflow_wf_state_page_map x

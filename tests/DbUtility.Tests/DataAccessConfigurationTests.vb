@@ -223,6 +223,11 @@ Partial Public Class DataAccessConfigurationTests
         Assert.Equal("Dac1b.aspx?MODE=NEW&POLICY=P" & strID, objDAL.cfGetPageURL("DAC_S1", "WF_DEMO", strID))
         Assert.Equal(1, objDAL.cfDeletePage(strDynamic, strErr))
         Assert.Equal("Dac1b.aspx?MODE=NEW", objDAL.cfGetPageURL("DAC_S1", "WF_DEMO", strID))
+        ' A row without a parameter name adds no item, and alone it still gives the page.
+        Assert.Equal(1, objDAL.cfInsertPage("0", "9501", False, "Dac1b.aspx", "", "", "", 0, When1, False, strErr))
+        Assert.Equal("Dac1b.aspx?MODE=NEW", objDAL.cfGetPageURL("DAC_S1", "WF_DEMO", strID))
+        Assert.Equal(1, objDAL.cfDeletePage(dtPages.Select("TXT_PARAM_NAME = 'MODE'")(0)("TXT_PAGE_PARAM_ID").ToString(), strErr))
+        Assert.Equal("Dac1b.aspx", objDAL.cfGetPageURL("DAC_S1", "WF_DEMO", strID))
         Assert.Equal(1, objDAL.cfUpdatePageName("DAC5", "9502", "Dac2b.aspx", strErr))
         Assert.Equal({"Dac2b.aspx"}, Rows(objDAL.cfGetPageParamMapDataTable("DAC5", "9502", True, True), "TXT_PAGE_NAME"))
 
