@@ -29,7 +29,7 @@ Partial Public Class DataAccessClass
             objDataObject.ExecuteSQL(strLVSQL)
             ' The local clock value is only a fallback for when the database time query returns no
             ' row or NULL.
-            strINSDate = Date.Now.ToString("dd/MM/yyyy hh:mm:ss am")
+            strINSDate = Date.Now.ToString("dd/MM/yyyy hh:mm:ss tt")
 
             strLVSQL = "select to_date(to_char(sysdate, 'dd/mm/yyyy hh:mi:ss am'), 'dd/mm/yyyy hh:mi:ss am') from dual"
             objDataRow1Data = objDataObject.getSQLDataRow(strLVSQL)
@@ -81,8 +81,8 @@ Partial Public Class DataAccessClass
         End Try
     End Function
     ''' <summary>
-    ''' The 36-character test picks the key column only for the existence count. The detail query
-    ''' always filters t1.txt_wf_trans_id by the value as passed. The unqualified table names
+    ''' The 36-character test picks the key column for both the existence count and the detail
+    ''' query, which joins log rows on the matched transaction's sequence ID. The unqualified table names
     ''' resolve through the session's default schema or synonyms.
     ''' </summary>
     Public Function cfGetErrorLogDetails(ByVal strWFTransID As String, ByVal strLVStateID As String) As DataTable
@@ -100,7 +100,7 @@ Partial Public Class DataAccessClass
             ' When the count is zero, strLVSQLLog stays Nothing and that is what is passed to
             ' getSQLDataTable.
             If objDataRowSelect(0) > 0 Then
-                strLVSQLLog = "SELECT t1.txt_wf_trans_id, t1.dat_modify_date, t2.txt_error_message FROM workflow_trans_log t1,workflow_transaction t2 WHERE t1.txt_wf_trans_id = '" & _
+                strLVSQLLog = "SELECT t1.txt_wf_trans_id, t1.dat_modify_date, t2.txt_error_message FROM workflow_trans_log t1,workflow_transaction t2 WHERE " & IIf(strWFTransID.Length = 36, "t2.TXT_WORKFLOW_GUID", "t2.txt_wf_trans_id") & " = '" & _
                         Replace(strWFTransID, "'", "''") & "' AND t1.txt_wf_trans_id=t2.txt_wf_trans_id"
             End If
             objDataTableData = objDataObject.getSQLDataTable(strLVSQLLog)
@@ -195,11 +195,11 @@ Partial Public Class DataAccessClass
             If Not IsNothing(objDataRowSelect) Then
                 If objDataRowSelect("CNT") = 0 Then
                     ' get new row id from Process ID sequence
-                    strLVSQL = "select max(To_Number(TXT_PROCESS_ID)) + 1 NEW_TXT_PROCESS_ID from CONFSYS.WORKFLOW_PROCESS_MASTER"
+                    strLVSQL = "select nvl(max(To_Number(TXT_PROCESS_ID)), 0) + 1 NEW_TXT_PROCESS_ID from CONFSYS.WORKFLOW_PROCESS_MASTER"
                     ' The new ID is the numeric maximum plus one. For example, IDs '7' and '12'
                     ' give 13, where a text maximum would have picked '7'. Every TXT_PROCESS_ID
-                    ' must be numeric text for To_Number, and on an empty table MAX returns NULL,
-                    ' so no ID is produced.
+                    ' must be numeric text for To_Number, and on an empty table the NULL maximum
+                    ' is taken as 0, so the first ID is 1.
                     strNewProcessID = objDataObject.getSQLDataRow(strLVSQL)("NEW_TXT_PROCESS_ID")
                     If objDataObject.ErrorMessage <> "" Then
                         objDataObject.RollBackTransaction()
@@ -254,9 +254,9 @@ Partial Public Class DataAccessClass
             objDataObject.BeginTransaction()
 
             'Check for existing record.
-            strLVSQL = "select count(1) CNT from CONFSYS.WORKFLOW_PROCESS_MASTER t1 where t1.TXT_PROCESS_NAME='" & Replace(strLVProcessName, "'", "''") & "'"
-            ' The count includes the row being renamed, so saving a process under its current name
-            ' is rejected as already existing.
+            strLVSQL = "select count(1) CNT from CONFSYS.WORKFLOW_PROCESS_MASTER t1 where t1.TXT_PROCESS_NAME='" & Replace(strLVProcessName, "'", "''") & "' and t1.TXT_PROCESS_ID <> '" & Replace(strLVProcessID, "'", "''") & "'"
+            ' The count excludes the row being renamed, so saving a process under its current name
+            ' is allowed.
             objDataRowSelect = objDataObject.getSQLDataRow(strLVSQL)
             If Not IsNothing(objDataRowSelect) Then
                 If objDataRowSelect("CNT") = 0 Then
@@ -347,9 +347,9 @@ Partial Public Class DataAccessClass
             If Not IsNothing(objDataRowSelect) Then
                 If objDataRowSelect("CNT") = 0 Then
                     ' get new row id from Workflow ID sequence
-                    strLVSQL = "select max(To_Number(TXT_WORKFLOW_ID)) + 1 NEW_TXT_WORKFLOW_ID from CONFSYS.WORKFLOW_MASTER"
+                    strLVSQL = "select nvl(max(To_Number(TXT_WORKFLOW_ID)), 0) + 1 NEW_TXT_WORKFLOW_ID from CONFSYS.WORKFLOW_MASTER"
                     ' A non-numeric TXT_WORKFLOW_ID anywhere in the table makes To_Number fail; an
-                    ' empty table yields NULL here.
+                    ' empty table takes the NULL maximum as 0, giving 1 here.
                     strNewWorkflowID = objDataObject.getSQLDataRow(strLVSQL)("NEW_TXT_WORKFLOW_ID")
                     If objDataObject.ErrorMessage <> "" Then
                         objDataObject.RollBackTransaction()

@@ -78,6 +78,7 @@ Partial Public Class DataAccessConfigurationTests
         Dim strPR1 As String = dtProcess.Select("TXT_PROCESS_NAME = 'DAC_PR1'")(0)("TXT_PROCESS_ID").ToString()
         Assert.Equal(0, objDAL.cfUpdateProcess(strPR1, "DAC_PR2", 0, When2, strErr))
         Assert.Equal(1, objDAL.cfUpdateProcess(strPR1, "DAC_PR3", 0, When2, strErr))
+        Assert.Equal(1, objDAL.cfUpdateProcess(strPR1, "DAC_PR3", 0, When2, strErr))
         Assert.Equal(1, objDAL.cfDeleteProcess(strPR1, strErr))
         Assert.Equal({"DAC_PR2"}, Rows(objDAL.cfGetProcessDataTable(), "TXT_PROCESS_NAME").Where(Function(x) x.StartsWith("DAC_PR")).ToArray())
     End Sub

@@ -84,7 +84,8 @@ Public Class DataAccessWorkFlowTests
     <Fact>
     Public Sub RollbackKeepsWhatWasCommittedAndTheErrorIsLogged()
         Dim objDAL As New DataAccessClass()
-        Dim strID As String = NewTransaction("WF_DEMO")
+        Dim strGUID As String = Nothing
+        Dim strID As String = NewTransaction("WF_DEMO", strGUID)
         objDAL.csInsertOrUpdateCurrentState(strID, "WFD_PROPOSAL", 0, When1)
         objDAL.csUpdateVisitedState(strID, "WFD_PROPOSAL", "0", 0, When1)
         objDAL.csInsertOrUpdateCurrentState(strID, "WFD_APPROVAL", 0, When2)
@@ -104,6 +105,7 @@ Public Class DataAccessWorkFlowTests
         objDAL.csInsert_Error_Transaction(strID, "step failed")
         Dim dtLog As DataTable = objDAL.cfGetErrorLogDetails(strID, "WFD_APPROVAL")
         Assert.Equal("step failed", dtLog.Rows(0)(2))
+        Assert.Equal("step failed", objDAL.cfGetErrorLogDetails(strGUID, "WFD_APPROVAL").Rows(0)(2))
         Dim dtMsg As DataTable = New DataObjectClass().getSQLDataTable("SELECT txt_rollback_message FROM workflow_transaction WHERE txt_wf_trans_id = :id", New IDataParameter() {New OracleParameter("id", strID)})
         Assert.EndsWith("WFSEQ " & strID & " WFD_APPROVAL ERROR: it`s broken", dtMsg.Rows(0)(0).ToString)
     End Sub
