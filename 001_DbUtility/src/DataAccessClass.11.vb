@@ -106,9 +106,8 @@ Partial Public Class DataAccessClass
                 strLVPageParamID = objLVDataRow("TXT_PAGE_PARAM_ID")
             Else
                 ' No flagged state has a page yet, so the next ID is the highest numeric ID plus
-                ' one, e.g. existing 7 and 12 give 13. With an empty table the result is NULL, and
-                ' assigning it to a String throws, so the catch returns 0.
-                strLVQuery = "select max(To_Number(TXT_PAGE_PARAM_ID)) + 1 NEW_PAGE_PARAM_ID from CONFSYS.WORKFLOW_PAGE_PARAM_MAP"
+                ' one, e.g. existing 7 and 12 give 13. With an empty table the first ID is 1.
+                strLVQuery = "select nvl(max(To_Number(TXT_PAGE_PARAM_ID)), 0) + 1 NEW_PAGE_PARAM_ID from CONFSYS.WORKFLOW_PAGE_PARAM_MAP"
                 strLVPageParamID = objDataObject.getSQLDataRow(strLVQuery)("NEW_PAGE_PARAM_ID")
 
                 If objDataObject.ErrorMessage <> "" Then
