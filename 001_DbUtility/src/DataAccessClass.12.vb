@@ -17,6 +17,11 @@ Partial Public Class DataAccessClass
             Dim strSQLStr As String
             Dim drLVRow As DataRow
 
+            If Not Regex.IsMatch(strLVStateIDs, "^\s*'(?:[^']|'')*'(?:\s*,\s*'(?:[^']|'')*')*\s*$") Then
+                strLVErrMsg = "Invalid state list."
+                Return 0
+            End If
+
             ''18th Aug 08
             If Not IsWorkFlowTransaction Then
                 objDataObject.BeginTransaction()
@@ -25,7 +30,7 @@ Partial Public Class DataAccessClass
             'If workflowname is not live then get workflowid.
 
             If Not strLVWorkflowName = "" Then
-                strSQLStr = "select TXT_WORKFLOW_ID from CONFSYS.WORKFLOW_MASTER where TXT_WORKFLOW_NAME = '" & strLVWorkflowName & "'"
+                strSQLStr = "select TXT_WORKFLOW_ID from CONFSYS.WORKFLOW_MASTER where TXT_WORKFLOW_NAME = '" & Replace(strLVWorkflowName, "'", "''") & "'"
                 drLVRow = objDataObject.getSQLDataRow(strSQLStr)
                 If Not drLVRow Is Nothing Then
                     strLVWorkflowID = drLVRow("TXT_WORKFLOW_ID")
@@ -183,9 +188,9 @@ Partial Public Class DataAccessClass
 
 
             If boolLVIsRepeat Then
-                strSQLStr = "insert into CONFSYS.WORKFLOW_SPECIAL_DEP_RULE(SPECIAL_DEP_RULE_ID,TXT_STATE_ID,TXT_DISBL_STATE_DEP_ID,TXT_WORKFLOW_ID,TXT_ON_COMPLETED,TXT_PARAM_NAME,TXT_OPERATOR,TXT_PARAM_VALUE,TXT_DATATYPE,TXT_DISBL_PERMANENTLY,NUM_INSERT_TRANS_ID,DAT_INSERT_DATE) values(CONFSYS.SEQ_WORKFLOW_SPECIAL_DEP_RULE.nextval,'" & strLVStateID & "','" & strLVDependentStateID & "','" & strLVWorkflowID & "','1','" & strLVParamName & "','" & strLVOperator & "','" & strLVParamValue & "','" & strLVDataType & "','" & numLVDisablePermanent & "'," & numLVInsertTransID & ",TO_DATE('" + dtLVInsertDate + "','DD/MM/YYYY HH24:MI:SS'))"
+                strSQLStr = "insert into CONFSYS.WORKFLOW_SPECIAL_DEP_RULE(SPECIAL_DEP_RULE_ID,TXT_STATE_ID,TXT_DISBL_STATE_DEP_ID,TXT_WORKFLOW_ID,TXT_ON_COMPLETED,TXT_PARAM_NAME,TXT_OPERATOR,TXT_PARAM_VALUE,TXT_DATATYPE,TXT_DISBL_PERMANENTLY,NUM_INSERT_TRANS_ID,DAT_INSERT_DATE) values(CONFSYS.SEQ_WORKFLOW_SPECIAL_DEP_RULE.nextval,'" & strLVStateID & "','" & strLVDependentStateID & "','" & strLVWorkflowID & "','1','" & Replace(strLVParamName, "'", "''") & "','" & Replace(strLVOperator, "'", "''") & "','" & Replace(strLVParamValue, "'", "''") & "','" & Replace(strLVDataType, "'", "''") & "','" & numLVDisablePermanent & "'," & numLVInsertTransID & ",TO_DATE('" + dtLVInsertDate + "','DD/MM/YYYY HH24:MI:SS'))"
             Else
-                strSQLStr = "insert into CONFSYS.WORKFLOW_SPECIAL_DEP_RULE(SPECIAL_DEP_RULE_ID,TXT_STATE_ID,TXT_DISBL_STATE_DEP_ID,TXT_WORKFLOW_ID,TXT_ON_COMPLETED,TXT_PARAM_NAME,TXT_OPERATOR,TXT_PARAM_VALUE,TXT_DATATYPE,TXT_DISBL_PERMANENTLY,NUM_INSERT_TRANS_ID,DAT_INSERT_DATE) values(CONFSYS.SEQ_WORKFLOW_SPECIAL_DEP_RULE.nextval,'" & strLVStateID & "','" & strLVDependentStateID & "','" & strLVWorkflowID & "','0','" & strLVParamName & "','" & strLVOperator & "','" & strLVParamValue & "','" & strLVDataType & "','" & numLVDisablePermanent & "'," & numLVInsertTransID & ",TO_DATE('" + dtLVInsertDate + "','DD/MM/YYYY HH24:MI:SS'))"
+                strSQLStr = "insert into CONFSYS.WORKFLOW_SPECIAL_DEP_RULE(SPECIAL_DEP_RULE_ID,TXT_STATE_ID,TXT_DISBL_STATE_DEP_ID,TXT_WORKFLOW_ID,TXT_ON_COMPLETED,TXT_PARAM_NAME,TXT_OPERATOR,TXT_PARAM_VALUE,TXT_DATATYPE,TXT_DISBL_PERMANENTLY,NUM_INSERT_TRANS_ID,DAT_INSERT_DATE) values(CONFSYS.SEQ_WORKFLOW_SPECIAL_DEP_RULE.nextval,'" & strLVStateID & "','" & strLVDependentStateID & "','" & strLVWorkflowID & "','0','" & Replace(strLVParamName, "'", "''") & "','" & Replace(strLVOperator, "'", "''") & "','" & Replace(strLVParamValue, "'", "''") & "','" & Replace(strLVDataType, "'", "''") & "','" & numLVDisablePermanent & "'," & numLVInsertTransID & ",TO_DATE('" + dtLVInsertDate + "','DD/MM/YYYY HH24:MI:SS'))"
             End If
             objDataObject.ExecuteSQL(strSQLStr)
             If objDataObject.ErrorMessage <> "" Then
@@ -257,7 +262,7 @@ Partial Public Class DataAccessClass
         Try
             Dim strSQL As String
 
-            strSQL = "select a.remarks REMARKS,NVL(a.forwardedgprid,'NA') GRPID from cnfgtr_request a where a.txt_workflow_appr_guid='" & strLVWorkflowGUID & "' And a.request_status = 'I'"
+            strSQL = "select a.remarks REMARKS,NVL(a.forwardedgprid,'NA') GRPID from cnfgtr_request a where a.txt_workflow_appr_guid='" & Replace(strLVWorkflowGUID, "'", "''") & "' And a.request_status = 'I'"
             flag = objDataObject.getSQLDataTable(strSQL)
             If Not IsNothing(flag) Then
                 If flag.Rows.Count > 0 Then
@@ -272,7 +277,7 @@ Partial Public Class DataAccessClass
                                      " ROW_NUMBER() OVER (PARTITION BY aa.remarks ORDER BY aa.grpid) AS curr, " +
                                      " ROW_NUMBER() OVER (PARTITION BY aa.remarks ORDER BY aa.grpid) -1 AS prev  " +
                                      " From (SELECT trans_no, grpid, remarks FROM ins.cnfgtr_request " +
-                                     " WHERE request_status = 'I' AND TXT_WORKFLOW_APPR_GUID='" & strLVWorkflowGUID & "') " +
+                                     " WHERE request_status = 'I' AND TXT_WORKFLOW_APPR_GUID='" & Replace(strLVWorkflowGUID, "'", "''") & "') " +
                                      " aa) " +
                                      " GROUP BY remarks " +
                                      " CONNECT BY prev = PRIOR curr AND remarks = PRIOR remarks " +
@@ -366,6 +371,9 @@ Partial Public Class DataAccessClass
             Dim strSQLStr As String
             strSQLStr = "INSERT INTO INS.WORKFLOW_SPCL_DEP_RULE_TRANS (TXT_WORKFLOW_GUID,TXT_STATE_ID,TXT_DISBL_STATE_DEP_ID,TXT_DISBL_PERMANENTLY,NUM_INSERT_TRANS_ID) Values('" & strLVWORKFLOW_GUID & "',(Select TXT_STATE_ID From CONFSYS.WORKFLOW_STATE_MASTER Where TXT_STATE_NAME='" & strLVCurrentStateName & "'),(Select TXT_STATE_ID From CONFSYS.WORKFLOW_STATE_MASTER Where TXT_STATE_NAME='" & strLVDisblStateName & "'),'" & strLVDisblPermanently & "'," & numLVInsertTransID & ")"
             objDataObject.ExecuteSQL(strSQLStr)
+            If objDataObject.ErrorMessage <> "" Then
+                Throw New Exception(objDataObject.ErrorMessage)
+            End If
         Catch ex As Exception
             Throw ex
         End Try
