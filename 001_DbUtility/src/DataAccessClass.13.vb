@@ -246,6 +246,7 @@ Partial Public Class DataAccessClass
         Try
             strLVSQL = "SELECT TXT_PAGE_ACTION FROM INS.WORKFLOW_TRANSACTION  WHERE  TXT_WORKFLOW_GUID='" & Replace(strLVWorkflowID, "'", "''") & "'"
             drLVStateAction = objDataObject.getSQLDataRow(strLVSQL)
+            If objDataObject.ErrorMessage <> "" Then Throw New Exception(objDataObject.ErrorMessage)
 
             If Not IsNothing(drLVStateAction) Then
                 Return drLVStateAction(0).ToString
@@ -254,7 +255,7 @@ Partial Public Class DataAccessClass
             End If
 
         Catch ex As Exception
-            Return ""
+            Throw
         Finally
 
         End Try
@@ -275,6 +276,7 @@ Partial Public Class DataAccessClass
             strLVSQL = "SELECT T1.TXT_LINK_ID FROM WORKFLOW_LINKID_MAPPING T1,WORKFLOW_STATE_MASTER T2  WHERE T1.TXT_LINK_ID_STATE = T2.TXT_STATE_ID AND T1.TXT_LINK_ID = '" & Replace(strLVTransactionID, "'", "''") & "'"
 
             drLVCheckWorkflowTranId = objDataObject.getSQLDataRow(strLVSQL)
+            If objDataObject.ErrorMessage <> "" Then Throw New Exception(objDataObject.ErrorMessage)
 
             If Not IsNothing(drLVCheckWorkflowTranId) Then
                 If Not IsDBNull(drLVCheckWorkflowTranId(0)) Then
@@ -286,7 +288,7 @@ Partial Public Class DataAccessClass
                 Return False
             End If
         Catch ex As Exception
-            Return False
+            Throw
         End Try
     End Function
     ''' <summary>
@@ -306,6 +308,7 @@ Partial Public Class DataAccessClass
         Try
             strLVSQL = "SELECT COUNT(1) FROM INS.WORKFLOW_COMPLETED_STATE WHERE TXT_WORKFLOW_GUID='" & Replace(strLVWorkFlowGUID, "'", "''") & "' AND TXT_COMPLETED_STATE_ID=(SELECT txt_state_id FROM confsys.workflow_state_master WHERE txt_state_name = '" & Replace(strLVState, "'", "''") & "')"
             dtLVGetAllCompletedStateResultMain_SUB = objDataObject.getSQLDataTable(strLVSQL)
+            If objDataObject.ErrorMessage <> "" Then Throw New Exception(objDataObject.ErrorMessage)
             If Not IsNothing(dtLVGetAllCompletedStateResultMain_SUB) Then
                 If dtLVGetAllCompletedStateResultMain_SUB.Rows(0)(0) > 0 Then
                     Return True
@@ -317,7 +320,7 @@ Partial Public Class DataAccessClass
             End If
 
         Catch ex As Exception
-            Return False
+            Throw
         End Try
 
     End Function
@@ -342,6 +345,9 @@ Partial Public Class DataAccessClass
         Dim oldTransaction As String, strLVConvertedTransactionID As String
         Dim dtResult As DataTable
         Try
+            If Not IsWorkFlowTransaction = True Then
+                objDataObject.BeginTransaction()
+            End If
             'Code added for reversing NILENDORSEMENT flag 
             strLVSQL = "select TXT_OTHER_STATE_INFO from ins.WORKFLOW_LINKID_MAPPING where TXT_WORKFLOW_GUID = '" & Replace(strLVWorkflowGUID, "'", "''") & "' and TXT_OTHER_STATE_INFO is not null"
             drVLStateDependent = objDataObject.getSQLDataRow(strLVSQL)
@@ -369,10 +375,12 @@ Partial Public Class DataAccessClass
                                 strLVLinkIDState = drVLStateDependent("TXT_VISITED_STATE_ID")
                                 strLVSQL = "update ins.WORKFLOW_STATE_TRANSITION_DTLS set TXT_IS_REPETE_STATE = '1', NUM_MODIFY_TRANS_ID= " & numLVInsertTransID & " where TXT_VISITED_STATE_ID = '" & strLVLinkIDState & "' and TXT_WORKFLOW_GUID = '" & Replace(strLVWorkflowGUID, "'", "''") & "'"
                                 objDataObject.ExecuteSQL(strLVSQL)
+                                If Not objDataObject.ErrorMessage = "" Then Throw New Exception(objDataObject.ErrorMessage)
                             Next
                         End If
                         strLVSQL = "delete from ins.WORKFLOW_COMPLETED_STATE where TXT_WORKFLOW_GUID = '" & Replace(strLVWorkflowGUID, "'", "''") & "' and TXT_COMPLETED_STATE_ID = '" & strLVDependantStateID & "'"
                         objDataObject.ExecuteSQL(strLVSQL)
+                        If Not objDataObject.ErrorMessage = "" Then Throw New Exception(objDataObject.ErrorMessage)
 
                         If strLVOtherStateToInsert = "NOTNILENDORSEMENT" Then
                             strLVSQL = "select t1.TRANSACTION_ID,t1.TRANSACTION_ID_OLD from ins.cnfgtr_tran_stat_hist t1,ins.WORKFLOW_LINKID_MAPPING t2 where t1.TRANSACTION_ID = t2.TXT_LINK_ID and t2.TXT_WORKFLOW_GUID = '" & Replace(strLVWorkflowGUID, "'", "''") & "' and t2.TXT_OTHER_STATE_INFO='NOTNILENDORSEMENT_COMPLETED'"
@@ -383,16 +391,24 @@ Partial Public Class DataAccessClass
                                     oldTransaction = drVLStateDependent("TRANSACTION_ID_OLD")
                                     strLVSQL = "update ins.WORKFLOW_LINKID_MAPPING set TXT_LINK_ID='" & oldTransaction & "',NUM_MODIFY_TRANS_ID = " & numLVInsertTransID & " where TXT_WORKFLOW_GUID = '" & Replace(strLVWorkflowGUID, "'", "''") & "' and TXT_LINK_ID='" & strLVConvertedTransactionID & "'"
                                     objDataObject.ExecuteSQL(strLVSQL)
+                                    If Not objDataObject.ErrorMessage = "" Then Throw New Exception(objDataObject.ErrorMessage)
                                     strLVSQL = "update ins.cnfgtr_d_all_transactions set active_flag='A',NUM_MODIFY_TRANS_ID= " & numLVInsertTransID & " where trans_id = '" & oldTransaction & "'"
                                     objDataObject.ExecuteSQL(strLVSQL)
+                                    If Not objDataObject.ErrorMessage = "" Then Throw New Exception(objDataObject.ErrorMessage)
                                 End If
                             End If
                         End If
                     End If
                 Next drInsertData
             End If
+            If Not IsWorkFlowTransaction = True Then
+                objDataObject.CommitTransaction()
+            End If
 
         Catch ex As Exception
+            If Not IsWorkFlowTransaction = True Then
+                objDataObject.RollBackTransaction()
+            End If
             Throw (ex)
         End Try
 
