@@ -111,7 +111,7 @@ Partial Public Class DataAccessClass
             DealIDSQL = "select txt_deal_id from gen_deal_details where (txt_intermediary_cd='" & Replace(UserCode, "'", "''") & "') and TXT_DEAL_STATUS='SUCCESSFUL' and NUM_PRODUCT_CD ='" & pcode & "' and txt_deal_id='" & Replace(DealId, "'", "''") & "'"
         End If
         tblDealID = objDataObject.getSQLDataTable(DealIDSQL)
-        If Not IsNothing(tblDealID) And tblDealID.Rows.Count <> 0 Then
+        If Not IsNothing(tblDealID) AndAlso tblDealID.Rows.Count <> 0 Then
             strclientDeal = Trim(IIf(IsDBNull(tblDealID.Rows(0).Item(0)) = True, "", tblDealID.Rows(0).Item(0)))
 
             ' This flag decides the scope of the detail query below. True scopes it by the code
@@ -129,14 +129,20 @@ Partial Public Class DataAccessClass
             strchild = "Select TXT_INTERMEDIARY_CD from  gen_intr_user_deal_map where TXT_CHILD_INTERMEDIARY_CD ='" & Replace(UserCode, "'", "''") & "'"
 
             tblchilddeal = objDataObject.getSQLDataTable(strchild)
-            TempIntermediaryCode = Trim(IIf(IsDBNull(tblchilddeal.Rows(0).Item(0)) = True, "", tblchilddeal.Rows(0).Item(0)))
+            If Not IsNothing(tblchilddeal) AndAlso tblchilddeal.Rows.Count > 0 Then
+                TempIntermediaryCode = Trim(IIf(IsDBNull(tblchilddeal.Rows(0).Item(0)) = True, "", tblchilddeal.Rows(0).Item(0)))
+            Else
+                TempIntermediaryCode = ""
+            End If
             If IsNothing(DealId) OrElse DealId.Trim = "" Then
                 DealIDSQL = "select txt_deal_id from gen_deal_details where (txt_intermediary_cd='" & Replace(TempIntermediaryCode, "'", "''") & "') and TXT_DEAL_STATUS='SUCCESSFUL' and NUM_PRODUCT_CD ='" & pcode & "'  "
             Else
                 DealIDSQL = "select txt_deal_id from gen_deal_details where (txt_intermediary_cd='" & Replace(TempIntermediaryCode, "'", "''") & "') and TXT_DEAL_STATUS='SUCCESSFUL' and NUM_PRODUCT_CD ='" & pcode & "' and txt_deal_id='" & Replace(DealId, "'", "''") & "'"
             End If
             tblDealID = objDataObject.getSQLDataTable(DealIDSQL)
-            strclientDeal = Trim(IIf(IsDBNull(tblDealID.Rows(0).Item(0)) = True, "", tblDealID.Rows(0).Item(0)))
+            If Not IsNothing(tblDealID) AndAlso tblDealID.Rows.Count <> 0 Then
+                strclientDeal = Trim(IIf(IsDBNull(tblDealID.Rows(0).Item(0)) = True, "", tblDealID.Rows(0).Item(0)))
+            End If
         End If
 
 
@@ -154,9 +160,9 @@ Partial Public Class DataAccessClass
         Dim tbl1 As DataTable
         tbl1 = objDataObject.getSQLDataTable(strsql1)
 
-        ' With no detail table, the ids and codes default to 0 or "" and the names to "". The
-        ' cover note flag and deal dates are not set on this path.
-        If IsNothing(tbl1) Then
+        ' With no detail table or no detail row, the ids and codes default to 0 or "" and the
+        ' names to "". The cover note flag and deal dates are not set on this path.
+        If IsNothing(tbl1) OrElse tbl1.Rows.Count = 0 Then
             row.Item("bankid") = 0
             row.Item("dealid") = ""
             row.Item("InterCode") = 0
@@ -192,8 +198,8 @@ Partial Public Class DataAccessClass
             ' These column names differ in case from dealStartDate and dealEndDate. DataTable
             ' column lookup falls back to a case-insensitive match, so they resolve to the
             ' DateTime columns. The same applies to "intername" and "office_type".
-            row.Item("dealstartdate") = IIf(IsDBNull(tbl1.Rows(0).Item("dat_start_dt")) = True, 0, tbl1.Rows(0).Item("dat_start_dt"))
-            row.Item("dealenddate") = IIf(IsDBNull(tbl1.Rows(0).Item("dat_end_dt")) = True, 0, tbl1.Rows(0).Item("dat_end_dt"))
+            row.Item("dealstartdate") = IIf(IsDBNull(tbl1.Rows(0).Item("dat_start_dt")) = True, DBNull.Value, tbl1.Rows(0).Item("dat_start_dt"))
+            row.Item("dealenddate") = IIf(IsDBNull(tbl1.Rows(0).Item("dat_end_dt")) = True, DBNull.Value, tbl1.Rows(0).Item("dat_end_dt"))
 
             ' Each name lookup below reads a code already written into the row. The code
             ' assignments above must therefore run first. A code of 0 is sent to the query as the
@@ -317,7 +323,7 @@ Partial Public Class DataAccessClass
         strsql = "SELECT TXT_OFFICE,NUM_OFFICE_CD,TXT_OFFICE_TYPE FROM GENMST_OFFICE WHERE NUM_OFFICE_CD=(select NUM_OFFICE_CD from gen_deal_details "
         strsql = strsql & "where NUM_PRODUCT_CD='" & pcode & "' " & " and " & "TXT_DEAL_ID='" & Replace(CStr(row.Item("dealid")), "'", "''") & "') "
         TblOfficeInfor = objDataObject.getSQLDataTable(strsql)
-        If TblOfficeInfor.Rows.Count > 0 Then
+        If Not IsNothing(TblOfficeInfor) AndAlso TblOfficeInfor.Rows.Count > 0 Then
             row.Item("Office_code") = TblOfficeInfor.Rows(0).Item(1)
             row.Item("office_type") = Trim(TblOfficeInfor.Rows(0).Item(2))
         End If
