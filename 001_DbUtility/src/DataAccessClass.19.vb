@@ -23,10 +23,10 @@ Partial Public Class DataAccessClass
             drLVReader = objDataObject.getSQLDataRow(strCntQuery)
             If Not IsNothing(drLVReader) Then
                 If drLVReader(0) > 0 Then
-                    ' The update has no status filter. Once one pending row exists, every row for
-                    ' this workflow and state is set to DONE with the given transaction ID.
+                    ' Once one pending row exists, every pending row for this workflow and state
+                    ' is set to DONE with the given transaction ID.
                     strLVQuery = "UPDATE ins.workflow_notification_trans SET txt_notifi_status='DONE',NUM_MODIFY_TRANS_ID=" & numLVInsertTransID & ", DAT_MODIFY_DATE=TO_DATE(TO_CHAR(SYSDATE, 'dd/mm/yyyy hh:mi:ss am'),'dd/mm/yyyy hh:mi:ss am') WHERE TXT_WORKFLOW_GUID='" & _
-                                  Replace(strLVWORKFLOW_ID, "'", "''") & "' AND TXT_STATE_ID = (select txt_state_id from confsys.workflow_state_master where TXT_STATE_NAME='" & _
+                                  Replace(strLVWORKFLOW_ID, "'", "''") & "' AND TXT_NOTIFI_STATUS='PENDING' AND TXT_STATE_ID = (select txt_state_id from confsys.workflow_state_master where TXT_STATE_NAME='" & _
                                   Replace(strLVState, "'", "''") & "')"
 
                     objDataObject.ExecuteSQL(strLVQuery)
