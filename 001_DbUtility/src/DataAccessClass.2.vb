@@ -150,7 +150,7 @@ Partial Public Class DataAccessClass
             Dim dt As DataTable = objDataObject.getSQLDataTable(sqlQuery, lstParams)
             Return dt
         Catch ex As Exception
-            Return Nothing
+            Throw
         End Try
     End Function
 
@@ -177,7 +177,7 @@ Partial Public Class DataAccessClass
             Dim dt As DataTable = objDataObject.getSQLDataTable(sqlQuery, paramSqlPolicyVC)
             Return dt
         Catch ex As Exception
-            Return Nothing
+            Throw
         End Try
     End Function
 
@@ -367,9 +367,11 @@ Partial Public Class DataAccessClass
                 Else
                     Return ""
                 End If
+            Else
+                Return ""
             End If
         Catch ex As Exception
-            Return Nothing
+            Return ""
         Finally
         End Try
     End Function
