@@ -210,12 +210,14 @@ Partial Public Class DataAccessClass
             ' The delete must run before the inserts so the set is replaced rather than merged.
             strSQLQuery = "DELETE FROM CONFSYS.WORKFLOW_LOB_PROD_EXCLUSION WHERE TXTLOB_ID = '" & Replace(strLVLOBId, "'", "''") & "' AND TXT_PROCESS_ID = '" & Replace(strLVProcessId, "'", "''") & "'"
             objDataObject.ExecuteSQL(strSQLQuery)
+            If objDataObject.ErrorMessage <> "" Then Throw New Exception(objDataObject.ErrorMessage)
 
             dictProdIndex = strLVProducts.Split(","c)
             For Each strNodeIndex In dictProdIndex
                 If String.IsNullOrEmpty(strNodeIndex) Then Continue For
                 strSQLQuery = "INSERT INTO CONFSYS.WORKFLOW_LOB_PROD_EXCLUSION (TXTLOB_ID,NODEINDX,TXT_PROCESS_ID) VALUES ('" & Replace(strLVLOBId, "'", "''") & "', '" & Replace(strNodeIndex, "'", "''") & "', '" & Replace(strLVProcessId, "'", "''") & "')"
                 objDataObject.ExecuteSQL(strSQLQuery)
+                If objDataObject.ErrorMessage <> "" Then Throw New Exception(objDataObject.ErrorMessage)
             Next
 
             objDataObject.CommitTransaction()
