@@ -87,11 +87,13 @@ Partial Public Class DataAccessClass
             Dim strLVFunctionName As String = "cfSaveStateDisplaySequence"
             ' The delete runs before the insert so that this method leaves at most one sequence
             ' row for each workflow and state.
+            If Not IsWorkFlowTransaction Then objDataObject.BeginTransaction()
             Dim strLVQuery As String = "delete from CONFSYS.WORKFLOW_STATE_DISP_SEQ where TXT_WORKFLOW_ID = '" & cfQuoteSQLText(strLVWorkflowID) & "' and TXT_STATE_ID='" & cfQuoteSQLText(strLVStateID) & "'"
             objDataObject.ExecuteSQL(strLVQuery)
             ' Failures are reported through ErrorMessage rather than by exceptions, so it is
             ' checked after every statement.
             If objDataObject.ErrorMessage <> "" Then
+                If Not IsWorkFlowTransaction Then objDataObject.RollBackTransaction()
                 intLVStateDispSave = 0
                 Return intLVStateDispSave
             End If
@@ -103,8 +105,8 @@ Partial Public Class DataAccessClass
                 ' gets a dot as the decimal point. NumberStyles.Number also accepts group
                 ' separators, so "1,000" is stored as 1000 and " 2.5 " as 2.5.
                 If Not Decimal.TryParse(strLVStateDispSeqID.Trim(), System.Globalization.NumberStyles.Number, System.Globalization.CultureInfo.InvariantCulture, decLVStateDispSeq) Then
-                    ' This method begins no transaction, so nothing here undoes the delete that
-                    ' has already run.
+                    ' Rolling back here undoes the delete that has already run.
+                    If Not IsWorkFlowTransaction Then objDataObject.RollBackTransaction()
                     intLVStateDispSave = 0
                     Return intLVStateDispSave
                 End If
@@ -113,6 +115,7 @@ Partial Public Class DataAccessClass
                 strLVQuery = "insert into CONFSYS.WORKFLOW_STATE_DISP_SEQ (TXT_WORKFLOW_ID,TXT_STATE_ID,TXT_STATE_DISP_SEQ,NUM_INSERT_TRANS_ID,DAT_INSERT_DATE) values('" & cfQuoteSQLText(strLVWorkflowID) & "','" & cfQuoteSQLText(strLVStateID) & "'," & decLVStateDispSeq.ToString(System.Globalization.CultureInfo.InvariantCulture) & "," & numLVInsertTransID & ",TO_DATE('" & cfQuoteSQLText(dtLVInsertDate) & "','DD/MM/YYYY HH24:MI:SS'))"
                 objDataObject.ExecuteSQL(strLVQuery)
                 If objDataObject.ErrorMessage <> "" Then
+                    If Not IsWorkFlowTransaction Then objDataObject.RollBackTransaction()
                     intLVStateDispSave = 0
                     Return intLVStateDispSave
                 Else
@@ -121,8 +124,10 @@ Partial Public Class DataAccessClass
             Else
                 intLVStateDispSave = 1
             End If
+            If Not IsWorkFlowTransaction Then objDataObject.CommitTransaction()
             Return intLVStateDispSave
         Catch ex As Exception
+            If Not IsWorkFlowTransaction Then objDataObject.RollBackTransaction()
             Return 0
         Finally
 

@@ -47,6 +47,9 @@ Partial Public Class DataAccessConfigurationTests
         ' A state id that is no number fails in the database and says why.
         Assert.Equal(0, objDAL.cfSaveStateDisplaySequence("DAC1", "x", "3", 0, When1))
         Assert.NotEqual("", objDAL.ErrorMessage)
+        ' A sequence that is no number keeps the stored one.
+        Assert.Equal(0, objReader.cfSaveStateDisplaySequence("DAC1", "9002", "two", 0, When1))
+        Assert.Equal({"1", "2"}, Rows(objReader.cfGetStateForDispSeqDataTable("DAC1", "'WFD_PROPOSAL','WFD_APPROVAL'"), "TXT_STATE_DISP_SEQ"))
         Assert.True(objDAL.IsWorkFlowTransaction)
         Assert.Equal(50, objDAL.FetchLimit)
     End Sub
