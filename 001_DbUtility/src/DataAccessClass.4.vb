@@ -399,6 +399,7 @@ Partial Public Class DataAccessClass
                     Return 0
                 End If
             Else
+                objDataObject.RollBackTransaction()
                 strLVErrMsg = "Error in Group selection"
                 Return 0
             End If
@@ -464,6 +465,7 @@ Partial Public Class DataAccessClass
                     Return 0
                 End If
             Else
+                objDataObject.RollBackTransaction()
                 strLVErrMsg = "Error in Group selection"
                 Return 0
             End If
