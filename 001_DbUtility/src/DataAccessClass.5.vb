@@ -42,7 +42,8 @@ Partial Public Class DataAccessClass
         Try
             objDataObject.BeginTransaction()
             strSTATEID = strSTATEID.Replace("'", "''")
-            Dim strSQL As String = "DELETE confsys.workflow_notification_config WHERE txt_state_id in(select txt_state_id from workflow_state_master where workflow_state_master.txt_state_display_name='" & strSTATEID & "') AND txt_workflow_id ='" & Replace(strWORKFLOWID, "'", "''") & "'"
+            Dim strSQL As String = "DELETE confsys.workflow_notification_config WHERE txt_state_id in(select txt_state_id from workflow_state_master where workflow_state_master.txt_state_display_name='" & strSTATEID & "') AND txt_workflow_id ='" & Replace(strWORKFLOWID, "'", "''") & "'" & _
+            " AND TXT_NOTIFI_GRP_ID ='" & Replace(strNOTIFIGRPID, "'", "''") & "' AND TXT_STATE_OWNER ='" & Replace(strStateOwner, "'", "''") & "'"
 
             objDataObject.ExecuteSQL(strSQL)
 
@@ -185,7 +186,7 @@ Partial Public Class DataAccessClass
                 If strNotifiToGrp.Contains(",") = False Then
                     strSql = "select TXT_EMAIL,USERNAME from confsys.CNFGTR_USER_DTLS t1,CNFGTR_GRP_USER t2 where t1.USERID =t2.USERID and t2.GRPID = '" & Replace(strNotifiToGrp, "'", "''") & "'"
                 Else
-                    strNotifiToGrp = strNotifiToGrp.Replace(strNotifiFromGrp, "").Replace(",,", ",").Trim(","c)
+                    strNotifiToGrp = String.Join(",", Array.FindAll(strNotifiToGrp.Split(","c), Function(g As String) g <> strNotifiFromGrp AndAlso g <> ""))
                     strNotifiToGrp = "'" & strNotifiToGrp.Replace("'", "''").Replace(",", "','") & "'"
                     strSql = "select TXT_EMAIL,USERNAME from confsys.CNFGTR_USER_DTLS t1,CNFGTR_GRP_USER t2 where t1.USERID =t2.USERID and t2.GRPID IN (" & strNotifiToGrp & ")"
                 End If
