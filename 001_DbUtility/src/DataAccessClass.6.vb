@@ -58,13 +58,13 @@ Partial Public Class DataAccessClass
 
 
             ' A 36-character value is matched against TXT_WORKFLOW_GUID, any other length against
-            ' TXT_WF_TRANS_ID. The closing queries below match TXT_WF_TRANS_ID only.
+            ' TXT_WF_TRANS_ID. The config lookups in the closing step below use the same rule.
             strSql = "SELECT TXT_BACK_NOTIF_REQD FROM CONFSYS.WORKFLOW_NOTIFICATION_CONFIG a WHERE TXT_WORKFLOW_ID=(SELECT TXT_WORKFLOW_ID FROM INS.WORKFLOW_TRANSACTION WHERE " & IIf(strWFGUID.Length = 36, "TXT_WORKFLOW_GUID", "TXT_WF_TRANS_ID") & "='" & Replace(strWFGUID, "'", "''") & "') "
 
             dttemp = objDataObject.getSQLDataTable(strSql)
-            If Not IsNothing(dttemp) Then
-                ' An empty result makes Rows(0) throw, and the Catch then rolls back and returns
-                ' 0. Only the text "1" turns on closing of pending return notifications.
+            If Not IsNothing(dttemp) AndAlso dttemp.Rows.Count > 0 Then
+                ' An empty result leaves the closing step off. Only the text "1" turns on
+                ' closing of pending return notifications.
                 If dttemp.Rows(0).Item(0) = "1" Then
                     salary = True
                 End If
@@ -106,7 +106,7 @@ Partial Public Class DataAccessClass
                                     ' group ID set are used.
                                     StrSql2 = "SELECT TXT_NOTIFI_GRP_ID FROM CONFSYS.WORKFLOW_NOTIFICATION_CONFIG " & _
                                               "WHERE TXT_WORKFLOW_ID = (SELECT TXT_WORKFLOW_ID FROM INS.WORKFLOW_TRANSACTION " & _
-                                              "WHERE TXT_WF_TRANS_ID='" & Replace(strWFGUID, "'", "''") & "') " & _
+                                              "WHERE " & IIf(strWFGUID.Length = 36, "TXT_WORKFLOW_GUID", "TXT_WF_TRANS_ID") & "='" & Replace(strWFGUID, "'", "''") & "') " & _
                                               "AND TXT_STATE_ID IN (SELECT distinct TXT_STATE_ID FROM INS.WORKFLOW_NOTIFICATION_TRANS " & _
                                               "WHERE TXT_WORKFLOW_GUID = '" & Replace(strWFGUID, "'", "''") & "' AND TXT_NOTIF_FROM_GRP IN (" & strNOTIFITO & ") " & _
                                               "AND TXT_NOTIF_TO_GRP = '" & Replace(strNOTIFIFROM, "'", "''") & "' AND TXT_NOTIFI_STATUS = 'PENDING') " & _
@@ -190,7 +190,7 @@ Partial Public Class DataAccessClass
                             If (dttemp.Rows(0).Item(0) > 0) Then
                                 StrSql2 = "SELECT TXT_NOTIFI_GRP_ID FROM CONFSYS.WORKFLOW_NOTIFICATION_CONFIG " & _
                                           "WHERE TXT_WORKFLOW_ID = (SELECT TXT_WORKFLOW_ID FROM INS.WORKFLOW_TRANSACTION " & _
-                                          "WHERE TXT_WF_TRANS_ID='" & Replace(strWFGUID, "'", "''") & "') " & _
+                                          "WHERE " & IIf(strWFGUID.Length = 36, "TXT_WORKFLOW_GUID", "TXT_WF_TRANS_ID") & "='" & Replace(strWFGUID, "'", "''") & "') " & _
                                           "AND TXT_STATE_ID IN (SELECT distinct TXT_STATE_ID FROM INS.WORKFLOW_NOTIFICATION_TRANS " & _
                                           "WHERE TXT_WORKFLOW_GUID = '" & Replace(strWFGUID, "'", "''") & "' AND TXT_NOTIF_FROM_GRP IN (" & strNOTIFITO & ") " & _
                                           "AND TXT_NOTIF_TO_GRP = '" & Replace(strNOTIFIFROM, "'", "''") & "' AND TXT_NOTIFI_STATUS = 'PENDING') " & _
@@ -257,6 +257,7 @@ Partial Public Class DataAccessClass
                 Return 1
             Else
                 ' Reached when the count query returns no row.
+                objDataObject.RollBackTransaction()
                 strLVErrMsg = "Error in notification selection"
                 Return 0
             End If
@@ -370,10 +371,14 @@ Partial Public Class DataAccessClass
 
         Try
 
-            ' This removes the sender text wherever it occurs, not only as a whole entry as
-            ' cfInsertNotificationTrans does. Example: sender "A" and recipients "A,B,A" give
-            ' ",B," and then "B" after the trim.
-            strNOTIFITO = strNOTIFITO.Replace(strNOTIFIFROM, "").Replace(",,", ",")
+            ' This removes entries exactly equal to the sender, as cfInsertNotificationTrans
+            ' does. Example: sender "A" and recipients "A,B,A" give "B," and then "B" after the
+            ' trim.
+            Dim strToList As String = ""
+            For Each strGrp As String In strNOTIFITO.Split(","c)
+                If String.Equals(strNOTIFIFROM, strGrp) = False Then strToList &= strGrp & ","
+            Next
+            strNOTIFITO = strToList.Replace(",,", ",")
             strNOTIFITO = strNOTIFITO.Trim(",")
             strNOTIFITO = "'" & strNOTIFITO.Replace("'", "''").Replace(",", "','") & "'"
 
@@ -382,8 +387,8 @@ Partial Public Class DataAccessClass
             ' the repeat paths.
             strSql1 = "select count(1) CNT from WORKFLOW_NOTIFICATION_TRANS where TXT_WORKFLOW_GUID = '" & Replace(strWFGUID, "'", "''") & "' and TXT_STATE_ID ='" & Replace(strSTATEID, "'", "''") & "'"
             drSelect = objDataObject.getSQLDataRow(strSql1)
-            ' If no row comes back, no branch returns. The function then ends with the Integer
-            ' default 0 and leaves strLVErrMsg as passed in.
+            ' If no row comes back, the transaction is rolled back and 0 is returned with an
+            ' error message.
             If Not IsNothing(drSelect) Then
                 If drSelect("CNT") = 0 Then
                     strSql = "insert into WORKFLOW_NOTIFICATION_TRANS " & _
@@ -450,13 +455,13 @@ Partial Public Class DataAccessClass
 
                             objDataObject.ExecuteSQL(strSql)
 
-                            objDataObject.CommitTransaction()
                             If objDataObject.ErrorMessage <> "" Then
                                 objDataObject.RollBackTransaction()
                                 strLVErrMsg = objDataObject.ErrorMessage
                                 Return 0
                             Else
                                 strLVErrMsg = "Notification Mail successfully sent"
+                                objDataObject.CommitTransaction()
                                 ' Returning 2 tells the caller the mail flag had already been set
                                 ' for this workflow and state.
                                 Return 2
@@ -469,6 +474,10 @@ Partial Public Class DataAccessClass
                     End If
 
                 End If
+            Else
+                objDataObject.RollBackTransaction()
+                strLVErrMsg = "Error in notification selection"
+                Return 0
             End If
 
 
