@@ -64,7 +64,7 @@ ByRef strLVErrMsg As String) As Integer
         Dim drNotificationDetails As DataRow
         Try
             ' The duplicate check and the insert both run inside this transaction, so every exit
-            ' after this point except the missing-row branch rolls back or commits.
+            ' after this point rolls back or commits.
             objDataObject.BeginTransaction()
             ' Approval and non-approval rules are kept as separate sets. One state, workflow and
             ' channel can hold one rule of each mode, so the duplicate check is scoped by mode.
@@ -116,6 +116,7 @@ ByRef strLVErrMsg As String) As Integer
                 End If
             Else
                 ' The count query returned no row, so no duplicate check could be made.
+                objDataObject.RollBackTransaction()
                 strLVErrMsg = "Error in workflow selection"
                 Return 0
             End If
@@ -407,6 +408,13 @@ ByRef strLVErrMsg As String) As Integer
              " from  confsys.workflow_state_notification t1 WHERE  t1.txt_state_id = " & _
             "(SELECT txt_state_id FROM confsys.workflow_state_master t2 WHERE t2.txt_state_name ='" & Replace(strWorkFlowStateID, "'", "''") & "')" & _
             " AND t1.NUM_MAILSMS=0 AND t1.txt_workflow_id in (select TXT_WORKFLOW_ID from WORKFLOW_TRANSACTION t3 " & _
+            "WHERE t3.TXT_WF_TRANS_ID='" & Replace(strWorkFlowGuid, "'", "''") & "') AND TXT_MESSAGE_MODE = 'Approval'"
+            Else
+                strSQL = "SELECT t1.TXT_WORKFLOW_ID,t1.TXT_STATE_ID,t1.NUM_MAILSMS,t1.NUM_ONCOMPLETE,t1.NUM_ONREPEATE,t1.NUM_IS_CUSTOMER," & _
+             "t1.TXT_TO_MAILID,t1.TXT_MESSAGE_BODY,t1.TXT_SUBJECT,t1.TXT_ATTACHMENT_DOC,t1.TXT_MESSAGE_MODE" & _
+             " from  confsys.workflow_state_notification t1 WHERE  t1.txt_state_id = " & _
+            "(SELECT txt_state_id FROM confsys.workflow_state_master t2 WHERE t2.txt_state_name ='" & Replace(strWorkFlowStateID, "'", "''") & "')" & _
+            " AND t1.NUM_MAILSMS=1 AND t1.txt_workflow_id in (select TXT_WORKFLOW_ID from WORKFLOW_TRANSACTION t3 " & _
             "WHERE t3.TXT_WF_TRANS_ID='" & Replace(strWorkFlowGuid, "'", "''") & "') AND TXT_MESSAGE_MODE = 'Approval'"
             End If
             dtHoldData = objDataObject.getSQLDataTable(strSQL)
