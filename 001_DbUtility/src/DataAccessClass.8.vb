@@ -21,7 +21,7 @@ Partial Public Class DataAccessClass
             strPROCESSID = Replace(strPROCESSID, "'", "''")
             strNOTIFISTATUS = Replace(strNOTIFISTATUS, "'", "''")
             strLVWorkflowCaption = Replace(strLVWorkflowCaption, "'", "''")
-            strNOTIFITO = strNOTIFITO.Replace(strNOTIFIFROM, "").Replace(",,", ",")
+            strNOTIFITO = String.Join(",", Array.FindAll(strNOTIFITO.Split(","c), Function(s) s <> "" AndAlso s.Trim() <> strNOTIFIFROM))
             strNOTIFITO = strNOTIFITO.Trim(","c)
             strNOTIFITO = "'" + strNOTIFITO.Replace(",", "','") + "'"
 
@@ -97,11 +97,17 @@ Partial Public Class DataAccessClass
                             Exit Function
                         End If
                     Else
+                        objDataObject.RollBackTransaction()
                         strLVErrMsg = "Error in notification selection"
                         cfInsertSMSSend = 0
                         Exit Function
                     End If
                 End If
+            Else
+                objDataObject.RollBackTransaction()
+                strLVErrMsg = "Error in notification selection"
+                cfInsertSMSSend = 0
+                Exit Function
             End If
 
 
@@ -201,7 +207,7 @@ Partial Public Class DataAccessClass
                               " AND t2.grpid = '" & strNotifiToGrp & "'"
                 Else
 
-                    strNotifiToGrp = strNotifiToGrp.Replace(strNotifiFromGrp, "").Replace(",,", ",")
+                    strNotifiToGrp = String.Join(",", Array.FindAll(strNotifiToGrp.Split(","c), Function(s) s <> "" AndAlso s.Trim() <> strNotifiFromGrp))
                     strNotifiToGrp = strNotifiToGrp.Trim(","c)
                     strNotifiToGrp = "'" + strNotifiToGrp.Replace(",", "','") + "'"
 
