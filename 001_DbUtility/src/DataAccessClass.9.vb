@@ -111,10 +111,10 @@ Partial Public Class DataAccessClass
     Function cfUpdateCustomMessage(ByVal strLastSentDate As String, ByVal strSubject As String, ByVal strMessageBody As String, ByVal strMessageDeliveryMode As String, ByRef strLVErrMsg As String) As Integer
         Try
             objDataObject.BeginTransaction()
-            ' Date.Now is turned into text by the current culture's date format, and that text has
-            ' to fit the DD/MM/YYYY HH:MI:SS AM mask. The row is found by its previous last-sent
+            ' Date.Now is written as text in the DD/MM/YYYY HH:MI:SS AM mask. The row is found
+            ' by its previous last-sent
             ' time, so strLastSentDate must be exactly the stored value in that same mask.
-            Dim strSQL As String = "update EMAIL_SMS_MESSAGE t1 set t1.DAT_MESSAGE_LAST_SENT_TIME=TO_DATE('" & Date.Now & "','DD/MM/YYYY HH:MI:SS AM') where t1.DAT_MESSAGE_LAST_SENT_TIME=TO_DATE('" & Replace(strLastSentDate, "'", "''") & "','DD/MM/YYYY HH:MI:SS AM') and t1.TXT_SUBJECT='" & Replace(strSubject, "'", "''") & "' and t1.TXT_MESSAGE_BODY='" & Replace(strMessageBody, "'", "''") & "' and t1.TXT_MESSAGE_DELIVERY_MODE='" & Replace(strMessageDeliveryMode, "'", "''") & "' and t1.TXT_MESSAGE_TYPE='C'"
+            Dim strSQL As String = "update EMAIL_SMS_MESSAGE t1 set t1.DAT_MESSAGE_LAST_SENT_TIME=TO_DATE('" & Date.Now.ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture) & "','DD/MM/YYYY HH:MI:SS AM') where t1.DAT_MESSAGE_LAST_SENT_TIME=TO_DATE('" & Replace(strLastSentDate, "'", "''") & "','DD/MM/YYYY HH:MI:SS AM') and t1.TXT_SUBJECT='" & Replace(strSubject, "'", "''") & "' and t1.TXT_MESSAGE_BODY='" & Replace(strMessageBody, "'", "''") & "' and t1.TXT_MESSAGE_DELIVERY_MODE='" & Replace(strMessageDeliveryMode, "'", "''") & "' and t1.TXT_MESSAGE_TYPE='C'"
             objDataObject.ExecuteSQL(strSQL)
             If objDataObject.ErrorMessage <> "" Then
                 objDataObject.RollBackTransaction()
@@ -236,6 +236,7 @@ Partial Public Class DataAccessClass
         Try
             Dim strSQL As String = "SELECT STATUS FROM INS.CNFGTR_D_ALL_TRANSACTIONS WHERE TRANS_ID='" + Replace(strLVProposalNum.Trim, "'", "''") + "'"
             objDataset = objDataObject.getSQLDataTable(strSQL)
+            If objDataObject.ErrorMessage <> "" Then Throw New Exception(objDataObject.ErrorMessage)
             If Not IsNothing(objDataset) AndAlso objDataset.Rows.Count > 0 Then
                 ' AndAlso stops at DBNull, so the comparison with "" never sees a DBNull value.
                 If Not IsDBNull(objDataset.Rows(0).Item(0)) AndAlso objDataset.Rows(0).Item(0) <> "" Then
@@ -245,8 +246,8 @@ Partial Public Class DataAccessClass
             ' Returns "" when no row exists or STATUS is null or empty.
             Return strStatus
         Catch ex As Exception
-            ' On an exception the message text is returned in place of a status.
-            Return ex.Message
+            ' On an exception the error goes back to the caller.
+            Throw
         End Try
     End Function
 
@@ -383,9 +384,9 @@ Partial Public Class DataAccessClass
                 strSQL = " UPDATE INS.WORKFLOW_TRANSACTION SET TXT_ERROR_MESSAGE='" & Replace(strLVErrorMessage, "'", "''") & "',DAT_MODIFY_DATE=to_date(to_char(sysdate, 'dd/mm/yyyy hh:mi:ss am'), 'dd/mm/yyyy hh:mi:ss am'),NUM_MODIFY_TRANS_ID=" & CStr(TransId) & " WHERE TXT_WORKFLOW_GUID = '" & Replace(strLVWORKFLOW_GUID, "'", "''") & "' or TXT_WF_TRANS_ID ='" & Replace(strLVWORKFLOW_GUID, "'", "''") & "'"
                 objDataObject.ExecuteSQL(strSQL)
             Else
-                ' The key is always written to TXT_WORKFLOW_GUID here, even when it was counted as
-                ' a TXT_WF_TRANS_ID. These statements run without BeginTransaction.
-                strSQL = " INSERT INTO INS.WORKFLOW_TRANSACTION(TXT_WORKFLOW_GUID,TXT_ERROR_MESSAGE,DAT_INSERT_DATE,NUM_INSERT_TRANS_ID) " & _
+                ' The key is written to the same column that was used in the count above. These
+                ' statements run without BeginTransaction.
+                strSQL = " INSERT INTO INS.WORKFLOW_TRANSACTION(" & IIf(strLVWORKFLOW_GUID.Length = 36, "TXT_WORKFLOW_GUID", "TXT_WF_TRANS_ID") & ",TXT_ERROR_MESSAGE,DAT_INSERT_DATE,NUM_INSERT_TRANS_ID) " & _
                              " VALUES('" & Replace(strLVWORKFLOW_GUID, "'", "''") & "','" & Replace(strLVErrorMessage, "'", "''") & "',to_date(to_char(sysdate, 'dd/mm/yyyy hh:mi:ss am'), 'dd/mm/yyyy hh:mi:ss am')," & CStr(TransId) & ")"
                 objDataObject.ExecuteSQL(strSQL)
             End If
@@ -415,13 +416,13 @@ Partial Public Class DataAccessClass
             Sql = "SELECT COUNT(1) FROM INS.WORKFLOW_TRANS_LOG WHERE TXT_WF_TRANS_ID='" & Replace(strLVWORKFLOW_GUID, "'", "''") & "' and TXT_STATE_ID=(SELECT txt_state_id FROM confsys.workflow_state_master t2 WHERE t2.txt_state_name ='" & Replace(strLVWorkFlowStateID, "'", "''") & "')"
             objDr = objDataObject.getSQLDataRow(Sql)
             If objDr(0) > 0 Then
-                strSQL = " UPDATE INS.WORKFLOW_TRANS_LOG SET TXT_ERROR_MESSAGE='" & Replace(strLVErrorMessage, "'", "''") & "',DAT_MODIFY_DATE=TO_DATE('" & Date.Now & "','DD/MM/YYYY HH:MI:SS AM'),NUM_MODIFY_TRANS_ID=" & CStr(TransId) & " WHERE TXT_WF_TRANS_ID = '" & Replace(strLVWORKFLOW_GUID, "'", "''") & "' and TXT_STATE_ID=(SELECT txt_state_id FROM confsys.workflow_state_master t2 WHERE t2.txt_state_name ='" & Replace(strLVWorkFlowStateID, "'", "''") & "')"
+                strSQL = " UPDATE INS.WORKFLOW_TRANS_LOG SET TXT_ERROR_MESSAGE='" & Replace(strLVErrorMessage, "'", "''") & "',DAT_MODIFY_DATE=TO_DATE('" & Date.Now.ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture) & "','DD/MM/YYYY HH:MI:SS AM'),NUM_MODIFY_TRANS_ID=" & CStr(TransId) & " WHERE TXT_WF_TRANS_ID = '" & Replace(strLVWORKFLOW_GUID, "'", "''") & "' and TXT_STATE_ID=(SELECT txt_state_id FROM confsys.workflow_state_master t2 WHERE t2.txt_state_name ='" & Replace(strLVWorkFlowStateID, "'", "''") & "')"
                 objDataObject.ExecuteSQL(strSQL)
             Else
                 ' LOB, process and group are written only on insert. An update keeps the values
                 ' already stored.
                 strSQL = " INSERT INTO INS.WORKFLOW_TRANS_LOG(TXT_WF_TRANS_ID,TXT_STATE_ID,TXT_ERROR_MESSAGE,DAT_INSERT_DATE,DAT_MODIFY_DATE,NUM_INSERT_TRANS_ID,TXT_LOB_ID,TXT_PROCESSFLOW_ID,USER_GROUP_NAME ) " & _
-                         " VALUES('" & Replace(strLVWORKFLOW_GUID, "'", "''") & "',(SELECT txt_state_id FROM confsys.workflow_state_master t2 WHERE t2.txt_state_name ='" & Replace(strLVWorkFlowStateID, "'", "''") & "'),'" & Replace(strLVErrorMessage, "'", "''") & "',TO_DATE('" & Date.Now & "','DD/MM/YYYY HH:MI:SS AM'),TO_DATE('" & Date.Now & "','DD/MM/YYYY HH:MI:SS AM')," & CStr(TransId) & ",'" & Replace(strLVLOBName, "'", "''") & "','" & Replace(strLVProcessName, "'", "''") & "','" & Replace(strLVGrpName, "'", "''") & "')"
+                         " VALUES('" & Replace(strLVWORKFLOW_GUID, "'", "''") & "',(SELECT txt_state_id FROM confsys.workflow_state_master t2 WHERE t2.txt_state_name ='" & Replace(strLVWorkFlowStateID, "'", "''") & "'),'" & Replace(strLVErrorMessage, "'", "''") & "',TO_DATE('" & Date.Now.ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture) & "','DD/MM/YYYY HH:MI:SS AM'),TO_DATE('" & Date.Now.ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture) & "','DD/MM/YYYY HH:MI:SS AM')," & CStr(TransId) & ",'" & Replace(strLVLOBName, "'", "''") & "','" & Replace(strLVProcessName, "'", "''") & "','" & Replace(strLVGrpName, "'", "''") & "')"
                 objDataObject.ExecuteSQL(strSQL)
             End If
         Catch ex As Exception
