@@ -131,10 +131,9 @@ Partial Public Class DataAccessClass
                         ' A.
                         If strCVInitStateIDs.Contains("'" & strStatues(i) & "'") Then
                             Return CType(objArrayList(0), String)
-                        Else
-                            Return "0"
                         End If
                     Next
+                    Return "0"
                 End If
             Else
                 Return CType(objArrayList(0), String)
