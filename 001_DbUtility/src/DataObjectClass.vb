@@ -363,8 +363,7 @@ Public Class DataObjectClass
         Return command
     End Function
     ''' <summary>
-    ''' Parameters are added in array order. Any exception here is swallowed and Nothing is
-    ''' returned.
+    ''' Parameters are added in array order. Any exception here is passed on to the caller.
     ''' </summary>
     Private Function BuildQueryCommand(ByVal storedProcName As String, ByVal parameters() As System.Data.IDataParameter) As OracleCommand
         Try
@@ -376,7 +375,7 @@ Public Class DataObjectClass
             Next
             Return command
         Catch ex As Exception
-
+            Throw
         End Try
     End Function
     Private Function BuildQueryCommand(ByVal storedProcName As String) As OracleCommand
@@ -1266,7 +1265,7 @@ Public Class DataObjectClass
 
     ''' <summary>
     ''' The flag is cleared before the commit so it is reset even when CommitTrans fails. That error
-    ''' is swallowed, and objOraDB is released in every case.
+    ''' is recorded in ErrorMessage, and objOraDB is released in every case.
     ''' </summary>
     Public Sub CommitInProcTransaction()
         Try
@@ -1274,7 +1273,7 @@ Public Class DataObjectClass
             objOraDB.CommitTrans()
 
         Catch ex As Exception
-
+            strErrorMessage = "Message :" & ex.Message
         Finally
             While objOraDB.Parameters.count > 0
                 objOraDB.Parameters.remove(0)
@@ -1512,7 +1511,7 @@ Public Class DataObjectClass
                 col.ColumnName = dataReader.GetName(intCounter)
                 dt.Columns.Add(col)
             Next
-            ' All rows are copied here because the finally block closes the connection the cursor
+            ' All rows are copied here because the finally block may close the connection the cursor
             ' reads from.
             While dataReader.Read
                 row = dt.NewRow()
@@ -1526,7 +1525,7 @@ Public Class DataObjectClass
             strErrorMessage = "Message :" & ex.Message
             Return Nothing
         Finally
-            If Not IsNothing(objCon) Then
+            If (blnIsTransactionRequired = False) AndAlso Not IsNothing(objCon) Then
                 objCon.Close()
                 objCon.Dispose()
                 objCon = Nothing
@@ -1553,7 +1552,8 @@ Public Class DataObjectClass
     End Function
 
     ''' <summary>
-    ''' Always opens and closes its own connection. On error it returns the table as filled so far
+    ''' Opens and closes its own connection unless a transaction begun with BeginTransaction() is
+    ''' open, which it then joins. On error it returns the table as filled so far
     ''' rather than Nothing, so check ErrorMessage.
     ''' </summary>
     Public Function GetSqlDataTableWithParam(ByVal sqlstr As String, ByVal parameters() As System.Data.IDataParameter) As DataTable
@@ -1561,15 +1561,19 @@ Public Class DataObjectClass
         strErrorMessage = ""
         Dim dt As New DataTable
         Dim da As New OracleDataAdapter
+        Dim blnOwnCon As Boolean = (blnIsTransactionRequired = False OrElse IsNothing(objCon))
         Try
-            objCon = New OracleConnection(strCon)
-            objCon.Open()
+            If blnOwnCon Then
+                objCon = New OracleConnection(strCon)
+                objCon.Open()
+            End If
             da.SelectCommand = Me.BuildQueryCommandForSQLWithParam(sqlstr, parameters)
+            If Not blnOwnCon Then da.SelectCommand.Transaction = objTrans
             da.Fill(dt)
         Catch ex As Exception
             strErrorMessage = "Message :" & ex.Message
         Finally
-            If Not IsNothing(objCon) Then
+            If blnOwnCon AndAlso Not IsNothing(objCon) Then
                 objCon.Close()
                 objCon.Dispose()
                 objCon = Nothing
@@ -1590,11 +1594,15 @@ Public Class DataObjectClass
         Dim dt As New DataTable
         Dim dtreader As IDataReader = Nothing
         Dim cmd As OracleCommand = Nothing
+        Dim blnOwnCon As Boolean = (blnIsTransactionRequired = False OrElse IsNothing(objCon))
 
         Try
-            objCon = New OracleConnection(strCon)
-            objCon.Open()
+            If blnOwnCon Then
+                objCon = New OracleConnection(strCon)
+                objCon.Open()
+            End If
             cmd = Me.BuildQueryCommandForSQLWithParam(sqlstr, parameters)
+            If Not blnOwnCon Then cmd.Transaction = objTrans
             dtreader = cmd.ExecuteReader
             dt.Load(dtreader)
             dr = dt.Rows(0)
@@ -1603,7 +1611,7 @@ Public Class DataObjectClass
             strErrorMessage = "Message :" & ex.Message
             Return Nothing
         Finally
-            If Not IsNothing(objCon) Then
+            If blnOwnCon AndAlso Not IsNothing(objCon) Then
                 objCon.Close()
                 objCon.Dispose()
                 objCon = Nothing
