@@ -48,7 +48,7 @@ Partial Public Class dbutil
             ' call on it starts empty. Removing from the last index down keeps the remaining
             ' indexes valid.
             Dim k As Integer
-            k = objCVOraDatabase.Parameters.Count
+            If objCVOraDatabase IsNot Nothing Then k = objCVOraDatabase.Parameters.Count
             Do While k
                 k = k - 1
                 objCVOraDatabase.Parameters.Remove(k)
@@ -80,7 +80,7 @@ Partial Public Class dbutil
             params(1).Direction = ParameterDirection.Input
             params(1).Value = Date.ParseExact(dtcls.FormatString(Ref_Date, "dd/MM/yyyy"), "dd/MM/yyyy", Nothing)
             params(2).Direction = ParameterDirection.Output
-            params(3).Direction = ParameterDirection.ReturnValue
+            params(3).Direction = ParameterDirection.Output
 
             Arr_List = objObject.getProcArrayList("PROC_UPDATE_COVERWISE_LED", params)
             ' The return value is read from index 0 of the result list (getProcArrayList reports 0
