@@ -92,8 +92,12 @@ Public Class Translator
 
             Try
                 ' GetString looks up the text itself as the resource key for CurrentUICulture.
-                ' A key with no entry returns Nothing, not the input.
-                Return objCVResourceManager.GetString(inputString)
+                ' A key with no entry gives Nothing, and the input is returned instead.
+                Dim objCVResult As String = objCVResourceManager.GetString(inputString)
+                If objCVResult Is Nothing Then
+                    Return inputString
+                End If
+                Return objCVResult
             Catch ex As Exception
                 Return inputString
             End Try
