@@ -372,10 +372,10 @@ Public Class clsConfExHandlingBL
                             ' the exception type name.
                             Select Case strLVExType
                                 Case "System.InvalidCastException"
-                                    ' An empty product code becomes 0 only in this first filter.
+                                    ' An empty product code becomes 0 in the product filters.
                                     objFilteredRowLVMessageID = objLVDataTable.Select("NUM_PRODUCT_CODE= " & IIf(strLVProductCode = "", 0, strLVProductCode) & " AND TXT_PROD_NODE_DATATYPE='" & strLVDataType & "' AND TXT_FORM_NAME='" & strLVPageName & "'")
                                     If IsNothing(objFilteredRowLVMessageID) Or (objFilteredRowLVMessageID.Length = 0) Then
-                                        objFilteredRowLVMessageID = objLVDataTable.Select("NUM_PRODUCT_CODE= " & strLVProductCode & " AND TXT_PROD_NODE_DATATYPE='" & strLVDataType & "'")
+                                        objFilteredRowLVMessageID = objLVDataTable.Select("NUM_PRODUCT_CODE= " & IIf(strLVProductCode = "", 0, strLVProductCode) & " AND TXT_PROD_NODE_DATATYPE='" & strLVDataType & "'")
                                         If IsNothing(objFilteredRowLVMessageID) Or (objFilteredRowLVMessageID.Length = 0) Then
                                             objFilteredRowLVMessageID = objLVDataTable.Select("TXT_PROD_NODE_DATATYPE='" & strLVDataType & "'")
                                         End If
@@ -384,7 +384,7 @@ Public Class clsConfExHandlingBL
                                 Case Else
                                     objFilteredRowLVMessageID = objLVDataTable.Select("NUM_PRODUCT_CODE= " & IIf(strLVProductCode = "", 0, strLVProductCode) & " AND TXT_EX_TYPE='" & strLVExType & "' AND TXT_FORM_NAME='" & strLVPageName & "'")
                                     If IsNothing(objFilteredRowLVMessageID) Or (objFilteredRowLVMessageID.Length = 0) Then
-                                        objFilteredRowLVMessageID = objLVDataTable.Select("NUM_PRODUCT_CODE= " & strLVProductCode & " AND TXT_EX_TYPE='" & strLVExType & "'")
+                                        objFilteredRowLVMessageID = objLVDataTable.Select("NUM_PRODUCT_CODE= " & IIf(strLVProductCode = "", 0, strLVProductCode) & " AND TXT_EX_TYPE='" & strLVExType & "'")
                                         If IsNothing(objFilteredRowLVMessageID) Or (objFilteredRowLVMessageID.Length = 0) Then
                                             objFilteredRowLVMessageID = objLVDataTable.Select("TXT_EX_TYPE='" & strLVExType & "'")
                                         End If
