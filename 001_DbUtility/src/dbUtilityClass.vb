@@ -120,6 +120,12 @@ Partial Public Class dbutil
 
             objCVDataObjectClass.ExecuteSQL(strLVQuery)
 
+            If objCVDataObjectClass.ErrorMessage <> "" Then
+                objCVDataObjectClass.RollBackTransaction()
+                strLVErrMsg = objCVDataObjectClass.ErrorMessage
+                cfDeleteRejectionDetails = False
+                Exit Function
+            End If
             objCVDataObjectClass.CommitTransaction()
             cfDeleteRejectionDetails = 1
         Catch ex As Exception
@@ -148,6 +154,12 @@ Partial Public Class dbutil
                         " and  TXT_MAP_PROPOSAL = '" & Replace(strLVMapProposalNum, "'", "''") & "'"
 
             objCVDataObjectClass.ExecuteSQL(strLVQuery)
+            If objCVDataObjectClass.ErrorMessage <> "" Then
+                objCVDataObjectClass.RollBackTransaction()
+                strLVErrMsg = objCVDataObjectClass.ErrorMessage
+                cfUpdateRejectionClosureDetails = False
+                Exit Function
+            End If
             objCVDataObjectClass.CommitTransaction()
             cfUpdateRejectionClosureDetails = 1
         Catch ex As Exception
@@ -177,12 +189,14 @@ Partial Public Class dbutil
                 cfGetProductGeneralParams = dtrLVRow.Item(0).ToString
                 Exit Function
             End If
+            If objCVDataObjectClass.ErrorMessage <> "" Then strLVErrMsg = objCVDataObjectClass.ErrorMessage
             objCVDataObjectClass = Nothing
             cfGetProductGeneralParams = ""
 
         Catch ex As Exception
             objCVDataObjectClass = Nothing
-            cfGetProductGeneralParams = ex.Message
+            strLVErrMsg = ex.Message
+            cfGetProductGeneralParams = ""
 
         Finally
         End Try
