@@ -323,7 +323,7 @@ Partial Public Class dbutil
             objLVDataObjectClass = New DataObjectClass
             objLVDataRow = objLVDataObjectClass.getSQLDataRow(strLVSQL)
             If Not (objLVDataRow Is Nothing) Then
-                GetDBSystemDate = objLVDataRow("SYSTEMDATE")
+                GetDBSystemDate = Date.ParseExact(CStr(objLVDataRow("SYSTEMDATE")), "dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
             End If
         Catch ex As Exception
         Finally
