@@ -346,8 +346,13 @@ Partial Public Class dbutil
 
             End If
 
-            ' The returned list is ignored. Only an exception makes this method return False.
+            ' The returned list is ignored. An exception or an error reported by the data object
+            ' makes this method return False.
             objLVDataObjectClass.getProcArrayList("INS.RENEWAL_AGE_CALCULATE", pParam)
+            If objLVDataObjectClass.ErrorMessage <> "" Then
+                objLVDataObjectClass.RollBackTransaction()
+                Return False
+            End If
             objLVDataObjectClass.CommitTransaction()
             Return True
         Catch ex As Exception
@@ -372,9 +377,9 @@ Partial Public Class dbutil
                 objLVDataObjectClass.BeginTransaction()
                 ' CDec throws for a non-numeric reference number. The Catch then rolls back and
                 ' returns False.
-                lvarSql = "UPDATE ins.CNFGTR_RISK_GRID_DETAIL_TEMP SET blk_id=0 where NUM_REFERENCE_NUMBER=" & CDec(strLVRefNo) & " and DAT_REFERENCE_DATE='" & dateLVRefDate & "' and blk_id=" & intBlkID
+                lvarSql = "UPDATE ins.CNFGTR_RISK_GRID_DETAIL_TEMP SET blk_id=0 where NUM_REFERENCE_NUMBER=" & CDec(strLVRefNo) & " and DAT_REFERENCE_DATE=TO_DATE('" & dateLVRefDate.ToString("dd/MM/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "','DD/MM/YYYY HH24:MI:SS') and blk_id=" & intBlkID
                 objLVDataObjectClass.ExecuteSQL(lvarSql)
-                lvarSql = "UPDATE ins.CNFGTR_OTHERDTLS_GRID_TEMP SET blk_id=0 where NUM_REFERENCE_NUMBER=" & CDec(strLVRefNo) & " and DAT_REFERENCE_DATE='" & dateLVRefDate & "' and blk_id=" & intBlkID
+                lvarSql = "UPDATE ins.CNFGTR_OTHERDTLS_GRID_TEMP SET blk_id=0 where NUM_REFERENCE_NUMBER=" & CDec(strLVRefNo) & " and DAT_REFERENCE_DATE=TO_DATE('" & dateLVRefDate.ToString("dd/MM/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "','DD/MM/YYYY HH24:MI:SS') and blk_id=" & intBlkID
                 objLVDataObjectClass.ExecuteSQL(lvarSql)
                 objLVDataObjectClass.CommitTransaction()
                 Return True
