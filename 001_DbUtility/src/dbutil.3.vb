@@ -106,9 +106,9 @@ Partial Public Class dbutil
                ocommon1(4).Value = Reference_typ.REFERENCE_NUM
                '6 Oracle Direction
                ocommon1(5).Direction = ParameterDirection.Input
-               ' If REFERENCE_DATE is a Date, it becomes day/month/year text and CDate parses it
-               ' back under the current culture, dropping the time.
-               ocommon1(5).Value = CDate(String.Format("{0:dd/MM/yyyy}", Reference_typ.REFERENCE_DATE))
+               ' REFERENCE_DATE is converted with CDate and only its date part is kept,
+               ' dropping the time.
+               ocommon1(5).Value = CDate(Reference_typ.REFERENCE_DATE).Date
                '7 Oracle Direction
                ocommon1(6).Direction = ParameterDirection.Input
                ocommon1(6).Value = Reference_typ.CNFGTR_STATUS
