@@ -85,7 +85,7 @@ Partial Public Class dbutil
             OraDatabase.Parameters.Add("i_EndorsementSI", EndorsementSI, 1, 2)
             'Transaction ID implementation starts
             OraDatabase.Parameters.Add("i_TRANS_ID", HttpContext.Current.Session("TransactionID"), 1, 2)
-            OraDatabase.Parameters.Add("i_TRANS_DATE", CDate(dtcls.FormatString(HttpContext.Current.Session("TransactionTime"), "dd/mm/yyyy hh24:mi:ss")), 1, 12)
+            OraDatabase.Parameters.Add("i_TRANS_DATE", Date.ParseExact(dtcls.FormatString(HttpContext.Current.Session("TransactionTime"), "dd/MM/yyyy HH:mm:ss"), "dd/MM/yyyy HH:mm:ss", Nothing), 1, 12)
             'Transaction ID implementation ends
 
 
