@@ -120,14 +120,15 @@ Partial Public Class dbutil
         Exit Function
 ErrorHandler:
         ' Err.Raise leaves the loop on the first provider error, so only that error reaches the
-        ' caller. When Conn.Errors is empty, the failure is not raised and the function returns
-        ' Nothing.
+        ' caller. When Conn.Errors is empty, the original error is raised to the caller.
         If Conn.Errors.Count > 0 Then
             For Each errLoop In Conn.Errors
                 Debug.Print(errLoop.Number)
                 Debug.Print(errLoop.Description)
                 Err.Raise(errLoop.Number, "Db Utility" & errLoop.Source, errLoop.Description)
             Next errLoop
+        Else
+            Err.Raise(Err.Number, Err.Source, Err.Description)
         End If
 
     End Function
@@ -159,7 +160,7 @@ ErrorHandler:
         Exit Function
 ErrorHandler:
         ' Only the first provider error is raised, with "Db Utility" prefixed to its source. When
-        ' Conn.Errors is empty, the function returns Nothing without raising.
+        ' Conn.Errors is empty, the original error is raised to the caller.
         If Conn.Errors.Count > 0 Then
             For Each errLoop In Conn.Errors
 
@@ -169,6 +170,9 @@ ErrorHandler:
 
                 MsgBox(QueryString)
             Next errLoop
+        Else
+            newcommand = Nothing
+            Err.Raise(Err.Number, Err.Source, Err.Description)
         End If
         newcommand = Nothing
         Exit Function
@@ -289,7 +293,7 @@ ErrorHandler:
             arrvaraParam(2).Value = Rate
 
             arrvaraParam(3).Direction = ParameterDirection.Output
-            arrvaraParam(4).Direction = ParameterDirection.ReturnValue
+            arrvaraParam(4).Direction = ParameterDirection.Output
             arrvListOut = objObject.getProcArrayList("PROC_UW_CALC_CANC_ENDT_PREMIUM", arrvaraParam)
             ' The list follows the parameters: index 0 is the premium balance and index 1 the
             ' message; getProcArrayList reports a null or zero value as "NA".
@@ -373,6 +377,7 @@ ErrorHandler:
         Dim ObjectValue As Object
         Dim SQLStr As String
         Dim provider As IFormatProvider
+        Dim RefDateText As String = Format(DateTime.ParseExact(ReferenceType.reference_date, "dd/MM/yyyy", provider), "dd-MMM-yyyy")
 
         objCVOraDatabase.Parameters.Add(ObjectName, DBNull.Value, 2, 110, ObjectName)
         objCVOraDatabase.Parameters.Add("REFERENCE_TABLE", TableName, 1, 1)
@@ -380,7 +385,7 @@ ErrorHandler:
         ' The reference date must arrive as dd/MM/yyyy and is sent as dd-MMM-yyyy. For example,
         ' "05/03/2024" becomes "05-Mar-2024", with the month abbreviation taken from the current
         ' culture.
-        objCVOraDatabase.Parameters.Add("REFERENCE_DATE", Format(DateTime.ParseExact(ReferenceType.reference_date, "dd/MM/yyyy", provider), "dd-MMM-yyyy"), 1, 1)
+        objCVOraDatabase.Parameters.Add("REFERENCE_DATE", RefDateText, 1, 1)
         Try
             ' The table name is checked by DBMS_ASSERT.QUALIFIED_SQL_NAME before it is joined into
             ' the dynamic statement. The number and date travel as bind values. ObjectName serves
