@@ -164,10 +164,9 @@ Partial Public Class dbutil
             objParameter(1).Direction = ParameterDirection.Input
             objParameter(1).Value = IIf(IsNothing(TransactionId), "", TransactionId)
             objParameter(2).Direction = ParameterDirection.Input
-            ' A missing date is replaced by the fixed value 01/01/1100 01:01:01. CDate parses the
-            ' text with the current culture, so a date like 03/04/2020 can be read as day-first or
-            ' month-first depending on the server.
-            objParameter(2).Value = CDate(String.Format("{0:dd/MM/yyyy}", IIf(IsNothing(TransactionDate), "01/01/1100 01:01:01", TransactionDate)))
+            ' A missing date is replaced by the fixed value 01/01/1100 01:01:01. The text is read
+            ' day-first whatever the server culture, so a date like 03/04/2020 is 3 April 2020.
+            objParameter(2).Value = DateTime.Parse(CStr(IIf(IsNothing(TransactionDate), "01/01/1100 01:01:01", TransactionDate)), New System.Globalization.CultureInfo("en-GB"))
             objParameter(3).Direction = ParameterDirection.Input
             objParameter(3).Value = IIf(IsNothing(TransactionType), "", TransactionType)
 
