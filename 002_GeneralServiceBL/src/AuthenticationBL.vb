@@ -215,7 +215,7 @@ Friend Class AuthenticationBL
 
             Select Case strLVAuthType
                 Case "Batch"
-                    blnLVValidUser = ValidateBatchUser(strLVUserID, strLVPassword, ConnString)
+                    blnLVValidUser = ValidateBatchUser(UserID.Trim, strLVPassword, ConnString)
 
                 Case "Wcf"
                     blnLVValidUser = ValidateWcfUser(strLVUserID, strLVPassword, ConnString)
@@ -354,12 +354,15 @@ Friend Class AuthenticationBL
             End If
             strLVSQL = "Update  cnfgtr_user_log   set loggedoff = sysdate" + " " + " WHERE USERID = '" & SQLSafe(strLVUserId) & "' and " + " TOKENID = '" & SQLSafe(strLVTokenId) & "'"
             oDB.ExecuteSQL(strLVSQL)
+            If oDB.ErrorMessage <> "" Then Throw New Exception(oDB.ErrorMessage)
             strLVSQL = "UPDATE  INS.SERVICE_USER_AUTH" + " " + "SET NUM_IS_ACTIVE = 0" + " " + "WHERE    TXT_AUTH_TOKEN = '" & SQLSafe(strLVTokenId) & "'" + "   "
             oDB.ExecuteSQL(strLVSQL)
+            If oDB.ErrorMessage <> "" Then Throw New Exception(oDB.ErrorMessage)
             oDB.CommitTransaction()
 
         Catch ex As Exception
             oDB.RollBackTransaction()
+            Throw
 
         Finally
             oDB = Nothing
@@ -1165,7 +1168,7 @@ Friend Class AuthenticationBL
                     End If
                     If Not IsNothing(oRow) And Not IsDBNull(oRow(0)) Then
                         strLVUserID = oRow(0).ToString.ToUpper
-                        strLVAuthType = oRow(1).ToString.ToUpper
+                        strLVAuthType = oRow(1).ToString
                     End If
 
 
@@ -1246,7 +1249,7 @@ Friend Class AuthenticationBL
 
         Finally
             TrackMethodCallReturn("IsAuthorized", strLVAuthorized)
-            LogServiceTransaction(Context, "IsAuthorized", "UserID", "NA", strLVAuthorized, ConnString, objLVLogType)
+            LogServiceTransaction(Context, "IsAuthorized", UserID, "NA", strLVAuthorized, ConnString, objLVLogType)
             oDB.Dispose()
 
         End Try
