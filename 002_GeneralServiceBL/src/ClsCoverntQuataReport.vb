@@ -189,10 +189,8 @@ Public Class ClsCoverntQuataReport
             Sql &= "                (SELECT f.nodecap "
             Sql &= "                   FROM confsys.cnfgtr_node_mstr f "
             Sql &= "                  WHERE f.nodeindx = b.txt_product_index) product_name, "
-            ' proposer_name is filled from the same product lookup as product_name.
-            Sql &= "                (SELECT f.nodecap "
-            Sql &= "                   FROM confsys.cnfgtr_node_mstr f "
-            Sql &= "                  WHERE f.nodeindx = b.txt_product_index) proposer_name, "
+            ' proposer_name is filled from the customer name on the proposal.
+            Sql &= "                b.txt_customer_name proposer_name, "
             Sql &= "                b.txt_location_description proposer_address, "
             Sql &= "                a.registrationzone registration_zone, "
             Sql &= "                b.txt_covernote_gen_type covernote_type, "

@@ -20,8 +20,8 @@ Public Class CoverNoteQuotationTests
         Dim objResult As GeneralServiceResult = New GeneralService().GetQuatationDetails("918001")
         Assert.Equal("", objResult.ErrorMsg)
         Dim objQ As clsQuotationDTLS = objResult.ClsQuotationDTLS(0)
-        Assert.Equal("5501|Private Car Package|300000/-|310000/-|10000/-|/-|2900/-|9|1,50,000.00/-|151100/-|153100/-|153409/-",
-            String.Join("|", objQ.POLICY_NO, objQ.PRODUCT_NAME, objQ.VEHICLE_IDV, objQ.TOTAL_IDV, objQ.ELECTRICAL, objQ.NONELECTRICAL, objQ.NET_PREMIUM, objQ.EDUCATION_CESS,
+        Assert.Equal("5501|A. Kumar|Private Car Package|300000/-|310000/-|10000/-|/-|2900/-|9|1,50,000.00/-|151100/-|153100/-|153409/-",
+            String.Join("|", objQ.POLICY_NO, objQ.PROPOSER_NAME, objQ.PRODUCT_NAME, objQ.VEHICLE_IDV, objQ.TOTAL_IDV, objQ.ELECTRICAL, objQ.NONELECTRICAL, objQ.NET_PREMIUM, objQ.EDUCATION_CESS,
                         objQ.PAID_DRIVER_ENDT_IMT_28_B2, objQ.TOTAL_LIABILITY_PREMIUM, objQ.TOTAL_PACKAGE_PREMIUM_AB, objQ.TOTAL_PREMIUM_PAYABLE))
     End Sub
 
