@@ -7,6 +7,7 @@ Imports DbUtility
 
 Friend Class GenLogging
     Private Shared _instance As GenLogging
+    Private Shared ReadOnly objLogLock As New Object()
     Private blnCVConnStringInitiated As Boolean = False
     Friend log As ILog
     Private hier As Hierarchy
@@ -151,6 +152,7 @@ Friend Class GenLogging
         ' Nothing when the configuration has no appender of that name. Only the text message
         ' is written in that case, and the GlobalContext properties are left as they were.
         Adapter = CType(hier.Root.GetAppender("AdoNetAppender"), AdoNetAppender)
+        SyncLock objLogLock
         Try
             ' Warning maps to "Warn". Any value not listed is logged as "Error".
             Select Case LoggingType
@@ -258,6 +260,7 @@ Friend Class GenLogging
             End If
             objDataObjectClass.Dispose()
         End Try
+        End SyncLock
     End Sub
 
     ''' <summary>
@@ -351,6 +354,7 @@ Friend Class GenLogging
         Dim sqlString As String = ""
         Dim strLogType As String = ""
 
+        SyncLock objLogLock
         Try
             ' Nothing is written unless both Method and TokenId are set.
             If Not IsNothing(Method) And Not IsNothing(TokenId) Then
@@ -406,6 +410,7 @@ Friend Class GenLogging
                     log4net.GlobalContext.Properties("MessageId") = ""
                     log4net.GlobalContext.Properties("AuditLogTransactionID") = ""
                     log4net.GlobalContext.Properties("LogType") = strLogType
+                    log4net.GlobalContext.Properties("HashLog") = ""
 
                     Adapter.ConnectionString = DataObjectClass.ConnectionString
                     Adapter.ActivateOptions()
@@ -426,7 +431,8 @@ Friend Class GenLogging
             End If
 
         Catch ex As Exception
-            TrackMethodException("LogServiceTransaction", ex, "AUTH_ME30", "")
+            Dim strExcepMsg As String = ""
+            log.Error(TrackMethodException("LogServiceTransaction", ex, strExcepMsg, "AUTH_ME30"))
         Finally
             objDataObjectClass.Dispose()
 
@@ -437,6 +443,7 @@ Friend Class GenLogging
             End If
 
         End Try
+        End SyncLock
     End Sub
 
     ''' <summary>
