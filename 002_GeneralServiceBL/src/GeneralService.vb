@@ -457,7 +457,9 @@ Public Class GeneralService
                 strLVConnString = objLVAuthBL.GetConnString(ConfigConnString)
             End If
             objLVAuthBL.LogOutUser(strLVUserID, strLVContext, strLVTokenId, strLVConnString)
+            Return True
         End If
+        Return False
     End Function
     ''' <summary>
     ''' Checks if the user is authenticated based on the input provided in the hash table. This method

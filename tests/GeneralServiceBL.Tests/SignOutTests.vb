@@ -9,7 +9,7 @@ Public Class SignOutTests
         Dim objService As New GeneralService() With {.ActualConnString = TestDatabase.ConnString}
         ' With the token, and without it (the user's active token in that context is found).
         Dim strToken As String = ServiceHost.SignIn(objService, "SIGNOUT")
-        objService.LogOutUser("gsbl_test", "SIGNOUT", strToken)
+        Assert.True(objService.LogOutUser("gsbl_test", "SIGNOUT", strToken))
         Dim strToken2 As String = ServiceHost.SignIn(objService, "SIGNOUT2")
         objService.LogOutUser("GSBL_TEST", "SIGNOUT2")
         For Each strEnded As String In {strToken, strToken2}
