@@ -485,7 +485,7 @@ Public Class ConfWFHelper
                     ' The list holds all labels first and all values after them, so row N takes
                     ' its label from cell N-1 and its value from cell N-1+intRows. Example: 6
                     ' cells give 3 items, labels from cells 0-2 and values from cells 3-5.
-                    Dim intRows As Integer = CInt(WFMessageValues.Count / 2)
+                    Dim intRows As Integer = WFMessageValues.Count \ 2
 
                     ReDim arrclsMessageItem(intRows - 1)
                     Dim objMessageItem As clsMessageItem
