@@ -22,9 +22,9 @@ Partial Public Class DataAccessClass
             dtrActiveWorkflow = objDataObject.getSQLDataRow(stSQL)
             If Not IsNothing(dtrActiveWorkflow) Then
                 ' The new map id is the current maximum plus one, stored as text; for example, a
-                ' maximum of 41 gives "42". On an empty table max returns null, Convert.ToDecimal
-                ' throws, and the catch rolls back and returns 0.
-                stSQL = "select max(TXT_MAP_ID) maxmapid from CONFSYS.WORKFLOW_LOB_GRP_WORKFLOW_MAP "
+                ' maximum of 41 gives "42". On an empty table the maximum is taken as 0, so the
+                ' first map id is "1".
+                stSQL = "select nvl(max(TXT_MAP_ID), '0') maxmapid from CONFSYS.WORKFLOW_LOB_GRP_WORKFLOW_MAP "
                 dtrmaxid = objDataObject.getSQLDataRow(stSQL)
                 If Not IsNothing(dtrmaxid) Then
                     ' Insert only when this exact four-part combination is absent. Otherwise the

@@ -234,7 +234,7 @@ Partial Public Class DataAccessClass
             objDataObject.BeginTransaction()
             ' The IDs are stored as text, so they are converted before MAX. A text MAX of "9" and
             ' "10" gives "9", but the numeric MAX gives 10, so the new ID is 11.
-            strLVQuery = "select max(To_Number(TXT_WORKFLOW_COMP_ID)) + 1 NEW_COMP_ID from CONFSYS.WORKFLOW_COMPONENT"
+            strLVQuery = "select nvl(max(To_Number(TXT_WORKFLOW_COMP_ID)), 0) + 1 NEW_COMP_ID from CONFSYS.WORKFLOW_COMPONENT"
             strLVPageID = objDataObject.getSQLDataRow(strLVQuery).Item("NEW_COMP_ID")
             If objDataObject.ErrorMessage <> "" Then
                 objDataObject.RollBackTransaction()
@@ -462,7 +462,7 @@ Partial Public Class DataAccessClass
             objDataObject.BeginTransaction()
             ' This is the same numeric MAX + 1 scheme as for component IDs. The new ID is then
             ' used for both the parameter row and its map row.
-            strLVQuery = "select max(To_Number(TXT_PAGE_PARAM_ID)) + 1 NEW_PAGE_PARAM_ID from CONFSYS.WORKFLOW_PAGE_PARAM_MAP"
+            strLVQuery = "select nvl(max(To_Number(TXT_PAGE_PARAM_ID)), 0) + 1 NEW_PAGE_PARAM_ID from CONFSYS.WORKFLOW_PAGE_PARAM_MAP"
             strLVPageParamID = objDataObject.getSQLDataRow(strLVQuery).Item("NEW_PAGE_PARAM_ID")
             If objDataObject.ErrorMessage <> "" Then
                 objDataObject.RollBackTransaction()
