@@ -41,7 +41,7 @@ for _ in $(seq 120); do
     case $(curl -s -o /dev/null -w '%{http_code}' "$url") in 000|502|503) sleep 1;; *) break;; esac
 done
 curl -sf -o /dev/null "$url" || { echo "example host failed on $url (see $RUN/example-fastcgi.out, $RUN/example-nginx/logs/error.log)" >&2; exit 1; }
-echo "Translation (D18):    http://127.0.0.1:58180/translate.ashx?text=...&key=...[&lang=...][&multilingual=No]"
-echo "ADO helpers (D16):    http://127.0.0.1:58180/ado.ashx"
-echo "Messages (D17):       http://127.0.0.1:58180/message.aspx?msgid=...&prod=...&values=...&error=..."
-echo "Escalation (G11a):    http://127.0.0.1:58180/escalate.ashx   (mail: scripts/mail-sms-start.sh)"
+echo "Translation:          http://127.0.0.1:58180/translate.ashx?text=...&key=...[&lang=...][&multilingual=No]"
+echo "ADO helpers:          http://127.0.0.1:58180/ado.ashx"
+echo "Messages:             http://127.0.0.1:58180/message.aspx?msgid=...&prod=...&values=...&error=..."
+echo "Escalation:           http://127.0.0.1:58180/escalate.ashx   (mail: scripts/mail-sms-start.sh)"

@@ -22,7 +22,7 @@ Module Program
             Return
         End If
 
-        ' G10 workflow: the WF_DEMO definition loaded as data, then a transaction begun and moved
+        ' Workflow: the WF_DEMO definition loaded as data, then a transaction begun and moved
         ' one state on.
         Dim objDO As New DbUtility.DataObjectClass()
         For Each strLine As String In IO.File.ReadAllLines(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "workflow-definition.sql"))

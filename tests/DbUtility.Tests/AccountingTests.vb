@@ -3,7 +3,7 @@ Imports System.Threading
 Imports DbUtility
 Imports Xunit
 
-' D10 accounting, premium and ledger calls through dbutil (the OracleClient forms) against the
+' Accounting, premium and ledger calls through dbutil (the OracleClient forms) against the
 ' core system's stand-ins on the PostgreSQL stand-in.
 Public Class AccountingTests
     Implements IClassFixture(Of TestDatabase)

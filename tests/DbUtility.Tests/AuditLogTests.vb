@@ -1,7 +1,7 @@
 Imports DbUtility
 Imports Xunit
 
-' D5 audit and rule logging through dbutil on the PostgreSQL stand-in.
+' Audit and rule logging through dbutil on the PostgreSQL stand-in.
 Public Class AuditLogTests
     Implements IClassFixture(Of TestDatabase)
 

@@ -1,7 +1,7 @@
 Imports DbUtility
 Imports Xunit
 
-' D15 configuration lookups and exclusions through dbutil on the PostgreSQL stand-in.
+' Configuration lookups and exclusions through dbutil on the PostgreSQL stand-in.
 Public Class ConfigLookupTests
     Implements IClassFixture(Of TestDatabase)
 

@@ -25,7 +25,7 @@ Partial Public Class DataAccessConfigurationTests
     End Function
 
     <Fact>
-    Public Sub G01_TransactionsCommitOrRollBackTheWritesBetweenThem()
+    Public Sub TransactionsCommitOrRollBackTheWritesBetweenThem()
         Dim objDAL As New DataAccessClass(TestDatabase.ConnString)
         Exec("DELETE FROM confsys.workflow_state_disp_seq WHERE txt_workflow_id = 'DAC1'")
         objDAL.IsWorkFlowTransaction = True
@@ -55,7 +55,7 @@ Partial Public Class DataAccessConfigurationTests
     End Sub
 
     <Fact>
-    Public Sub G02_WorkflowAndProcessMasters()
+    Public Sub WorkflowAndProcessMasters()
         Dim objDAL As New DataAccessClass()
         Dim strErr As String = ""
         Exec("DELETE FROM confsys.workflow_master WHERE txt_workflow_name LIKE 'DAC_WF%'")
@@ -95,7 +95,7 @@ Partial Public Class DataAccessConfigurationTests
     End Sub
 
     <Fact>
-    Public Sub G03_States()
+    Public Sub States()
         Dim objDAL As New DataAccessClass()
         Dim strErr As String = ""
         DacStates()
@@ -150,7 +150,7 @@ Partial Public Class DataAccessConfigurationTests
     End Function
 
     <Fact>
-    Public Sub G04_AdditionalSearchNames()
+    Public Sub AdditionalSearchNames()
         Dim objDAL As New DataAccessClass()
         Dim strErr As String = ""
         DacStates()
@@ -186,7 +186,7 @@ Partial Public Class DataAccessConfigurationTests
     End Sub
 
     <Fact>
-    Public Sub G05_PagesAndComponents()
+    Public Sub PagesAndComponents()
         Dim objDAL As New DataAccessClass()
         Dim strErr As String = ""
         DacStates()
@@ -255,7 +255,7 @@ Partial Public Class DataAccessConfigurationTests
     End Function
 
     <Fact>
-    Public Sub G06_DependencyRules()
+    Public Sub DependencyRules()
         Dim objDAL As New DataAccessClass()
         Dim strErr As String = ""
         Dim strWF As String = DacWorkflow(6)
@@ -304,7 +304,7 @@ Partial Public Class DataAccessConfigurationTests
     End Sub
 
     <Fact>
-    Public Sub G07_SpecialRules()
+    Public Sub SpecialRules()
         Dim objDAL As New DataAccessClass()
         Dim strErr As String = ""
         Dim strWF As String = DacWorkflow(7)
@@ -374,7 +374,7 @@ Partial Public Class DataAccessConfigurationTests
     End Sub
 
     <Fact>
-    Public Sub G08_GroupingAndMap()
+    Public Sub GroupingAndMap()
         Dim objDAL As New DataAccessClass()
         Dim strErr As String = ""
         Dim strWF As String = DacWorkflow(8)
@@ -423,7 +423,7 @@ Partial Public Class DataAccessConfigurationTests
     End Sub
 
     <Fact>
-    Public Sub G09_ProductReferenceAndExclusions()
+    Public Sub ProductReferenceAndExclusions()
         Dim objDAL As New DataAccessClass()
         Dim strErr As String = ""
         Dim strWF As String = DacWorkflow(9)
@@ -461,7 +461,7 @@ Partial Public Class DataAccessConfigurationTests
     End Sub
 
     <Fact>
-    Public Sub G10_GroupNotificationConfig()
+    Public Sub GroupNotificationConfig()
         Dim objDAL As New DataAccessClass()
         Dim strErr As String = ""
         Dim strWF As String = DacWorkflow(10)
@@ -502,7 +502,7 @@ Partial Public Class DataAccessConfigurationTests
     End Sub
 
     <Fact>
-    Public Sub G11_StateMailAndSmsConfig()
+    Public Sub StateMailAndSmsConfig()
         Dim objDAL As New DataAccessClass()
         Dim strErr As String = ""
         Dim strWF As String = DacWorkflow(11)
@@ -534,7 +534,7 @@ Partial Public Class DataAccessConfigurationTests
     End Sub
 
     <Fact>
-    Public Sub G12_ApprovalConditionsSuppressOpenAndViewRestriction()
+    Public Sub ApprovalConditionsSuppressOpenAndViewRestriction()
         Dim objDAL As New DataAccessClass()
         Dim strErr As String = ""
         Dim strWF As String = DacWorkflow(12)

@@ -50,7 +50,7 @@ Partial Public Class DataAccessConfigurationTests
     End Function
 
     <Fact>
-    Public Sub G13_ProposalPolicyClaimAndDealLookups()
+    Public Sub ProposalPolicyClaimAndDealLookups()
         Dim objDAL As New DataAccessClass()
         DacProposals()
         Assert.Equal({"95201"}, Rows(objDAL.cfGetProposalOrPolicy("PROPOSAL", "95201", "dacp1", "", "DACI2", "INTERMEDIARY", "NB"), "REFERENCE_NUMBER"))

@@ -2,7 +2,7 @@ Imports System.Data.OracleClient
 Imports DbUtility
 Imports Xunit
 
-' D1 data access, D2 record locks and D3 transaction audit log, through DataObjectClass on the
+' Data access, record locks and the transaction audit log, through DataObjectClass on the
 ' PostgreSQL stand-in.
 Public Class DataObjectClassTests
     Implements IClassFixture(Of TestDatabase)

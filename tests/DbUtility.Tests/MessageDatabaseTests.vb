@@ -1,7 +1,7 @@
 Imports DbUtility
 Imports Xunit
 
-' D17 messages from the database: clsConfExHandlingBL reading gen_message_structure and writing its
+' Messages from the database: clsConfExHandlingBL reading gen_message_structure and writing its
 ' logs, on the PostgreSQL stand-in.
 Public Class MessageDatabaseTests
     Implements IClassFixture(Of TestDatabase)

@@ -3,7 +3,7 @@ Imports System.Threading
 Imports DbUtility
 Imports Xunit
 
-' D8 product save and custom request through dbutil (the OracleClient forms) on the PostgreSQL
+' Product save and custom request through dbutil (the OracleClient forms) on the PostgreSQL
 ' stand-in.
 Public Class ProductSaveTests
     Implements IClassFixture(Of TestDatabase)

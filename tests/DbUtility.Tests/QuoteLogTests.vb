@@ -3,7 +3,7 @@ Imports System.Threading
 Imports DbUtility
 Imports Xunit
 
-' D9 quote log and reference map through dbutil on the PostgreSQL stand-in.
+' Quote log and reference map through dbutil on the PostgreSQL stand-in.
 Public Class QuoteLogTests
     Implements IClassFixture(Of TestDatabase)
 

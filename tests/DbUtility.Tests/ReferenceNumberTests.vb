@@ -1,7 +1,7 @@
 Imports DbUtility
 Imports Xunit
 
-' D6 reference and policy numbers through dbutil on the PostgreSQL stand-in.
+' Reference and policy numbers through dbutil on the PostgreSQL stand-in.
 Public Class ReferenceNumberTests
     Implements IClassFixture(Of TestDatabase)
 

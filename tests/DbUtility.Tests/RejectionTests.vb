@@ -1,7 +1,7 @@
 Imports DbUtility
 Imports Xunit
 
-' D14 rejection records through dbutil on the PostgreSQL stand-in.
+' Rejection records through dbutil on the PostgreSQL stand-in.
 Public Class RejectionTests
     Implements IClassFixture(Of TestDatabase)
 

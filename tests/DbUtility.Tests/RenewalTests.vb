@@ -1,7 +1,7 @@
 Imports DbUtility
 Imports Xunit
 
-' D13 renewal helpers through dbutil on the PostgreSQL stand-in.
+' Renewal helpers through dbutil on the PostgreSQL stand-in.
 Public Class RenewalTests
     Implements IClassFixture(Of TestDatabase)
 

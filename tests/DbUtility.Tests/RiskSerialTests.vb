@@ -1,7 +1,7 @@
 Imports DbUtility
 Imports Xunit
 
-' D12 risk and block serials through dbutil on the PostgreSQL stand-in.
+' Risk and block serials through dbutil on the PostgreSQL stand-in.
 Public Class RiskSerialTests
     Implements IClassFixture(Of TestDatabase)
 

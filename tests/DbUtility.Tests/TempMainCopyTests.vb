@@ -1,7 +1,7 @@
 Imports DbUtility
 Imports Xunit
 
-' D11 temp/main copies of a reference's risk data through dbutil on the PostgreSQL stand-in.
+' Temp/main copies of a reference's risk data through dbutil on the PostgreSQL stand-in.
 Public Class TempMainCopyTests
     Implements IClassFixture(Of TestDatabase)
 

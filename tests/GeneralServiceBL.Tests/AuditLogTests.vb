@@ -1,6 +1,6 @@
 Imports Xunit
 
-' G9 audit log: TransAuditLog.SaveTransAuditLog with the UW details (TransAuditLogDetailsUW).
+' Audit log: TransAuditLog.SaveTransAuditLog with the UW details (TransAuditLogDetailsUW).
 Public Class AuditLogTests
     Implements IClassFixture(Of ServiceHost)
 

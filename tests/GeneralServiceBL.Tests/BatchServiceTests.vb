@@ -1,6 +1,6 @@
 Imports Xunit
 
-' G4 batch services: RegisterBatchService, a batch sign-in with what it gave, DeactivateBatchService
+' Batch services: RegisterBatchService, a batch sign-in with what it gave, DeactivateBatchService
 ' and UnregisterBatchService through GeneralService.
 Public Class BatchServiceTests
     Implements IClassFixture(Of ServiceHost)

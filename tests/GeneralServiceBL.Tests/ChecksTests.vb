@@ -1,6 +1,6 @@
 Imports Xunit
 
-' G3 checks: IsAuthenticated, GetAuthenticatedUser and IsAuthorized through GeneralService.
+' Checks: IsAuthenticated, GetAuthenticatedUser and IsAuthorized through GeneralService.
 Public Class ChecksTests
     Implements IClassFixture(Of ServiceHost)
 

@@ -1,6 +1,6 @@
 Imports Xunit
 
-' G18: GetCovernoteDetails and GetQuatationDetails on proposal 918001 of testdb.sql.
+' GetCovernoteDetails and GetQuatationDetails on proposal 918001 of testdb.sql.
 Public Class CoverNoteQuotationTests
     Implements IClassFixture(Of TestDatabase)
 

@@ -1,6 +1,6 @@
 Imports Xunit
 
-' G13: the currency calls of GeneralService over CONFSYS.CNFGTR_FOREX_* (rows of testdb.sql), amounts
+' The currency calls of GeneralService over CONFSYS.CNFGTR_FOREX_* (rows of testdb.sql), amounts
 ' rounded by unit F00006 (2 places).
 Public Class CurrencyTests
     Implements IClassFixture(Of TestDatabase)

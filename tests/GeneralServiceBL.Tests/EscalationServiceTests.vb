@@ -1,6 +1,6 @@
 Imports Xunit
 
-' G11b: EscalationService. The range of pending requests (status I, module M..., with their
+' EscalationService. The range of pending requests (status I, module M..., with their
 ' proposal) over requests the test inserts, and ApprovalEscalate moving requests to their parent
 ' group, recording the escalation and mailing the parent group's users at the SMTP stand-in.
 <Collection("MailSms")>

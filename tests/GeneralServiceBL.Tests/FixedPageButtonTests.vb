@@ -1,6 +1,6 @@
 Imports Xunit
 
-' G19: FixedPageDisableButtons.IsButtonDisable over CONFSYS.CNFGTR_FIXED_PAGE_BTN_DISABLE.
+' FixedPageDisableButtons.IsButtonDisable over CONFSYS.CNFGTR_FIXED_PAGE_BTN_DISABLE.
 Public Class FixedPageButtonTests
     Implements IClassFixture(Of TestDatabase)
 

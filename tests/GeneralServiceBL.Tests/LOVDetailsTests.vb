@@ -1,6 +1,6 @@
 Imports Xunit
 
-' G14: GetLOVDetailsForProduct over the CONFSYS node and LOV tables (product T140000 of testdb.sql).
+' GetLOVDetailsForProduct over the CONFSYS node and LOV tables (product T140000 of testdb.sql).
 Public Class LOVDetailsTests
     Implements IClassFixture(Of TestDatabase)
 

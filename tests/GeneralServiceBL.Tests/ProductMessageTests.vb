@@ -2,7 +2,7 @@ Imports System.Data.OracleClient
 Imports DbUtility
 Imports Xunit
 
-' G17: GetFormattedProductMessage over gen_message_structure (row 9170 of testdb.sql) and
+' GetFormattedProductMessage over gen_message_structure (row 9170 of testdb.sql) and
 ' IsMultiUIEnabled over confsys.cnfgtr_parameter_table.
 Public Class ProductMessageTests
     Implements IClassFixture(Of TestDatabase)

@@ -1,6 +1,6 @@
 Imports Xunit
 
-' G12: the proposal lookups of GeneralService on the proposals testdb.sql inserts.
+' The proposal lookups of GeneralService on the proposals testdb.sql inserts.
 Public Class ProposalLookupTests
     Implements IClassFixture(Of TestDatabase)
 

@@ -1,6 +1,6 @@
 Imports Xunit
 
-' G16: GeneralService.InitiateTransaction takes the record lock (INS.PROC_CONCURRENCY_LOCK_INITIATE)
+' GeneralService.InitiateTransaction takes the record lock (INS.PROC_CONCURRENCY_LOCK_INITIATE)
 ' for AUTO_UNLOCK_DURATION minutes (App.config).
 Public Class RecordLockTests
     Implements IClassFixture(Of TestDatabase)

@@ -1,6 +1,6 @@
 Imports Xunit
 
-' G1 sign in: Initialize, Authenticate (3 and 8 arguments) and AuthenticateRI through GeneralService,
+' Sign in: Initialize, Authenticate (3 and 8 arguments) and AuthenticateRI through GeneralService,
 ' with what they leave in AuthenticationToken, AuthenticationSessionID and AuthenticationError.
 <Collection("password service")>
 Public Class SignInTests

@@ -1,6 +1,6 @@
 Imports Xunit
 
-' G2 sign out: LogOutUser and DeActivateServiceToken through GeneralService.
+' Sign out: LogOutUser and DeActivateServiceToken through GeneralService.
 Public Class SignOutTests
     Implements IClassFixture(Of ServiceHost)
 

@@ -2,7 +2,7 @@ Imports log4net.Appender
 Imports log4net.Repository.Hierarchy
 Imports Xunit
 
-' G8 transaction logging and tracking: LogTransaction (the instance Sub and the six Shared
+' Transaction logging and tracking: LogTransaction (the instance Sub and the six Shared
 ' overloads), TransactionID, TrackMethodCallParams, TrackMethodException, TrackMethodCallError.
 Public Class TransactionLoggingTests
     Implements IClassFixture(Of ServiceHost)

@@ -1,6 +1,6 @@
 Imports Xunit
 
-' G10: the workflow jobs of GeneralService on the WF_DEMO definition
+' The workflow jobs of GeneralService on the WF_DEMO definition
 ' (examples/GeneralServiceBL/workflow-definition.sql, loaded by testdb.sql).
 <Collection("MailSms")>
 Public Class WorkFlowTests

@@ -15,7 +15,7 @@ SELECT pg_advisory_xact_lock(9001) AS wf_definition_lock \gset
 COMMIT;
 DELETE FROM confsys.cnfgtr_priv_grp_prod_mop WHERE grpid = 'WF_GROUP';
 INSERT INTO confsys.cnfgtr_priv_grp_prod_mop VALUES ('WF_GROUP', 'WFP01', 'NEW'), ('WF_GROUP', 'WFP01', 'ENDT');
--- G12: proposal 917001, and 31 issued proposals 9172001..9172031 of product WFP02 whose workflow
+-- Proposal 917001, and 31 issued proposals 9172001..9172031 of product WFP02 whose workflow
 -- transaction WFLOV is complete.
 DELETE FROM gen_prop_information_tab WHERE num_reference_number = 917001 OR num_reference_number BETWEEN 9172001 AND 9172031;
 INSERT INTO gen_prop_information_tab (num_reference_number, dat_reference_date, txt_product_index, txt_customer_name, num_polciy_no, txt_policy_no_char, txt_active_flag, num_total_si, num_net_premium, num_service_tax, num_total_premium)
@@ -32,12 +32,12 @@ INSERT INTO workflow_transaction (txt_workflow_id, txt_wf_trans_id, txt_workflow
 DELETE FROM workflow_linkid_mapping WHERE txt_workflow_guid = 'WFLOV';
 INSERT INTO workflow_linkid_mapping (txt_workflow_guid, txt_link_id, txt_link_id_state) SELECT 'WFLOV', (9172000 + n)::text, 9001 FROM generate_series(1, 31) n;
 
--- G19 fixed-page buttons
+-- Fixed-page buttons
 DELETE FROM confsys.cnfgtr_fixed_page_btn_disable WHERE product_code = 'T19';
 INSERT INTO confsys.cnfgtr_fixed_page_btn_disable VALUES ('T19', 'SAVE', 'NEW', 'NONE', NULL, 'PROPOSAL'),
     ('T19', 'SAVE', 'ENDT', 'EXT', 'E01', 'PROPOSAL');
 
--- G13 currencies (INR the base one) and rates
+-- Currencies (INR the base one) and rates
 DELETE FROM confsys.cnfgtr_forex_currency_mstr WHERE txt_curr_sym IN ('INR', 'USD') OR num_curr_index = 0;
 INSERT INTO confsys.cnfgtr_forex_currency_mstr VALUES (0, 'INR', 'Rs.', 'Indian Rupee'), (1, 'USD', '$', 'US Dollar');
 DELETE FROM confsys.cnfgtr_forex_rate_mstr WHERE txt_curr_base_sym = 'INR';
@@ -46,11 +46,11 @@ DELETE FROM confsys.cnfgtr_forex_rate_mstr_log WHERE txt_curr_base_sym = 'INR';
 INSERT INTO confsys.cnfgtr_forex_rate_mstr_log VALUES ('INR', 'USD', 0.0125, 80, TIMESTAMP '2026-01-01 09:00:00'),
     ('INR', 'USD', 0.0118, 84.75, TIMESTAMP '2026-06-01 09:00:00');
 
--- G17 product message
+-- Product message
 DELETE FROM gen_message_structure WHERE num_message_id = 9170;
 INSERT INTO gen_message_structure VALUES ('Limit', 'Amount [@%] over [@%]', 'ALERT', 'HIGH', 9170, 11, NULL, NULL, NULL);
 
--- G18 a motor proposal with its vehicle, cover note, office and premium parts
+-- A motor proposal with its vehicle, cover note, office and premium parts
 DELETE FROM confsys.cnfgtr_node_mstr WHERE nodeindx = 'N000706';
 INSERT INTO confsys.cnfgtr_node_mstr VALUES ('N000706', 'PrivateCar', 'Private Car Package');
 DELETE FROM ins.gen_prop_information_tab WHERE num_reference_number = 918001;
@@ -79,7 +79,7 @@ INSERT INTO ins.n000706_premium_breakup VALUES (918001, DATE '2026-03-01', 2000,
 DELETE FROM ins.premium_calculation_cess WHERE reference_number = 918001;
 INSERT INTO ins.premium_calculation_cess VALUES (918001, DATE '2026-03-01', 300, 6, 3);
 
--- G14 product T140000: Vehicle > Make (a list of values fed by Vehicle > VehicleType) and VehicleType
+-- Product T140000: Vehicle > Make (a list of values fed by Vehicle > VehicleType) and VehicleType
 DELETE FROM confsys.cnfgtr_node_mstr WHERE nodeindx LIKE 'T14%';
 INSERT INTO confsys.cnfgtr_node_mstr VALUES ('T140000', 'MotorT14', 'Motor T14'), ('T140001', 'Vehicle', 'Vehicle'),
     ('T140002', 'Make', 'Make'), ('T140003', 'VehicleType', 'Vehicle type');

@@ -1,6 +1,6 @@
 Imports Xunit
 
-' D16: dbutil.GetOpenConnection, GetOpenRecordset and CheckNull in a request of the example host,
+' dbutil.GetOpenConnection, GetOpenRecordset and CheckNull in a request of the example host,
 ' over the ADODB stand-in.
 <Collection("example host")>
 Public Class AdoHelperTests

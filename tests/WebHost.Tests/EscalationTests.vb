@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Threading
 Imports Xunit
 
-' G11a: GeneralService.EscalateApprovalDefinition in a request of the example host (escalate.ashx):
+' GeneralService.EscalateApprovalDefinition in a request of the example host (escalate.ashx):
 ' the WF3 runtime from Application runs WorkFlowForApprovalMechanism's EscalationWorkflow, which
 ' gives the parent group (DataAccessClass.getEscalationParentDetail); the parent's users get the mail
 ' at the SMTP stand-in. Data: examples/WebHost/escalation-requests.sql.

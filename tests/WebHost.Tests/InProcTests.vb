@@ -1,6 +1,6 @@
 Imports Xunit
 
-' D4: DataObjectClass's OO4O in-proc access in a request of the example host, over the OO4O
+' DataObjectClass's OO4O in-proc access in a request of the example host, over the OO4O
 ' stand-in that Global puts into Application("OraSession").
 <Collection("example host")>
 Public Class InProcTests

@@ -1,7 +1,7 @@
 Imports System.Net
 Imports Xunit
 
-' D17: clsConfExHandlingBL inside a page of the example host: the message table kept in the
+' clsConfExHandlingBL inside a page of the example host: the message table kept in the
 ' application's Cache, the Session values, and the message-box URL of cfDisplayServerSideMessage.
 <Collection("example host")>
 Public Class MessagePageTests

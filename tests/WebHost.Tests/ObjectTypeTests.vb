@@ -1,6 +1,6 @@
 Imports Xunit
 
-' D7: dbutil's Oracle object-type I/O (GetReferenceType, CreateOracleObject, SaveType, FetchType,
+' dbutil's Oracle object-type I/O (GetReferenceType, CreateOracleObject, SaveType, FetchType,
 ' FetchData) in a request of the example host, over the OO4O stand-in.
 <Collection("example host")>
 Public Class ObjectTypeTests

@@ -1,6 +1,6 @@
 Imports Xunit
 
-' D7 ReturnReference in a request of the example host: the REF of an object table's row of a
+' ReturnReference in a request of the example host: the REF of an object table's row of a
 ' reference (its EXECUTE IMMEDIATE block run by the OO4O stand-in), read as the object it points to.
 <Collection("example host")>
 Public Class ReturnReferenceTests

@@ -1,6 +1,6 @@
 Imports Xunit
 
-' D8-D12 on an OO4O database: dbutil's ...Temp forms, UpdateStatus and RequestForceForward in a
+' On an OO4O database: dbutil's ...Temp forms, UpdateStatus and RequestForceForward in a
 ' request of the example host, their PL/SQL blocks run by the OO4O stand-in.
 <Collection("example host")>
 Public Class TempFormTests

@@ -1,6 +1,6 @@
 Imports Xunit
 
-' D18: DbUtility.Translator in a request of the example host, through the translator's remoting
+' DbUtility.Translator in a request of the example host, through the translator's remoting
 ' stand-in and the site's Resources.CMC.
 <Collection("example host")>
 Public Class TranslationTests

@@ -1,4 +1,4 @@
-' D16: dbutil's ADO helpers in a request. ado.ashx opens an ADODB connection with GetOpenConnection,
+' dbutil's ADO helpers in a request. ado.ashx opens an ADODB connection with GetOpenConnection,
 ' reads the user groups with GetOpenRecordset and prints each row's fields through CheckNull.
 Imports System.Web
 

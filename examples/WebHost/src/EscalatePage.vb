@@ -1,4 +1,4 @@
-' G11a: approval escalation in a request. escalate.ashx calls GeneralService.EscalateApprovalDefinition
+' Approval escalation in a request. escalate.ashx calls GeneralService.EscalateApprovalDefinition
 ' (the WF3 runtime and con from Application) and prints the escalation records the call wrote
 ' (request, its group, the group it escalated to, the escalation day).
 Imports System.Web

@@ -1,4 +1,4 @@
-' D4: DataObjectClass's OO4O in-proc access in a request (Application("OraSession")).
+' DataObjectClass's OO4O in-proc access in a request (Application("OraSession")).
 ' inproc.ashx?pkg=..&min=..&user=..&end=commit|rollback prints getObject's type, the rows of
 ' getCursorDataTable (pkg.RETURNDATA) and of getSQLDataTableForInproc, and the values of
 ' getArrayListForTypeTable (pkg.ADD_GROUP) run in an in-proc transaction that is committed or

@@ -1,4 +1,4 @@
-' D17: clsConfExHandlingBL in a page. message.aspx?msgid=..&prod=..&values=..&error=..
+' clsConfExHandlingBL in a page. message.aspx?msgid=..&prod=..&values=..&error=..
 ' [&URL=..&ModeOfOperation=..&AppUserID=..] keeps the given Session values (as the product's earlier
 ' pages do), builds the product message with cfGetFixedMessage, shows it with
 ' cfDisplayServerSideMessage and prints the message-box URL and the plain message text.

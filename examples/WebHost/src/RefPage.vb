@@ -1,4 +1,4 @@
-' D7 ReturnReference: ref.ashx?type=<object type>&table=<object table>&num=..&date=dd/MM/yyyy makes
+' ReturnReference: ref.ashx?type=<object type>&table=<object table>&num=..&date=dd/MM/yyyy makes
 ' the caller's reference with CreateOracleObject, asks ReturnReference for the REF of the object
 ' table's row of that reference and prints the attributes of the object it points to (the type's
 ' own attributes named in attrs, comma-separated, then the reference number it holds).

@@ -1,4 +1,4 @@
-' D8-D12 on an OO4O database: dbutil's ...Temp forms in a request, as a product page calls them
+' On an OO4O database: dbutil's ...Temp forms in a request, as a product page calls them
 ' (day-first dates, the transaction's id and time in Session).
 ' temp.ashx?prod=..&module=..&trans=..&time=..&old=..&user=..&grp=..&forward=.. gets a new reference
 ' (GetReferenceType) and runs on it, printing each result and message: SaveProductTemp,

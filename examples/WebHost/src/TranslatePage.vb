@@ -1,4 +1,4 @@
-' D18: DbUtility.Translator in a request. translate.ashx?text=..&key=..[&lang=hindi][&multilingual=No]
+' DbUtility.Translator in a request. translate.ashx?text=..&key=..[&lang=hindi][&multilingual=No]
 ' prints getTranslatedString(text) (the remote translator) and getStaticTranslatedString(key)
 ' (Resources.CMC of App_GlobalResources). lang sets the target language as a caller does;
 ' multilingual switches Application("isMultiLingualApplicable") for this request.

@@ -1,4 +1,4 @@
-' D7: dbutil's Oracle object-type I/O in a request over the OO4O session.
+' dbutil's Oracle object-type I/O in a request over the OO4O session.
 ' types.ashx?prod=..&module=..&status=..&save=<function>&fetch=<function>&index=<FN_FETCH_ suffix>
 ' gets a reference with GetReferenceType, saves a copy made with CreateOracleObject through
 ' SaveType, reads it back with FetchType and fetches the product's rows with FetchData.
