@@ -21,10 +21,9 @@ Partial Public Class DataAccessClass
         Dim dttemp As DataTable
         Dim DTSelect As DataTable
         Dim drSelect As DataRow
-        Dim salary As Boolean = False
+        Dim blnBackNotifReqd As Boolean = False
         Dim dttemp1 As DataRow
         Dim str As String
-        Dim str1() As String
         Dim STRNOTIFIGRPIDS As String
         Dim NotifyGrpids() As String
         Dim strnotifigrpid As String
@@ -66,7 +65,7 @@ Partial Public Class DataAccessClass
                 ' An empty result leaves the closing step off. Only the text "1" turns on
                 ' closing of pending return notifications.
                 If dttemp.Rows(0).Item(0) = "1" Then
-                    salary = True
+                    blnBackNotifReqd = True
                 End If
 
             End If
@@ -94,7 +93,7 @@ Partial Public Class DataAccessClass
                         Return 0
                     Else
 
-                        If salary = True Then
+                        If blnBackNotifReqd = True Then
 
                             StrSql2 = "SELECT COUNT(1) FROM INS.WORKFLOW_NOTIFICATION_TRANS WHERE TXT_WORKFLOW_GUID='" & Replace(strWFGUID, "'", "''") & "' AND TXT_NOTIF_FROM_GRP IN(" & strNOTIFITO & ") AND TXT_NOTIF_TO_GRP='" & Replace(strNOTIFIFROM, "'", "''") & "' AND TXT_NOTIFI_STATUS='PENDING'"
                             dttemp = objDataObject.getSQLDataTable(StrSql2)
@@ -179,7 +178,7 @@ Partial Public Class DataAccessClass
 
                     '------Code added for the close notification point 10/09/14-------
 
-                    If salary = True Then
+                    If blnBackNotifReqd = True Then
 
                         ' Same closing step as the first-send path, run here before the repeat
                         ' insert below. The UPDATE's error is checked only after that insert.

@@ -258,16 +258,16 @@ Partial Public Class DataAccessClass
     End Function
 
     Public Function cfApprovalPendingDetails(ByVal strLVWorkflowGUID As String) As DataTable
-        Dim retDT, flag As DataTable
+        Dim retDT, dtLVRequest As DataTable
         Try
             Dim strSQL As String
 
             strSQL = "select a.remarks REMARKS,NVL(a.forwardedgprid,'NA') GRPID from cnfgtr_request a where a.txt_workflow_appr_guid='" & Replace(strLVWorkflowGUID, "'", "''") & "' And a.request_status = 'I'"
-            flag = objDataObject.getSQLDataTable(strSQL)
-            If Not IsNothing(flag) Then
-                If flag.Rows.Count > 0 Then
-                    If flag.Rows(0)(1).ToString().Trim() <> "NA" Then
-                        Return flag
+            dtLVRequest = objDataObject.getSQLDataTable(strSQL)
+            If Not IsNothing(dtLVRequest) Then
+                If dtLVRequest.Rows.Count > 0 Then
+                    If dtLVRequest.Rows(0)(1).ToString().Trim() <> "NA" Then
+                        Return dtLVRequest
                     End If
                 End If
             End If
