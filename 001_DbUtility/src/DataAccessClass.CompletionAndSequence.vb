@@ -86,9 +86,9 @@ Partial Public Class DataAccessClass
             Dim drTrans, drLVRows As DataRow
             Dim drowSet() As DataRow
 
-            Dim dtIsoner As DataTable
-            Dim strIsoner, strONers As String
-            Dim drResultOnifsoner As DataRow
+            Dim dtOwnerEntries As DataTable
+            Dim strOwnerGrpIDs, strOwnerStateIDs As String
+            Dim drOwnerEntry As DataRow
 
 
             ' A Nothing or blank workflow id means no notification; OrElse keeps Trim from running
@@ -224,25 +224,25 @@ Partial Public Class DataAccessClass
                                               "WHERE txt_workflow_id=(SELECT TXT_WORKFLOW_ID FROM INS.WORKFLOW_TRANSACTION WHERE TXT_WF_TRANS_ID='" & EscapeSqlText(strLVWorkFlowGUID) & "') AND txt_state_owner = 1 AND NOT txt_notifi_grp_id IS NULL"
                             ' This reads owner entries for every state of the workflow, not just
                             ' the current one.
-                            dtIsoner = objDataObject.getSQLDataTable(strLVSQL)
-                            If IsNothing(dtIsoner) = False AndAlso dtIsoner.Rows.Count > 0 Then
-                                strONers = ""
-                                strIsoner = ""
-                                For Each drResultOnifsoner In dtIsoner.Rows
-                                    strONers = strONers & drResultOnifsoner(0).ToString & ","
-                                    strIsoner = strIsoner & drResultOnifsoner(1).ToString & ","
+                            dtOwnerEntries = objDataObject.getSQLDataTable(strLVSQL)
+                            If IsNothing(dtOwnerEntries) = False AndAlso dtOwnerEntries.Rows.Count > 0 Then
+                                strOwnerStateIDs = ""
+                                strOwnerGrpIDs = ""
+                                For Each drOwnerEntry In dtOwnerEntries.Rows
+                                    strOwnerStateIDs = strOwnerStateIDs & drOwnerEntry(0).ToString & ","
+                                    strOwnerGrpIDs = strOwnerGrpIDs & drOwnerEntry(1).ToString & ","
                                 Next
 
-                                ' Example: rows (S1,G1) and (S2,G2) give strONers 'S1','S2' and
-                                ' strIsoner 'G1','G2'. A group value that itself holds commas is
+                                ' Example: rows (S1,G1) and (S2,G2) give strOwnerStateIDs 'S1','S2' and
+                                ' strOwnerGrpIDs 'G1','G2'. A group value that itself holds commas is
                                 ' split into separate literals here.
-                                strONers = "'" & (strONers.Trim(",")).Replace(",", "','") & "'"
-                                strIsoner = "'" & (strIsoner.Trim(",")).Replace(",", "','") & "'"
+                                strOwnerStateIDs = "'" & (strOwnerStateIDs.Trim(",")).Replace(",", "','") & "'"
+                                strOwnerGrpIDs = "'" & (strOwnerGrpIDs.Trim(",")).Replace(",", "','") & "'"
 
                                 strLVSQL = "SELECT count(1) FROM ins.workflow_notification_trans " & _
                                                                     "WHERE txt_workflow_guid='" & EscapeSqlText(strLVWorkFlowGUID) & "' " & _
-                                                                    "AND txt_notif_to_grp = '" & EscapeSqlText(strLVUserGrpID) & "' AND txt_state_id IN (" & strONers & ") " & _
-                                                                    "AND txt_notifi_status = 'PENDING' AND txt_notif_to_grp IN (" & strIsoner & ")"
+                                                                    "AND txt_notif_to_grp = '" & EscapeSqlText(strLVUserGrpID) & "' AND txt_state_id IN (" & strOwnerStateIDs & ") " & _
+                                                                    "AND txt_notifi_status = 'PENDING' AND txt_notif_to_grp IN (" & strOwnerGrpIDs & ")"
 
                                 ' Permission is granted when there is at least one pending
                                 ' notification to this group from an owner state, and this group
