@@ -186,7 +186,7 @@ Partial Public Class DataAccessClass
                 If strNotifiToGrp.Contains(",") = False Then
                     strSql = "select TXT_EMAIL,USERNAME from confsys.CNFGTR_USER_DTLS t1,CNFGTR_GRP_USER t2 where t1.USERID =t2.USERID and t2.GRPID = '" & Replace(strNotifiToGrp, "'", "''") & "'"
                 Else
-                    strNotifiToGrp = String.Join(",", Array.FindAll(strNotifiToGrp.Split(","c), Function(g As String) g <> strNotifiFromGrp AndAlso g <> ""))
+                    strNotifiToGrp = cfRemoveSenderGroup(strNotifiToGrp, strNotifiFromGrp)
                     strNotifiToGrp = "'" & strNotifiToGrp.Replace("'", "''").Replace(",", "','") & "'"
                     strSql = "select TXT_EMAIL,USERNAME from confsys.CNFGTR_USER_DTLS t1,CNFGTR_GRP_USER t2 where t1.USERID =t2.USERID and t2.GRPID IN (" & strNotifiToGrp & ")"
                 End If

@@ -16,8 +16,6 @@ Partial Public Class DataAccessClass
         Dim strSql1 As String
         Dim StrSql2 As String
         Dim StrSql3 As String
-        Dim StrTOGRP() As String
-        Dim TOGRP As String
         Dim dttemp As DataTable
         Dim DTSelect As DataTable
         Dim drSelect As DataRow
@@ -34,22 +32,11 @@ Partial Public Class DataAccessClass
         Dim strnotifigrpid2 As String
         Try
 
-            ' Builds the recipient IN list. Entries exactly equal to the sender are dropped
-            ' (case-sensitive) and quotes are doubled. Example: sender "A" and recipients "A,B,C"
-            ' give "'B','C'". If every entry is the sender, the list becomes ''.
-            TOGRP = strNOTIFITO
-            StrTOGRP = TOGRP.Split(",")
-            TOGRP = ""
-            If StrTOGRP.Length > 0 Then
-                For Each FROM1 As String In StrTOGRP
-                    If String.Equals(strNOTIFIFROM, FROM1) = False Then
-                        TOGRP &= Replace(FROM1, "'", "''") & ","
-                    Else
-                    End If
-                Next
-            End If
-            strNOTIFITO = TOGRP.Trim(",")
-            strNOTIFITO = "'" & strNOTIFITO.Replace(",", "','") & "'"
+            ' Builds the recipient IN list without the sender, with quotes doubled. Example: sender
+            ' "A" and recipients "A,B,C" give "'B','C'". If every entry is the sender, the list
+            ' becomes ''.
+            strNOTIFITO = cfRemoveSenderGroup(strNOTIFITO, strNOTIFIFROM)
+            strNOTIFITO = "'" & strNOTIFITO.Replace("'", "''").Replace(",", "','") & "'"
 
             ' Everything from here to the commit or rollback runs in one transaction on
             ' objDataObject.
@@ -370,15 +357,8 @@ Partial Public Class DataAccessClass
 
         Try
 
-            ' This removes entries exactly equal to the sender, as cfInsertNotificationTrans
-            ' does. Example: sender "A" and recipients "A,B,A" give "B," and then "B" after the
-            ' trim.
-            Dim strToList As String = ""
-            For Each strGrp As String In strNOTIFITO.Split(","c)
-                If String.Equals(strNOTIFIFROM, strGrp) = False Then strToList &= strGrp & ","
-            Next
-            strNOTIFITO = strToList.Replace(",,", ",")
-            strNOTIFITO = strNOTIFITO.Trim(",")
+            ' Example: sender "A" and recipients "A,B,A" give "'B'".
+            strNOTIFITO = cfRemoveSenderGroup(strNOTIFITO, strNOTIFIFROM)
             strNOTIFITO = "'" & strNOTIFITO.Replace("'", "''").Replace(",", "','") & "'"
 
             objDataObject.BeginTransaction()
@@ -509,6 +489,14 @@ Partial Public Class DataAccessClass
             cfGetEmailNotification = Nothing
         Finally
         End Try
+    End Function
+
+    ''' <summary>
+    ''' Drops the sender and empty entries from a comma-separated group list. Only whole entries
+    ''' equal to the sender (case-sensitive) go: sender "A" and "A,B,,AB" give "B,AB".
+    ''' </summary>
+    Private Function cfRemoveSenderGroup(ByVal strLVGroups As String, ByVal strLVSender As String) As String
+        Return String.Join(",", Array.FindAll(strLVGroups.Split(","c), Function(strGrp As String) strGrp <> "" AndAlso strGrp <> strLVSender))
     End Function
 #End Region
 

@@ -21,8 +21,7 @@ Partial Public Class DataAccessClass
             strPROCESSID = Replace(strPROCESSID, "'", "''")
             strNOTIFISTATUS = Replace(strNOTIFISTATUS, "'", "''")
             strLVWorkflowCaption = Replace(strLVWorkflowCaption, "'", "''")
-            strNOTIFITO = String.Join(",", Array.FindAll(strNOTIFITO.Split(","c), Function(s) s <> "" AndAlso s.Trim() <> strNOTIFIFROM))
-            strNOTIFITO = strNOTIFITO.Trim(","c)
+            strNOTIFITO = cfRemoveSenderGroup(strNOTIFITO, strNOTIFIFROM)
             strNOTIFITO = "'" + strNOTIFITO.Replace(",", "','") + "'"
 
             objDataObject.BeginTransaction()
@@ -207,8 +206,7 @@ Partial Public Class DataAccessClass
                               " AND t2.grpid = '" & strNotifiToGrp & "'"
                 Else
 
-                    strNotifiToGrp = String.Join(",", Array.FindAll(strNotifiToGrp.Split(","c), Function(s) s <> "" AndAlso s.Trim() <> strNotifiFromGrp))
-                    strNotifiToGrp = strNotifiToGrp.Trim(","c)
+                    strNotifiToGrp = cfRemoveSenderGroup(strNotifiToGrp, strNotifiFromGrp)
                     strNotifiToGrp = "'" + strNotifiToGrp.Replace(",", "','") + "'"
 
                     strSqlQuery = "SELECT t3.txt_mobile FROM genmst_employee t3, " &
