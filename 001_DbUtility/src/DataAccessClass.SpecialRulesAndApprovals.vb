@@ -17,10 +17,12 @@ Partial Public Class DataAccessClass
             Dim strSQLStr As String
             Dim drLVRow As DataRow
 
-            If Not Regex.IsMatch(strLVStateIDs, "^\s*'(?:[^']|'')*'(?:\s*,\s*'(?:[^']|'')*')*\s*$") Then
-                strLVErrMsg = "Invalid state list."
+            Try
+                strLVStateIDs = BuildQuotedInList(strLVStateIDs)
+            Catch exList As ArgumentException
+                strLVErrMsg = exList.Message
                 Return 0
-            End If
+            End Try
 
             ''18th Aug 08
             If Not IsWorkFlowTransaction Then
