@@ -36,6 +36,7 @@ Partial Public Class DataAccessClass
                             ' into a rollback and a return of 0.
                             stSQL = "insert into CONFSYS.WORKFLOW_LOB_GRP_WORKFLOW_MAP (TXT_GRP_ID,TXTLOB_ID,TXT_PROCESS_ID,TXT_WORKFLOW_ID,NUM_INSERT_TRANS_ID,TXT_MAP_ID,NUM_IS_SILVERLIGHT,DAT_INSERT_DATE) values('" & Replace(strLVGroupID, "'", "''") & "','" & Replace(strLVLOBID, "'", "''") & "','" & Replace(strLVProcessID, "'", "''") & "','" & Replace(strLVWorkflowID, "'", "''") & "'," & numLVInsertTransID & ",'" & (Convert.ToDecimal(dtrmaxid("maxmapid")) + 1).ToString & "',1,TO_DATE('" & Replace(dtLVInsertDate, "'", "''") & "','DD/MM/YYYY HH24:MI:SS'))"
                             objDataObject.ExecuteSQL(stSQL)
+                            If objDataObject.ErrorMessage <> "" Then Throw New Exception(objDataObject.ErrorMessage)
                             If Not arrChildgroup Is Nothing Then
                                 If UBound(arrChildgroup) <> 0 Then
                                     ' Rows run from 0 to UBound - 1, so the last row of
@@ -53,6 +54,7 @@ Partial Public Class DataAccessClass
                                             If dtrActiveWorkflow("ChildCNT") = 0 Then
                                                 stSQL = "insert into CONFSYS.WF_SILVERLIGHT_WORKFLOW_MAP(TXT_MAP_ID,TXT_SILVERLIGHT_URL,NUM_PRODUCT_CODE) values('" & (Convert.ToDecimal(dtrmaxid("maxmapid")) + 1).ToString & "','" & Replace(arrChildgroup(I, 1).ToString, "'", "''") & "'," & (Convert.ToDecimal(arrChildgroup(I, 2))) & ")"
                                                 objDataObject.ExecuteSQL(stSQL)
+                                                If objDataObject.ErrorMessage <> "" Then Throw New Exception(objDataObject.ErrorMessage)
                                             End If
                                         Else
                                             objDataObject.RollBackTransaction()
@@ -83,6 +85,7 @@ Partial Public Class DataAccessClass
                                 If UBound(arrChildgroup) <> 0 Then
                                     stSQL = "update CONFSYS.WORKFLOW_LOB_GRP_WORKFLOW_MAP set NUM_IS_SILVERLIGHT=1 where TXT_MAP_ID='" & Replace(arrChildgroup(I, 0).ToString, "'", "''") & "'"
                                     objDataObject.ExecuteSQL(stSQL)
+                                    If objDataObject.ErrorMessage <> "" Then Throw New Exception(objDataObject.ErrorMessage)
 
                                     dtChildProd = objDataObject.getSQLDataTable("select TXT_MAP_ID,NUM_PRODUCT_CODE from CONFSYS.WF_SILVERLIGHT_WORKFLOW_MAP where TXT_MAP_ID='" & Replace(arrChildgroup(I, 0).ToString, "'", "''") & "'")
                                     For I = 0 To UBound(arrChildgroup) - 1
@@ -95,9 +98,11 @@ Partial Public Class DataAccessClass
                                             If dtrActiveWorkflow("ChildCNT") = 0 Then
                                                 stSQL = "insert into CONFSYS.WF_SILVERLIGHT_WORKFLOW_MAP(TXT_MAP_ID,TXT_SILVERLIGHT_URL,NUM_PRODUCT_CODE) values('" & Replace(arrChildgroup(I, 0).ToString, "'", "''") & "','" & Replace(arrChildgroup(I, 1).ToString, "'", "''") & "'," & (Convert.ToDecimal(arrChildgroup(I, 2))) & ")"
                                                 objDataObject.ExecuteSQL(stSQL)
+                                                If objDataObject.ErrorMessage <> "" Then Throw New Exception(objDataObject.ErrorMessage)
                                             Else
                                                 stSQL = "update CONFSYS.WF_SILVERLIGHT_WORKFLOW_MAP  set TXT_SILVERLIGHT_URL='" & Replace(arrChildgroup(I, 1).ToString, "'", "''") & "',NUM_PRODUCT_CODE=" & (Convert.ToDecimal(arrChildgroup(I, 2))) & " where TXT_MAP_ID='" & Replace(arrChildgroup(I, 0).ToString, "'", "''") & "' and NUM_PRODUCT_CODE = " & (Convert.ToDecimal(arrChildgroup(I, 2)))
                                                 objDataObject.ExecuteSQL(stSQL)
+                                                If objDataObject.ErrorMessage <> "" Then Throw New Exception(objDataObject.ErrorMessage)
                                             End If
                                         Else
                                             objDataObject.RollBackTransaction()
@@ -125,6 +130,7 @@ Partial Public Class DataAccessClass
                                         If bln = True Then
                                             stSQL = "delete from CONFSYS.WF_SILVERLIGHT_WORKFLOW_MAP  where  TXT_MAP_ID='" & Replace(dtrChildRow("TXT_MAP_ID").ToString, "'", "''") & "' and NUM_PRODUCT_CODE=" & (Convert.ToDecimal(dtrChildRow("NUM_PRODUCT_CODE"))) & ""
                                             objDataObject.ExecuteSQL(stSQL)
+                                            If objDataObject.ErrorMessage <> "" Then Throw New Exception(objDataObject.ErrorMessage)
 
                                         End If
                                     Next
@@ -135,6 +141,7 @@ Partial Public Class DataAccessClass
                                     If strmapid <> "" Then
                                         stSQL = "delete from CONFSYS.WF_SILVERLIGHT_WORKFLOW_MAP  where  TXT_MAP_ID='" & Replace(strmapid, "'", "''") & "'"
                                         objDataObject.ExecuteSQL(stSQL)
+                                        If objDataObject.ErrorMessage <> "" Then Throw New Exception(objDataObject.ErrorMessage)
                                     End If
                                 End If
                             End If
@@ -296,6 +303,8 @@ Partial Public Class DataAccessClass
                             Else
                                 blnIsAuthorizedtoView = False
                             End If
+                        Else
+                            blnIsAuthorizedtoView = False
                         End If
                     End If
                 End If
@@ -324,7 +333,7 @@ Partial Public Class DataAccessClass
                 & "a.NUM_PRIM_VERTICAL_CD,a.NUM_SEC_MO_EMPLOYEE_NO,a.NUM_SEC_VERTICAL_CD,a.DAT_END_DT " _
                 & " from gen_deal_details a , uw_index_code_map uw where (a.txt_intermediary_cd='" & Replace(UserCode, "'", "''") & "') and a.TXT_DEAL_STATUS='SUCCESSFUL' and a.NUM_PRODUCT_CD=uw.prodcode "
             Else
-                If Not IsNothing(dtDealData.Rows(0)(0)) Then
+                If dtDealData.Rows.Count > 0 AndAlso Not IsNothing(dtDealData.Rows(0)(0)) Then
                     stSQL = "select TXT_INTERMEDIARY_CD from gen_deal_details where TXT_INTERMEDIARY_CD = '" & Replace(UserCode, "'", "''") & "'"
                     dtDealData = objDataObject.getSQLDataTable(stSQL)
                     ' The union keeps one row per deal. It covers successful deals booked under

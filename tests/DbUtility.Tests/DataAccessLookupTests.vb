@@ -41,8 +41,9 @@ Partial Public Class DataAccessConfigurationTests
         Exec("INSERT INTO ins.genmst_employee (num_employee_cd, txt_employee_name) VALUES ('95001', 'Dac Officer'), ('95002', 'Dac Second')")
         Exec("INSERT INTO ins.genmst_office VALUES (9501, 'Dac Office', 'BRANCH')")
         Exec("INSERT INTO confsys.cnfgtr_user_dtls (userid, username, code, category) VALUES ('DBU_U1', 'Dac User', 'DACI2', 'INTERMEDIARY')")
-        Exec("INSERT INTO confsys.cnfgtr_user_mstr (userid, role_type) VALUES ('DBU_U1', '0'), ('DBU_U2', '0')")
+        Exec("INSERT INTO confsys.cnfgtr_user_mstr (userid, role_type) VALUES ('DBU_U1', '0'), ('DBU_U2', '0'), ('DBU_U3', '1')")
         Exec("INSERT INTO ins.gen_intr_user_deal_map VALUES ('DACI2', 'DACI3', 'DACD1')")
+        Exec("UPDATE ins.gen_deal_details SET txt_subuser_cd = 'DBU_U3' WHERE txt_deal_id = 'DACD1'")
     End Sub
 
     Private Shared Function Count(ByVal strSQL As String) As Integer
@@ -94,6 +95,8 @@ Partial Public Class DataAccessConfigurationTests
         Assert.Equal({"DACD1:DACP1"}, objDAL.cfGetDealDataTable("DBU_U1", "DACI2").Rows.Cast(Of DataRow).Select(Function(r) r("TXT_DEAL_ID").ToString() & ":" & r("PRODINDEX").ToString()))
         Assert.Equal({"DACD1:DACP1"}, objDAL.cfGetDealDataTable("DBU_U2", "DACI3").Rows.Cast(Of DataRow).Select(Function(r) r("TXT_DEAL_ID").ToString() & ":" & r("PRODINDEX").ToString()))
         Assert.Equal({"DACD1:DACP1"}, objDAL.cfGetDealDataTable("DBU_NOBODY", "DACI2").Rows.Cast(Of DataRow).Select(Function(r) r("TXT_DEAL_ID").ToString() & ":" & r("PRODINDEX").ToString()))
+        ' A sub-user (role type 1) of DACI2, which is nobody's child: the deals it is mapped to.
+        Assert.Equal({"DACD1:DACP1"}, objDAL.cfGetDealDataTable("DBU_U3", "DACI2").Rows.Cast(Of DataRow).Select(Function(r) r("TXT_DEAL_ID").ToString() & ":" & r("PRODINDEX").ToString()))
         Dim rowDeal As DataRow = objDAL.cfDealdetails("9511", "DBU_U1", "DACI2", "").Rows(0)
         Assert.Equal({"DACD1", "DACI2", "Dac Agency", "Dac Retail", "Dac Officer", "Dac Second", "Dac Corporate", "9501", "BRANCH"},
                      {"dealid", "InterCode", "intername", "PriVertName", "PriMOName", "SecMOName", "SecndVertName", "Office_code", "Office_Type"}.Select(Function(c) rowDeal(c).ToString()))
