@@ -520,10 +520,10 @@ Partial Public Class DataAccessClass
             Dim strsql As String
             If strLVFilterState = "" Then
                 strsql = "select * from CONFSYS.WORKFLOW_STATE_MASTER where TXT_STATE_DISPLAY_NAME is not null and TXT_THRU_PROD_CONFIG=0" & _
-                      " and TXT_STATE_NAME in (" & strLVInitStateIDs & ")"
+                      " and TXT_STATE_NAME in (" & BuildQuotedInList(strLVInitStateIDs) & ")"
             Else
                 strsql = "select * from CONFSYS.WORKFLOW_STATE_MASTER where TXT_STATE_DISPLAY_NAME is not null" & _
-                      " and TXT_STATE_NAME in (" & strLVInitStateIDs & ")"
+                      " and TXT_STATE_NAME in (" & BuildQuotedInList(strLVInitStateIDs) & ")"
             End If
 
             dt = objDataObject.getSQLDataTable(strsql)

@@ -9,12 +9,15 @@ Partial Public Class DataAccessClass
     Public Function cfGetSearchedDataRowByTransactionID(ByVal strSqlCondition As String, ByVal strLVStateID As String, ByVal strLVLOBID As String, ByVal strLVProcessFlowID As String, ByVal strLVUserRole As String) As DataTable
         Dim strSqlString As String = String.Empty
         Dim ds As Data.DataTable
-        strSqlString = "SELECT DISTINCT A.TXT_WF_TRANS_ID,B.TXT_STATE_DISPLAY_NAME ,A.DAT_INSERT_DATE "
-        strSqlString = strSqlString & "FROM WORKFLOW_TRANSACTION A,WORKFLOW_STATE_MASTER B,WORKFLOW_LINKID_MAPPING_OTHER C, CONFSYS.CNFGTR_GRP_USER E,workflow_lob_grp_workflow_map w"
-        strSqlString = strSqlString & " WHERE(C.TXT_WORKFLOW_GUID =A.TXT_WF_TRANS_ID) AND C.TXT_LINK_ID_STATE = B.TXT_STATE_ID AND A.TXT_LOB_ID='" & strLVLOBID & "' AND A.TXT_PROCESSFLOW_ID='" & strLVProcessFlowID & "'"
-        strSqlString = strSqlString & "AND A.TXT_USER_ID = E.USERID AND w.txt_process_id=A.TXT_PROCESSFLOW_ID And w.txtlob_id=A.Txt_Lob_Id And w.txt_workflow_id = a.txt_workflow_id And w.txt_grp_id = " & strLVUserRole & " AND C.TXT_WORKFLOW_GUID IN (" & strSqlCondition & ") ORDER BY A.DAT_INSERT_DATE DESC"
         Try
-            ds = objDataObject.getSQLDataTable(strSqlString)
+            strSqlString = "SELECT DISTINCT A.TXT_WF_TRANS_ID,B.TXT_STATE_DISPLAY_NAME ,A.DAT_INSERT_DATE "
+            strSqlString = strSqlString & "FROM WORKFLOW_TRANSACTION A,WORKFLOW_STATE_MASTER B,WORKFLOW_LINKID_MAPPING_OTHER C, CONFSYS.CNFGTR_GRP_USER E,workflow_lob_grp_workflow_map w"
+            strSqlString = strSqlString & " WHERE(C.TXT_WORKFLOW_GUID =A.TXT_WF_TRANS_ID) AND C.TXT_LINK_ID_STATE = B.TXT_STATE_ID AND A.TXT_LOB_ID=:LOBID AND A.TXT_PROCESSFLOW_ID=:PROCESSFLOWID "
+            strSqlString = strSqlString & "AND A.TXT_USER_ID = E.USERID AND w.txt_process_id=A.TXT_PROCESSFLOW_ID And w.txtlob_id=A.Txt_Lob_Id And w.txt_workflow_id = a.txt_workflow_id And w.txt_grp_id = " & BuildQuotedInList(strLVUserRole) & " AND C.TXT_WORKFLOW_GUID IN (" & BuildQuotedInList(strSqlCondition) & ") ORDER BY A.DAT_INSERT_DATE DESC"
+            Dim lstParams As New System.Collections.Generic.List(Of KeyValuePair(Of String, String))
+            lstParams.Add(New KeyValuePair(Of String, String)(":LOBID", strLVLOBID))
+            lstParams.Add(New KeyValuePair(Of String, String)(":PROCESSFLOWID", strLVProcessFlowID))
+            ds = objDataObject.getSQLDataTable(strSqlString, lstParams)
             If Not IsNothing(ds) Then
                 Return ds
             End If
@@ -51,10 +54,11 @@ Partial Public Class DataAccessClass
             Dim updcommand As String
             Dim ds As System.Data.DataRow
             Try
-                updcommand = "SELECT a.TXT_WORKFLOW_GUID FROM INS.WORKFLOW_LINKID_MAPPING_OTHER a,INS.WORKFLOW_TRANSACTION b,CONFSYS.CNFGTR_GRP_USER c WHERE a.TXT_WORKFLOW_GUID=b.TXT_WF_TRANS_ID AND TXT_LINK_ID='" & strLVLinkID & "' AND TXT_LINK_ID_STATE='" & strLVStateID & "'"
-                updcommand += " AND b.TXT_USER_ID = c.USERID AND c.GRPID = '" & strLVUserRole & "'"
-                updcommand += " AND b.TXT_WORKFLOW_ID=(Select TXT_WORKFLOW_ID From CONFSYS.WORKFLOW_MASTER Where TXT_WORKFLOW_NAME='" & strLVWorkFlowName & "')"
-                ds = objDataObject.getSQLDataRow(updcommand)
+                updcommand = "SELECT a.TXT_WORKFLOW_GUID FROM INS.WORKFLOW_LINKID_MAPPING_OTHER a,INS.WORKFLOW_TRANSACTION b,CONFSYS.CNFGTR_GRP_USER c WHERE a.TXT_WORKFLOW_GUID=b.TXT_WF_TRANS_ID AND TXT_LINK_ID=:LINKID AND TXT_LINK_ID_STATE=:STATEID"
+                updcommand += " AND b.TXT_USER_ID = c.USERID AND c.GRPID = :USERROLE"
+                updcommand += " AND b.TXT_WORKFLOW_ID=(Select TXT_WORKFLOW_ID From CONFSYS.WORKFLOW_MASTER Where TXT_WORKFLOW_NAME=:WORKFLOWNAME)"
+                Dim oParams As OracleParameter() = {New OracleParameter(":LINKID", strLVLinkID), New OracleParameter(":STATEID", strLVStateID), New OracleParameter(":USERROLE", strLVUserRole), New OracleParameter(":WORKFLOWNAME", strLVWorkFlowName)}
+                ds = objDataObject.GetSQLDataRowWithParam(updcommand, oParams)
                 If Not IsNothing(ds) Then
                     Return ds(0).ToString()
                 Else
@@ -82,11 +86,12 @@ Partial Public Class DataAccessClass
                 intLVDisablePermanent = 0
             End If
             If boolLVIsRepeat = True Then
-                strSqlString = "UPDATE CONFSYS.WORKFLOW_SPECIAL_DEP_RULE SET TXT_STATE_ID = '" & strLVStateID & "',TXT_DISBL_STATE_DEP_ID = '" & strLVDependentStateID & "', TXT_WORKFLOW_ID = '" & strLVWorkflowID & "',TXT_ON_COMPLETED = '1',TXT_PARAM_NAME='" & strLVParamName & "',TXT_OPERATOR='" & strLVOperator & "',TXT_PARAM_VALUE='" & strLVParamValue & "',TXT_DATATYPE='" & strLVDataType & "',TXT_DISBL_PERMANENTLY = '" & intLVDisablePermanent & "',NUM_INSERT_TRANS_ID='" & numLVInsertTransID & "',DAT_MODIFY_DATE=TO_DATE(TO_CHAR(SYSDATE, 'dd/mm/yyyy hh:mi:ss am'), 'dd/mm/yyyy hh:mi:ss am') WHERE SPECIAL_DEP_RULE_ID=" & ruleID & ""
+                strSqlString = "UPDATE CONFSYS.WORKFLOW_SPECIAL_DEP_RULE SET TXT_STATE_ID = :STATEID,TXT_DISBL_STATE_DEP_ID = :DEPSTATEID, TXT_WORKFLOW_ID = :WORKFLOWID,TXT_ON_COMPLETED = '1',TXT_PARAM_NAME=:PARAMNAME,TXT_OPERATOR=:OPERATOR,TXT_PARAM_VALUE=:PARAMVALUE,TXT_DATATYPE=:DATATYPE,TXT_DISBL_PERMANENTLY = :DISABLEPERMANENT,NUM_INSERT_TRANS_ID=:INSERTTRANSID,DAT_MODIFY_DATE=TO_DATE(TO_CHAR(SYSDATE, 'dd/mm/yyyy hh:mi:ss am'), 'dd/mm/yyyy hh:mi:ss am') WHERE SPECIAL_DEP_RULE_ID=:RULEID"
             Else
-                strSqlString = "UPDATE CONFSYS.WORKFLOW_SPECIAL_DEP_RULE SET TXT_STATE_ID = '" & strLVStateID & "',TXT_DISBL_STATE_DEP_ID = '" & strLVDependentStateID & "', TXT_WORKFLOW_ID = '" & strLVWorkflowID & "',TXT_ON_COMPLETED = '0',TXT_PARAM_NAME='" & strLVParamName & "',TXT_OPERATOR='" & strLVOperator & "',TXT_PARAM_VALUE='" & strLVParamValue & "',TXT_DATATYPE='" & strLVDataType & "',TXT_DISBL_PERMANENTLY = '" & intLVDisablePermanent & "',NUM_INSERT_TRANS_ID='" & numLVInsertTransID & "',DAT_MODIFY_DATE=TO_DATE(TO_CHAR(SYSDATE, 'dd/mm/yyyy hh:mi:ss am'), 'dd/mm/yyyy hh:mi:ss am') WHERE SPECIAL_DEP_RULE_ID=" & ruleID & ""
+                strSqlString = "UPDATE CONFSYS.WORKFLOW_SPECIAL_DEP_RULE SET TXT_STATE_ID = :STATEID,TXT_DISBL_STATE_DEP_ID = :DEPSTATEID, TXT_WORKFLOW_ID = :WORKFLOWID,TXT_ON_COMPLETED = '0',TXT_PARAM_NAME=:PARAMNAME,TXT_OPERATOR=:OPERATOR,TXT_PARAM_VALUE=:PARAMVALUE,TXT_DATATYPE=:DATATYPE,TXT_DISBL_PERMANENTLY = :DISABLEPERMANENT,NUM_INSERT_TRANS_ID=:INSERTTRANSID,DAT_MODIFY_DATE=TO_DATE(TO_CHAR(SYSDATE, 'dd/mm/yyyy hh:mi:ss am'), 'dd/mm/yyyy hh:mi:ss am') WHERE SPECIAL_DEP_RULE_ID=:RULEID"
             End If
-            objDataObject.ExecuteSQL(strSqlString)
+            Dim oParams As OracleParameter() = {New OracleParameter(":STATEID", strLVStateID), New OracleParameter(":DEPSTATEID", strLVDependentStateID), New OracleParameter(":WORKFLOWID", strLVWorkflowID), New OracleParameter(":PARAMNAME", strLVParamName), New OracleParameter(":OPERATOR", strLVOperator), New OracleParameter(":PARAMVALUE", strLVParamValue), New OracleParameter(":DATATYPE", strLVDataType), New OracleParameter(":DISABLEPERMANENT", intLVDisablePermanent.ToString()), New OracleParameter(":INSERTTRANSID", numLVInsertTransID), New OracleParameter(":RULEID", ruleID)}
+            objDataObject.ExecuteSQL(strSqlString, oParams)
 
             If (objDataObject.ErrorMessage = "") Then
             Else
@@ -107,8 +112,9 @@ Partial Public Class DataAccessClass
         Dim strSqlString As String = String.Empty
         Try
 
-            strSqlString = "INSERT INTO CONFSYS.WORKFLOW_SPECIAL_RULE_MAPPING(TXT_MAPPING_ID,TXT_DEPENDENT_ID1,TXT_DEPENDENT_ID2,TXT_OPERATOR,TXT_MAPPING_DISPLAY_MSG,DAT_INSERT_DATE) VALUES (CONFSYS.SEQ_WORKFLOW_SPECIAL_RULE_MAP.NEXTVAL," & mapVal1 & "," & mapVal2 & ",'" & mappingOpt & "','" & mappingMsg & "',TO_DATE(TO_CHAR(SYSDATE, 'dd/mm/yyyy hh:mi:ss am'), 'dd/mm/yyyy hh:mi:ss am'))"
-            objDataObject.ExecuteSQL(strSqlString)
+            strSqlString = "INSERT INTO CONFSYS.WORKFLOW_SPECIAL_RULE_MAPPING(TXT_MAPPING_ID,TXT_DEPENDENT_ID1,TXT_DEPENDENT_ID2,TXT_OPERATOR,TXT_MAPPING_DISPLAY_MSG,DAT_INSERT_DATE) VALUES (CONFSYS.SEQ_WORKFLOW_SPECIAL_RULE_MAP.NEXTVAL,:MAPVAL1,:MAPVAL2,:MAPPINGOPT,:MAPPINGMSG,TO_DATE(TO_CHAR(SYSDATE, 'dd/mm/yyyy hh:mi:ss am'), 'dd/mm/yyyy hh:mi:ss am'))"
+            Dim oParams As OracleParameter() = {New OracleParameter(":MAPVAL1", mapVal1), New OracleParameter(":MAPVAL2", mapVal2), New OracleParameter(":MAPPINGOPT", mappingOpt), New OracleParameter(":MAPPINGMSG", mappingMsg)}
+            objDataObject.ExecuteSQL(strSqlString, oParams)
         Catch ex As Exception
             'In case of Unhandled Exception will be handled on UI
             'Set the Error Message for displaying the same to the User
@@ -120,8 +126,8 @@ Partial Public Class DataAccessClass
         Dim strSqlString As String = String.Empty
         Try
 
-            strSqlString = "delete CONFSYS.WORKFLOW_SPECIAL_RULE_MAPPING where TXT_DEPENDENT_ID1='" & maxId & "' or TXT_DEPENDENT_ID2='" & maxId & "' "
-            objDataObject.ExecuteSQL(strSqlString)
+            strSqlString = "delete CONFSYS.WORKFLOW_SPECIAL_RULE_MAPPING where TXT_DEPENDENT_ID1=:MAXID or TXT_DEPENDENT_ID2=:MAXID "
+            objDataObject.ExecuteSQL(strSqlString, New OracleParameter() {New OracleParameter(":MAXID", maxId)})
 
         Catch ex As Exception
             'In case of Unhandled Exception will be handled on UI
@@ -135,10 +141,12 @@ Partial Public Class DataAccessClass
         Dim ds As Data.DataTable
         Try
 
-            strSqlString = "SELECT TXT_MAPPING_DISPLAY_MSG FROM CONFSYS.WORKFLOW_SPECIAL_RULE_MAPPING WHERE TXT_DEPENDENT_ID1 IN (select t1.SPECIAL_DEP_RULE_ID from CONFSYS.WORKFLOW_SPECIAL_DEP_RULE t1 inner join CONFSYS.WORKFLOW_STATE_MASTER t2 on t1.TXT_DISBL_STATE_DEP_ID = t2.TXT_STATE_ID where t2.TXT_STATE_DISPLAY_NAME is not null and t1.TXT_STATE_ID = '" & lvStateID & "' and t1.TXT_WORKFLOW_ID = '" & lvWorkFlowID & "')"
-            strSqlString = strSqlString & "AND TXT_DEPENDENT_ID2 IN (select t1.SPECIAL_DEP_RULE_ID from CONFSYS.WORKFLOW_SPECIAL_DEP_RULE t1 inner join CONFSYS.WORKFLOW_STATE_MASTER t2 on t1.TXT_DISBL_STATE_DEP_ID = t2.TXT_STATE_ID where t2.TXT_STATE_DISPLAY_NAME is not null and t1.TXT_STATE_ID = '" & lvStateID & "' and t1.TXT_WORKFLOW_ID = '" & lvWorkFlowID & "')"
-
-            ds = objDataObject.getSQLDataTable(strSqlString)
+            strSqlString = "SELECT TXT_MAPPING_DISPLAY_MSG FROM CONFSYS.WORKFLOW_SPECIAL_RULE_MAPPING WHERE TXT_DEPENDENT_ID1 IN (select t1.SPECIAL_DEP_RULE_ID from CONFSYS.WORKFLOW_SPECIAL_DEP_RULE t1 inner join CONFSYS.WORKFLOW_STATE_MASTER t2 on t1.TXT_DISBL_STATE_DEP_ID = t2.TXT_STATE_ID where t2.TXT_STATE_DISPLAY_NAME is not null and t1.TXT_STATE_ID = :STATEID and t1.TXT_WORKFLOW_ID = :WORKFLOWID)"
+            strSqlString = strSqlString & "AND TXT_DEPENDENT_ID2 IN (select t1.SPECIAL_DEP_RULE_ID from CONFSYS.WORKFLOW_SPECIAL_DEP_RULE t1 inner join CONFSYS.WORKFLOW_STATE_MASTER t2 on t1.TXT_DISBL_STATE_DEP_ID = t2.TXT_STATE_ID where t2.TXT_STATE_DISPLAY_NAME is not null and t1.TXT_STATE_ID = :STATEID and t1.TXT_WORKFLOW_ID = :WORKFLOWID)"
+            Dim lstParams As New System.Collections.Generic.List(Of KeyValuePair(Of String, String))
+            lstParams.Add(New KeyValuePair(Of String, String)(":STATEID", lvStateID))
+            lstParams.Add(New KeyValuePair(Of String, String)(":WORKFLOWID", lvWorkFlowID))
+            ds = objDataObject.getSQLDataTable(strSqlString, lstParams)
             If Not IsNothing(ds) Then
                 Return ds
             Else
@@ -242,9 +250,9 @@ Partial Public Class DataAccessClass
     Public Function cfGetProductIndex(ByVal strLVProductCode As String) As String
         Try
             Dim strLVSQLQuery As String
-            strLVSQLQuery = "select PRODINDEX from UW_INDEX_CODE_MAP where PRODCODE = '" & strLVProductCode & "'"
+            strLVSQLQuery = "select PRODINDEX from UW_INDEX_CODE_MAP where PRODCODE = :PRODUCTCODE"
             Dim dtrLVData As Data.DataRow
-            dtrLVData = objDataObject.getSQLDataRow(strLVSQLQuery)
+            dtrLVData = objDataObject.GetSQLDataRowWithParam(strLVSQLQuery, New OracleParameter() {New OracleParameter(":PRODUCTCODE", strLVProductCode)})
             If Not IsNothing(dtrLVData) Then
                 If Not IsDBNull(dtrLVData(0)) Then
                     Return CType(dtrLVData(0), String)
@@ -273,7 +281,7 @@ Partial Public Class DataAccessClass
         Try
 
             Dim sqlstring As String
-            sqlstring = "SELECT a.TXT_WORKFLOW_GUID, CASE WHEN TXT_NOTIF_TO_GRP='" & strLVUserGrpID & "' THEN CASE WHEN TXT_NOTIFI_STATUS='PENDING' THEN 'IN' ELSE 'OUT' END ELSE CASE WHEN TXT_NOTIFI_STATUS='PENDING' THEN 'OUT' ELSE 'IN' END END NOT_TYPE, TXT_NOTIF_FROM_GRP, TXT_NOTIF_TO_GRP,TXT_NOTIFI_COMMENT,(SELECT DIRCAPTION FROM CONFSYS.CNFGTR_DIR_MSTR c WHERE c.DIRINDX=a.TXTLOB_ID) DIRCAPTION, (SELECT TXT_PROCESS_NAME FROM CONFSYS.WORKFLOW_PROCESS_MASTER b WHERE b.TXT_PROCESS_ID=a.TXT_PROCESS_ID) TXT_PROCESS_NAME, (SELECT TXT_STATE_DISPLAY_NAME FROM CONFSYS.WORKFLOW_STATE_MASTER d WHERE d.TXT_STATE_ID=a.TXT_STATE_ID)TXT_STATE_DISPLAY_NAME,TXT_NOTIFI_STATUS, TXT_NOTIFI_STATUS,TXT_WORKFLOW_CAPTION,TO_DATE(DT_NOTIFICATION_DATE,'DD/MM/YYYY') NOTIFICATION_DATE,TXT_OFFICE,(SELECT TXT_WORKFLOW_COMPLETE FROM INS.WORKFLOW_TRANSACTION WHERE TXT_WF_TRANS_ID=a.txt_workflow_guid and txt_workflow_complete<>1) TXT_WORKFLOW_COMPLETE FROM INS.WORKFLOW_NOTIFICATION_TRANS a WHERE (TXT_NOTIF_FROM_GRP='" & strLVUserGrpID & "' OR TXT_NOTIF_TO_GRP='" & strLVUserGrpID & "') AND ROWNUM<=" & FetchLimit & " ORDER BY a.TXT_WORKFLOW_GUID DESC, a.dt_notification_date DESC"
+            sqlstring = "SELECT * FROM (SELECT a.TXT_WORKFLOW_GUID, CASE WHEN TXT_NOTIF_TO_GRP='" & strLVUserGrpID & "' THEN CASE WHEN TXT_NOTIFI_STATUS='PENDING' THEN 'IN' ELSE 'OUT' END ELSE CASE WHEN TXT_NOTIFI_STATUS='PENDING' THEN 'OUT' ELSE 'IN' END END NOT_TYPE, TXT_NOTIF_FROM_GRP, TXT_NOTIF_TO_GRP,TXT_NOTIFI_COMMENT,(SELECT DIRCAPTION FROM CONFSYS.CNFGTR_DIR_MSTR c WHERE c.DIRINDX=a.TXTLOB_ID) DIRCAPTION, (SELECT TXT_PROCESS_NAME FROM CONFSYS.WORKFLOW_PROCESS_MASTER b WHERE b.TXT_PROCESS_ID=a.TXT_PROCESS_ID) TXT_PROCESS_NAME, (SELECT TXT_STATE_DISPLAY_NAME FROM CONFSYS.WORKFLOW_STATE_MASTER d WHERE d.TXT_STATE_ID=a.TXT_STATE_ID)TXT_STATE_DISPLAY_NAME,TXT_NOTIFI_STATUS, TXT_NOTIFI_STATUS TXT_NOTIFI_STATUS1,TXT_WORKFLOW_CAPTION,TO_DATE(DT_NOTIFICATION_DATE,'DD/MM/YYYY') NOTIFICATION_DATE,TXT_OFFICE,(SELECT TXT_WORKFLOW_COMPLETE FROM INS.WORKFLOW_TRANSACTION WHERE TXT_WF_TRANS_ID=a.txt_workflow_guid and txt_workflow_complete<>1) TXT_WORKFLOW_COMPLETE FROM INS.WORKFLOW_NOTIFICATION_TRANS a WHERE (TXT_NOTIF_FROM_GRP='" & strLVUserGrpID & "' OR TXT_NOTIF_TO_GRP='" & strLVUserGrpID & "') ORDER BY a.TXT_WORKFLOW_GUID DESC, a.dt_notification_date DESC) WHERE ROWNUM<=" & FetchLimit
 
             Dim dtrLVData As Data.DataTable
 
@@ -325,7 +333,7 @@ Partial Public Class DataAccessClass
         Try
 
             Dim sqlstring As String
-            sqlstring = "SELECT a.TXT_WORKFLOW_GUID, CASE WHEN TXT_NOTIF_TO_GRP='" & strLVUserGrpID & "' THEN CASE WHEN TXT_NOTIFI_STATUS='PENDING' THEN 'IN' ELSE 'OUT' END ELSE CASE WHEN TXT_NOTIFI_STATUS='PENDING' THEN 'OUT' ELSE 'IN' END END NOT_TYPE, TXT_NOTIF_FROM_GRP, TXT_NOTIF_TO_GRP,TXT_NOTIFI_COMMENT,(SELECT DIRCAPTION FROM CONFSYS.CNFGTR_DIR_MSTR c WHERE c.DIRINDX=a.TXTLOB_ID) DIRCAPTION, (SELECT TXT_PROCESS_NAME FROM CONFSYS.WORKFLOW_PROCESS_MASTER b WHERE b.TXT_PROCESS_ID=a.TXT_PROCESS_ID) TXT_PROCESS_NAME, (SELECT TXT_STATE_DISPLAY_NAME FROM CONFSYS.WORKFLOW_STATE_MASTER d WHERE d.TXT_STATE_ID=a.TXT_STATE_ID)TXT_STATE_DISPLAY_NAME,TXT_NOTIFI_STATUS, TXT_NOTIFI_STATUS,TXT_WORKFLOW_CAPTION,TO_DATE(DT_NOTIFICATION_DATE,'DD/MM/YYYY') NOTIFICATION_DATE,(SELECT TXT_WORKFLOW_COMPLETE FROM INS.WORKFLOW_TRANSACTION WHERE TXT_WF_TRANS_ID=a.txt_workflow_guid and txt_workflow_complete<>1) TXT_WORKFLOW_COMPLETE FROM INS.WORKFLOW_NOTIFICATION_TRANS a WHERE (TXT_NOTIF_FROM_GRP='" & strLVUserGrpID & "' OR TXT_NOTIF_TO_GRP='" & strLVUserGrpID & "') AND " & strLVSearchString & " AND ROWNUM<=" & FetchLimit & " ORDER BY a.TXT_WORKFLOW_GUID DESC, a.dt_notification_date DESC"
+            sqlstring = "SELECT * FROM (SELECT a.TXT_WORKFLOW_GUID, CASE WHEN TXT_NOTIF_TO_GRP='" & strLVUserGrpID & "' THEN CASE WHEN TXT_NOTIFI_STATUS='PENDING' THEN 'IN' ELSE 'OUT' END ELSE CASE WHEN TXT_NOTIFI_STATUS='PENDING' THEN 'OUT' ELSE 'IN' END END NOT_TYPE, TXT_NOTIF_FROM_GRP, TXT_NOTIF_TO_GRP,TXT_NOTIFI_COMMENT,(SELECT DIRCAPTION FROM CONFSYS.CNFGTR_DIR_MSTR c WHERE c.DIRINDX=a.TXTLOB_ID) DIRCAPTION, (SELECT TXT_PROCESS_NAME FROM CONFSYS.WORKFLOW_PROCESS_MASTER b WHERE b.TXT_PROCESS_ID=a.TXT_PROCESS_ID) TXT_PROCESS_NAME, (SELECT TXT_STATE_DISPLAY_NAME FROM CONFSYS.WORKFLOW_STATE_MASTER d WHERE d.TXT_STATE_ID=a.TXT_STATE_ID)TXT_STATE_DISPLAY_NAME,TXT_NOTIFI_STATUS, TXT_NOTIFI_STATUS TXT_NOTIFI_STATUS1,TXT_WORKFLOW_CAPTION,TO_DATE(DT_NOTIFICATION_DATE,'DD/MM/YYYY') NOTIFICATION_DATE,(SELECT TXT_WORKFLOW_COMPLETE FROM INS.WORKFLOW_TRANSACTION WHERE TXT_WF_TRANS_ID=a.txt_workflow_guid and txt_workflow_complete<>1) TXT_WORKFLOW_COMPLETE FROM INS.WORKFLOW_NOTIFICATION_TRANS a WHERE (TXT_NOTIF_FROM_GRP='" & strLVUserGrpID & "' OR TXT_NOTIF_TO_GRP='" & strLVUserGrpID & "') AND " & strLVSearchString & " ORDER BY a.TXT_WORKFLOW_GUID DESC, a.dt_notification_date DESC) WHERE ROWNUM<=" & FetchLimit
 
             Dim ds As Data.DataTable
             ds = objDataObject.getSQLDataTable(sqlstring)
@@ -344,10 +352,10 @@ Partial Public Class DataAccessClass
     Public Function cfGetWorkFlowNameForNotification(ByVal strLVWorkFlowGUID As String) As String
         Try
             Dim strSqlStr As String
-            strSqlStr = "SELECT TXT_WORKFLOW_NAME FROM CONFSYS.WORKFLOW_MASTER  WHERE TXT_WORKFLOW_ID = (SELECT TXT_WORKFLOW_ID FROM INS.WORKFLOW_TRANSACTION  WHERE TXT_WF_TRANS_ID = '" & strLVWorkFlowGUID & "')"
+            strSqlStr = "SELECT TXT_WORKFLOW_NAME FROM CONFSYS.WORKFLOW_MASTER  WHERE TXT_WORKFLOW_ID = (SELECT TXT_WORKFLOW_ID FROM INS.WORKFLOW_TRANSACTION  WHERE TXT_WF_TRANS_ID = :WORKFLOWGUID)"
 
             Dim ds As System.Data.DataRow
-            ds = objDataObject.getSQLDataRow(strSqlStr)
+            ds = objDataObject.GetSQLDataRowWithParam(strSqlStr, New OracleParameter() {New OracleParameter(":WORKFLOWGUID", strLVWorkFlowGUID)})
 
             If Not IsNothing(ds) Then
                 Return ds(0).ToString()
@@ -365,8 +373,8 @@ Partial Public Class DataAccessClass
         Try
             Dim strSqlStr As String
             Dim ds As System.Data.DataRow
-            strSqlStr = "SELECT (SELECT TXT_STATE_NAME  FROM CONFSYS.WORKFLOW_STATE_MASTER WHERE TXT_STATE_ID =TXT_CURRENT_STATE_ID) FROM INS.WORKFLOW_STATE_TRANSITION WHERE TXT_WORKFLOW_GUID ='" & strLVWorkFlowGUID & "'"
-            ds = objDataObject.getSQLDataRow(strSqlStr)
+            strSqlStr = "SELECT (SELECT TXT_STATE_NAME  FROM CONFSYS.WORKFLOW_STATE_MASTER WHERE TXT_STATE_ID =TXT_CURRENT_STATE_ID) FROM INS.WORKFLOW_STATE_TRANSITION WHERE TXT_WORKFLOW_GUID =:WORKFLOWGUID"
+            ds = objDataObject.GetSQLDataRowWithParam(strSqlStr, New OracleParameter() {New OracleParameter(":WORKFLOWGUID", strLVWorkFlowGUID)})
             If Not IsNothing(ds) Then
                 Return ds(0).ToString()
             Else
