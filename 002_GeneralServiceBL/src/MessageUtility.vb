@@ -500,6 +500,7 @@ Friend Class MessageUtility
             DtTblMailDelFailureDetails = objCVDataAccessClass.cfGetMessageDeliveryFailureDetails("M")
             If Not IsNothing(DtTblMailDelFailureDetails) AndAlso DtTblMailDelFailureDetails.Rows.Count > 0 Then
                 For Each drLVMailDelFailureDetails As DataRow In DtTblMailDelFailureDetails.Rows
+                    strLVreceipient = "" : strLVfromuser = "" : strLVsubject = "" : strLVmailbody = "" : strLVattachfiles = "" : strLVTime = ""
                     If Not IsDBNull(drLVMailDelFailureDetails("TXT_MESSAGE_TO")) Then
                         If Not IsNothing(drLVMailDelFailureDetails("TXT_MESSAGE_TO")) AndAlso drLVMailDelFailureDetails("TXT_MESSAGE_TO") <> "" Then
                             strLVreceipient = drLVMailDelFailureDetails("TXT_MESSAGE_TO").ToString()
@@ -937,6 +938,7 @@ Friend Class MessageUtility
             DtTblSMSDelFailureDetails = objCVDataAccessClass.cfGetMessageDeliveryFailureDetails("S")
             If Not IsNothing(DtTblSMSDelFailureDetails) AndAlso DtTblSMSDelFailureDetails.Rows.Count > 0 Then
                 For Each drLVMailDelFailureDetails As DataRow In DtTblSMSDelFailureDetails.Rows
+                    strLVreceipient = "" : strLVsmsbody = "" : strLVTime = ""
                     If Not IsDBNull(drLVMailDelFailureDetails("TXT_MESSAGE_TO")) Then
                         If Not IsNothing(drLVMailDelFailureDetails("TXT_MESSAGE_TO")) AndAlso drLVMailDelFailureDetails("TXT_MESSAGE_TO") <> "" Then
                             strLVreceipient = drLVMailDelFailureDetails("TXT_MESSAGE_TO").ToString()
@@ -1014,6 +1016,8 @@ Friend Class MessageUtility
                 myWorkFlowRunTimeObj = CType(System.Web.HttpContext.Current.Application("WorkFlowRunTimeObject"), WorkflowRuntime)
                 myWorkFlowService = CType(System.Web.HttpContext.Current.Application("WorkFlowService"), ManualWorkflowSchedulerService)
             Else
+                If IsNothing(WorkFlowRunTimeObject) Then WorkFlowRunTimeObject = New WorkflowRuntime()
+                If IsNothing(WorkFlowService) Then WorkFlowService = New ManualWorkflowSchedulerService()
                 myWorkFlowRunTimeObj = CType(WorkFlowRunTimeObject, WorkflowRuntime)
                 myWorkFlowService = CType(WorkFlowService, ManualWorkflowSchedulerService)
             End If
@@ -1043,7 +1047,7 @@ Friend Class MessageUtility
                 DtTblGroup.Rows.Clear()
 
                 If intLVGrpCount = 1 Then
-                    strQry = "select a.GRPID as GRPID," & _
+                    strQry = "select * from (select a.GRPID as GRPID," & _
                             "a.REQUESTID as TRANS_NO," & _
                             "to_char(a.TRANS_DATE,'DD/MM/YYYY') as TRANS_DATE," & _
                             "c.TXT_WORKFLOW_NAME as WORKFLOW," & _
@@ -1054,7 +1058,7 @@ Friend Class MessageUtility
                             "a.TRANS_NO as PROPOSALNO," & _
                             "a.OFFICE_CODE,a.FROMUSER,a.GENERATE_DATE,a.ASSIGNID,a.REQUEST_STATUS,a.PRODUCT_NAME,a.CUSTOMER_NAME,a.CUSTOMER_ID,a.MODULEINDX,a.TXT_INTERMEDIARY_CD,a.TXT_INTERMEDIARY_NAME,a.TXT_DEAL_ID,a.NUM_INSERT_TRANS_ID,a.DAT_INSERT_DATE " & _
                             "from CNFGTR_REQUEST a,confsys.CNFGTR_GRP_MSTR b,confsys.WORKFLOW_ESCALATION_RULES c " & _
-                            "where(a.GRPID = b.GRPNAME) and b.GRPNAME=c.TXT_GROUP_NAME and b.NUM_MULTIPLE_PARENT=1 AND a.REQUEST_STATUS='I' AND rownum=1 order by a.REQUESTID"
+                            "where(a.GRPID = b.GRPNAME) and b.GRPNAME=c.TXT_GROUP_NAME and b.NUM_MULTIPLE_PARENT=1 AND a.REQUEST_STATUS='I' order by a.REQUESTID) where rownum=1"
                 Else
                     strQry = "select a.GRPID as GRPID," & _
                     "a.REQUESTID as TRANS_NO," & _
@@ -1119,7 +1123,7 @@ Friend Class MessageUtility
                                 myWFParms.Escalate_DayToSendMailBeforeEscalation = strMailDay
                                 myWFParms.Escalate_RequestID = ReqId.ToString()
                                 myWFParms.Escalate_RequestIDGenDate = strLVDateofEffect
-                                myWFParms.getConObject = System.Web.HttpContext.Current.Application("con").ToString()
+                                myWFParms.getConObject = If(IsNothing(System.Web.HttpContext.Current), DataObjectClass.ConnectionString, System.Web.HttpContext.Current.Application("con").ToString())
                                 myParamHashTable.Add("getclsGetDataFromWeb", myWFParms)
 
                                 ' start workflow  
@@ -1222,7 +1226,7 @@ Friend Class MessageUtility
     End Sub
 
     ''' <summary>
-    ''' Property that stores current instance of the WorkflowRuntime available from global.aspx
+    ''' Property that stores the WorkflowRuntime used outside a web request; EscalateApprovalAuthority makes it when none is set
     ''' </summary>
     Private Property WorkFlowRunTimeObject() As Object
         Get
@@ -1233,7 +1237,7 @@ Friend Class MessageUtility
         End Set
     End Property
     ''' <summary>
-    ''' Property that stores current instance of the Workflowservice available from global.aspx
+    ''' Property that stores the Workflowservice used outside a web request; EscalateApprovalAuthority makes it when none is set
     ''' </summary>
     Private Property WorkFlowService() As Object
         Get

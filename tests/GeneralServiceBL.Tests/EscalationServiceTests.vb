@@ -79,4 +79,11 @@ Public Class EscalationServiceTests
         Assert.Equal(before + 1, mails.Count)
         Assert.Contains(mails, Function(m) m.Contains("Subject: Pending for Approval") AndAlso m.Contains("Dear Approval Manager"))
     End Sub
+
+    <Fact>
+    Public Sub EscalationOutsideAWebRequestRunsItsWorkflowToo()
+        TestDatabase.Run("psql", "-q -v ON_ERROR_STOP=1 ""host=127.0.0.1 port=" & If(Environment.GetEnvironmentVariable("ORA_PG_PORT"), "55432") & " user=postgres password=postgres dbname=conf"" -f examples/WebHost/escalation-requests.sql")
+        Call New GeneralService().EscalateApprovalDefinition()
+        Assert.Equal("961001 ESC_MANAGER,961002 ESC_MANAGER", ServiceHost.Row("SELECT string_agg(requestid || ' ' || txt_escalate_group, ',' ORDER BY requestid) FROM ins.workflow_escalation_dtls WHERE requestid IN (961001, 961002)")(0))
+    End Sub
 End Class

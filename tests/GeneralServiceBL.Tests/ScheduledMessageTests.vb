@@ -37,16 +37,19 @@ Public Class ScheduledMessageTests
     Public Sub FailedMessagesAreSentAgain()
         Dim mark As String = Guid.NewGuid().ToString("N")
         Dim db As New DbUtility.DataObjectClass()
-        db.ExecuteSQL("insert into email_sms_status (is_mail_sms, txt_message_to, txt_message_from, txt_subject, txt_message_body, is_success) values ('M', 'retry@client.test', 'backend@insurer.test', 'Retry " & mark & "', 'Body', 'F')")
+        db.ExecuteSQL("insert into email_sms_status (is_mail_sms, txt_message_to, txt_message_from, txt_subject, txt_message_body, is_success) values ('M', 'retry@client.test', 'backend@insurer.test', 'Retry " & mark & "', 'First body', 'F')")
+        db.ExecuteSQL("insert into email_sms_status (is_mail_sms, txt_message_to, txt_message_from, txt_subject, is_success) values ('M', 'retry2@client.test', 'backend@insurer.test', 'Retry2 " & mark & "', 'F')")
         db.ExecuteSQL("insert into email_sms_status (is_mail_sms, txt_message_to, txt_message_body, is_success) values ('S', '9833300001', 'Retry " & mark & "', 'F')")
         Dim service As New GeneralService()
         Assert.Equal("", service.SendServiceMail())
         Assert.Equal("", service.SendServiceSMS().ErrorText)
         Assert.Single(standIns.Mails("Subject: Retry " & mark))
+        ' A mail without a body is sent again without the body of the one before it.
+        Assert.DoesNotContain("First body", Assert.Single(standIns.Mails("Subject: Retry2 " & mark)))
         Assert.Single(standIns.Sms("Retry " & mark))
         ' The failed rows are marked sent; each new send wrote its own success row.
         Dim rows As DataTable = standIns.StatusRows(mark)
-        Assert.Equal(4, rows.Select("is_success = 'S'").Length)
+        Assert.Equal(6, rows.Select("is_success = 'S'").Length)
         Assert.Equal(0, rows.Select("is_success = 'F'").Length)
     End Sub
 End Class
