@@ -27,9 +27,9 @@ namespace PaySlipServices
             // string.Empty below turns it into an empty bind value.
             if (GCUserID != "" && GCPassword != "")
             {
-                // This table takes both the login count row and the receipt rows, since both Fill
-                // calls target it.
+                // The login count and the receipt rows are filled into separate tables.
                 DataTable VendorIDresult = new DataTable("MainSubReceiptBalanceDetailsResult");
+                DataTable LoginResult = new DataTable();
                 string constr = getconstring();
                 string strsql = "";
 
@@ -47,12 +47,12 @@ namespace PaySlipServices
                 OracleDataAdapter da1 = new OracleDataAdapter(strsql, conn_glb_pd_tn_ready);
                 da1.SelectCommand.Parameters.AddWithValue("userid", GCUserID ?? string.Empty);
                 da1.SelectCommand.Parameters.AddWithValue("upassword", GCPassword ?? string.Empty);
-                da1.Fill(VendorIDresult);
+                da1.Fill(LoginResult);
                 conn_glb_pd_tn_ready.Close();
 
                 // Exactly one matching user is required. A count of zero, or of duplicates such as
                 // 2, falls through to the invalid-login reply.
-                if (Convert.ToString(VendorIDresult.Rows[0][0]) == "1")
+                if (Convert.ToString(LoginResult.Rows[0][0]) == "1")
                 {
                     string GetPayslipquery = "select M.num_instrument_id as MAIN_RECEIPT_NUMBER,N.dat_instrument_rcvd_date as MAIN_RECEIPT_CREATION_DATE,";
                     GetPayslipquery = GetPayslipquery + " N.Txt_Payer_Customer_Id as PAYER_ID,DECODE(M.Num_Payer_Type, 1, 'Customer', 2, 'Intermediary', 'NA') as PAYER_TYPE,";
@@ -81,9 +81,11 @@ namespace PaySlipServices
                     }
                     if ((FromDate != null && FromDate != "") || (ToDate != null && ToDate != ""))
                     {
-                        // This only passes when both dates are non-empty. For example, a FromDate
-                        // with an empty ToDate returns "Please Enter Correct Date Range".
-                        if ((FromDate != null || FromDate != "") && (ToDate == null || ToDate == "") || ((ToDate != null || ToDate != "") && ((FromDate == null || FromDate == ""))))
+                        // This only passes when both dates are non-empty and the current culture
+                        // reads both. For example, a FromDate with an empty ToDate returns "Please
+                        // Enter Correct Date Range".
+                        DateTime FromDT, ToDT;
+                        if ((FromDate != null || FromDate != "") && (ToDate == null || ToDate == "") || ((ToDate != null || ToDate != "") && ((FromDate == null || FromDate == ""))) || !DateTime.TryParse(FromDate, out FromDT) || !DateTime.TryParse(ToDate, out ToDT))
                         {
                             dterr.Columns.Add("Information");
                             DataRow dr = dterr.NewRow();
@@ -93,10 +95,6 @@ namespace PaySlipServices
                         }
                         else
                         {
-                            // Convert.ToDateTime parses with the current culture and throws
-                            // FormatException on text it cannot read.
-                            DateTime FromDT = Convert.ToDateTime(FromDate);
-                            DateTime ToDT = Convert.ToDateTime(ToDate);
                             // The dates are rewritten as MM/dd/yyyy to match the 'mm/dd/yyyy' mask
                             // given to TO_DATE. For example, 5 March 2024 becomes "03/05/2024".
                             string FromDate_Str = FromDT.ToString("MM/dd/yyyy");
@@ -111,9 +109,7 @@ namespace PaySlipServices
                     dacobr.SelectCommand.Parameters.AddWithValue("refid", UniqueRefID);
                     dacobr.Fill(VendorIDresult);
                     conn_mktg_tn_ready.Close();
-                    // The login count row is already in this table, so more than one row means at
-                    // least one receipt was appended.
-                    if (VendorIDresult.Rows.Count > 1)
+                    if (VendorIDresult.Rows.Count > 0)
                     { return VendorIDresult; }
                     else
                     {

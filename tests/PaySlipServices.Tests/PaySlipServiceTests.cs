@@ -28,12 +28,12 @@ namespace PaySlipServices.Tests
         }
 
         [Fact]
-        public void KnownUserAndReferenceGetTheLoginRowAndBothReceipts()
+        public void KnownUserAndReferenceGetBothReceipts()
         {
             DataTable t = Receipts("PSTEST", "ps-secret", "PSTEST-REF", "", "");
 
-            Assert.Equal(3, t.Rows.Count);
-            var receipts = t.Rows.Cast<DataRow>().Skip(1).OrderBy(r => r["MAIN_RECEIPT_NUMBER"].ToString()).ToList();
+            Assert.Equal(2, t.Rows.Count);
+            var receipts = t.Rows.Cast<DataRow>().OrderBy(r => r["MAIN_RECEIPT_NUMBER"].ToString()).ToList();
             Assert.Equal(new[] { "990001", "990002" }, receipts.Select(r => r["MAIN_RECEIPT_NUMBER"].ToString()));
             Assert.Equal(new[] { "SUCCESS", "NOT DEPOSITED" }, receipts.Select(r => r["STATUS_MSG"].ToString()));
             Assert.Equal(new[] { "0", "1" }, receipts.Select(r => r["STATUS_CODE"].ToString()));
@@ -44,8 +44,7 @@ namespace PaySlipServices.Tests
         {
             DataTable t = Receipts("PSTEST", "ps-secret", "PSTEST-REF", "2024-03-01", "2024-03-31");
 
-            Assert.Equal(2, t.Rows.Count);
-            Assert.Equal("990001", t.Rows[1]["MAIN_RECEIPT_NUMBER"].ToString());
+            Assert.Equal("990001", Assert.Single(t.Rows.Cast<DataRow>())["MAIN_RECEIPT_NUMBER"].ToString());
         }
 
         [Fact]
@@ -56,7 +55,7 @@ namespace PaySlipServices.Tests
                 Assert.Equal("ErrorDetails", (i % 3 == 0 ? Receipts("PSTEST", "wrong", "PSTEST-REF", "", "")
                     : i % 3 == 1 ? Receipts("PSTEST", "ps-secret", "", "", "") : Receipts("PSTEST", "ps-secret", "PSTEST-REF", "2024-03-01", "")).TableName);
 
-            Assert.Equal(3, Receipts("PSTEST", "ps-secret", "PSTEST-REF", "", "").Rows.Count);
+            Assert.Equal(2, Receipts("PSTEST", "ps-secret", "PSTEST-REF", "", "").Rows.Count);
         }
 
         [Theory]
@@ -64,6 +63,7 @@ namespace PaySlipServices.Tests
         [InlineData("PSTEST", "wrong", "PSTEST-REF", "", "", "Error", "Invalid User ID or Password")]
         [InlineData("PSTEST", "ps-secret", "", "", "", "Information", "Please Enter Unique Reference ID")]
         [InlineData("PSTEST", "ps-secret", "PSTEST-REF", "2024-03-01", "", "Information", "Please Enter Correct Date Range")]
+        [InlineData("PSTEST", "ps-secret", "PSTEST-REF", "2024-03-01", "end of March", "Information", "Please Enter Correct Date Range")]
         [InlineData("PSTEST", "ps-secret", "NO-SUCH-REF", "", "", "Information", "NO DATA FOUND")]
         public void RefusalsComeBackAsAOneRowErrorTable(string user, string password, string refId, string from, string to, string column, string message)
         {
